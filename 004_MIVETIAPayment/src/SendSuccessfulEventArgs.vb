@@ -1,0 +1,7 @@
+''' <summary>
+''' Send erfolgreich.
+''' </summary>
+''' <remarks></remarks>
+Public Class SendSuccessfulEventArgs : Inherits EventArgs
+
+End Class

@@ -1,0 +1,9 @@
+''' <summary>
+''' Auto is first, so it is the default value.
+''' </summary>
+Public Enum HorizontalAlignmentReport
+    Auto
+    Left
+    Center
+    Right
+End Enum

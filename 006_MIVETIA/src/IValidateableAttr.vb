@@ -1,0 +1,5 @@
+Public Interface IValidateableAttr
+
+    ReadOnly Property IsValidateable As Boolean
+
+End Interface

@@ -1,0 +1,11 @@
+Namespace MehrfachZuordnung
+''' <summary>
+''' Each element wraps one TItem as IMehrfachZuordnung(Of TItem).
+''' </summary>
+Public Interface IMehrfachZuordnungCollection(Of TItem As IObjectBase)
+    Inherits IObjectCollectionBase(Of IMehrfachZuordnung(Of TItem))
+
+    Sub ClearSelektion()
+
+End Interface
+End Namespace

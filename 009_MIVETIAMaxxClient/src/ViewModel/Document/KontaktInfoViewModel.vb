@@ -1,0 +1,30 @@
+Imports MIVETIA.MaxxClient.DataContracts
+Namespace ViewModel.Document
+    ''' <summary>
+    ''' Holds one KontaktPropertiesInfo for the Kontakt-Info dialog. It may contain only id and
+    ''' title when the full lookup failed.
+    ''' </summary>
+    Public Class KontaktInfoViewModel
+        Inherits ViewModelBase
+
+
+        Public Sub New(ByVal KontaktInfo As KontaktPropertiesInfo)
+
+            _KontaktInfo = KontaktInfo
+
+        End Sub
+
+        Private _KontaktInfo As KontaktPropertiesInfo
+        Public ReadOnly Property KontaktInfo As KontaktPropertiesInfo
+            Get
+                Return _KontaktInfo
+            End Get
+        End Property
+
+        Public Property CloseCommand As New Command(Sub()
+                                                        Close(False)
+                                                    End Sub)
+
+    End Class
+
+End Namespace

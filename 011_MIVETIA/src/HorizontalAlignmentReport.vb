@@ -1,0 +1,9 @@
+''' <summary>
+''' Auto is the zero value, so an unset alignment means Auto.
+''' </summary>
+Public Enum HorizontalAlignmentReport
+    Auto
+    Left
+    Center
+    Right
+End Enum

@@ -1,0 +1,13 @@
+''' <summary>
+''' Item-based reordering. T is constrained to IObjectBase.
+''' </summary>
+Public Interface IMoveMethods(Of T As IObjectBase)
+    Sub MoveUp(item As T)
+
+    Sub MoveDown(item As T)
+
+    Sub MoveBefore(item As T, beforeItem As T)
+
+    Sub MoveAfter(item As T, afterItem As T)
+
+End Interface

@@ -1,0 +1,42 @@
+Option Strict On
+Option Explicit On
+Imports System.Windows
+Imports MIVETIA.POS.ApplicationTasks
+Namespace POS.Touch
+Partial Public Class BareinlageBarentnahmeView
+	Public Sub New()
+		InitializeComponent()
+	End Sub
+
+	Private Sub BareinlageBarentnahmeView_DataContextChanged(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
+		' Moves focus back to the amount each time the view model reports a change of ArtBetrag.
+		AddHandler CType(DataContext, BareinlageBarentnahmeViewModel).Client.BarEinlageEntnahme.PropertyChanged, Sub(sender1, e1)
+																													  If e1.PropertyName.Equals("ArtBetrag") Then
+																														  SetFocus()
+																													  End If
+																												  End Sub
+	End Sub
+
+	Private Sub BareinlageBarentnahmeView_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+		SetFocus()
+	End Sub
+
+	Private Sub SetFocus()
+		txtBetrag.Focus()
+		' The deferred second Focus runs after layout. SelectOnFocus Always selects the whole
+		' amount, so typing replaces it.
+		Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.ContextIdle, New NullableParameterDelegate(Sub()
+																										  txtBetrag.SelectOnFocus = C1.WPF.SelectOnFocusCondition.Always
+																										  txtBetrag.Focus()
+																									  End Sub))
+	End Sub
+
+	Private Sub TextBox_GotFocus(sender As Object, e As RoutedEventArgs) Handles TextBox.GotFocus
+		' SelectAll is deferred because a selection made inside GotFocus can be undone by the
+		' click that gave focus.
+		Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.ContextIdle, New NullableParameterDelegate(Sub()
+																										  Me.TextBox.SelectAll()
+																									  End Sub))
+	End Sub
+End Class
+End Namespace

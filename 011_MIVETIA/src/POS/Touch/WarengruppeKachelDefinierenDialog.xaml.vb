@@ -1,0 +1,8 @@
+Namespace POS.Touch
+''' <summary>
+''' Partial class for the XAML; adds no code of its own.
+''' </summary>
+Public Class WarengruppeKachelDefinierenDialog
+
+End Class
+End Namespace
