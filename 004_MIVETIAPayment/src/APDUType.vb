@@ -26,4 +26,5 @@ Public Enum APDUType
     TelephonicAuthorisation = 20
     StatusEnquiry = 21
     Response = 22
+    Refund = 23
 End Enum

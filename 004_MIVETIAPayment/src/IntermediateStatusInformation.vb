@@ -40,7 +40,7 @@ Public Class IntermediateStatusInformation
             ' Only text-line sub-objects of a leading constructed object are used, joined by
             ' single spaces. Otherwise DisplayText stays Nothing.
             If (objTLVContainer.DataObjects.Count > 0) Then
-                If objTLVContainer.DataObjects(0).DatObjectID = DataObjectID.ConstructedDataObject Then
+                If objTLVContainer.DataObjects(0).DatObjectID = DataObjectID.Constructed Then
                     Dim objConstructedDataObject = DirectCast(objTLVContainer.DataObjects(0), ConstructedDataObject)
 
                     Dim sb As New StringBuilder(100)

@@ -49,7 +49,7 @@ Public Class PrintTextBlockAPDU
     Private Sub ReadDataObject(objDataObject As DataObject)
 
         ' Constructed objects are walked recursively, so nested text keeps its order.
-        If objDataObject.DatObjectID = DataObjectID.ConstructedDataObject Then
+        If objDataObject.DatObjectID = DataObjectID.Constructed Then
 
             ' Constructed data object
 
@@ -59,7 +59,7 @@ Public Class PrintTextBlockAPDU
                 ReadDataObject(objSubDataObject)
             Next
 
-        ElseIf objDataObject.DataObjectType = DataObjectType.AttributeDataObject Then
+        ElseIf objDataObject.DataObjectType = DataObjectType.Primitive Then
 
             ' A tag 9 attribute with bit 128 set starts a new printout item.
             If objDataObject.TagNumber = 9 Then

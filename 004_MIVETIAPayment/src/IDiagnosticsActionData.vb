@@ -1,0 +1,3 @@
+Public Interface IDiagnosticsActionData
+    Inherits IActionData
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IEndOfDayActionData
+    Inherits IActionData
+End Interface

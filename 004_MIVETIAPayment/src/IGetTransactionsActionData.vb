@@ -1,0 +1,3 @@
+Public Interface IGetTransactionsActionData
+    Inherits IActionData
+End Interface

@@ -1,0 +1,3 @@
+Public Interface ILogOffActionData
+    Inherits IActionData
+End Interface

@@ -1,0 +1,3 @@
+Public Interface ILogOffCompletedEventArgs
+    Inherits IActionCompletedEventArgs
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IRepeatReceiptActionData
+    Inherits IActionData
+End Interface
