@@ -6,6 +6,7 @@ Public Module DateExtensions
     ''' Diese Methode vergleicht zwei Datumswerte (ohne Millisekunden).
     ''' Gibt zurück, ob das Datum gleich ist (0), das Datum vor dem Vergleichswert liegt (-1) oder das Datum nach dem Vergleichswert liegt (1).
     ''' </summary>
+    <Runtime.CompilerServices.Extension()>
     Public Function MIVETIADateCompare(date1 As DateTime, date2 As DateTime) As Integer
         ' Milliseconds are dropped first, and a gap of up to one second still counts as equal.
         ' Example: 10:00:00.900 and 10:00:01.100 give 0, while a gap of two seconds gives -1 or 1.
@@ -23,12 +24,14 @@ Public Module DateExtensions
         Return 0
     End Function
 
+    <Runtime.CompilerServices.Extension()>
     Public Function ToTSQLString(value As Date) As String
             ' Only the date is used and the time is always midnight. Month and day are not zero
             ' padded, so March 5 is written as 3-5.
             Return "CONVERT(DATETIME, '" & Year(value) & "-" & Month(value) & "-" & Day(value) & " 00:00:00', 102)"
     End Function
 
+    <Runtime.CompilerServices.Extension()>
     Public Function RoundToSQLDateTime(value As Date) As Date
         ' Nothing is Date.MinValue, which lies outside the SqlDateTime range; returning it early
         ' avoids the exception SqlDateTime would throw.

@@ -199,13 +199,13 @@ Public MustInherit Class ObjectBase
     ''' </summary>
     ''' <remarks></remarks>
     Private _booEditInProgress As Boolean = False
-    Public Function EditInProgress() As Boolean
+    Public Function EditInProgress() As Boolean Implements IRZAEditableObject.EditInProgress
         Return _booEditInProgress
     End Function
 
     Private _booIsTrackingInProgressBeforeEdit As Boolean = False
     Private _booHasChangesBeforeEdit As Boolean = False
-    Public Sub BeginEdit()
+    Public Sub BeginEdit() Implements IEditableObject.BeginEdit
         If Not DisableEdit Then
             ' A second BeginEdit without CancelEdit or EndEdit throws. When DisableEdit is set,
             ' all three edit methods do nothing at all.
@@ -231,7 +231,7 @@ Public MustInherit Class ObjectBase
     ''' Macht alle Änderungen seit BeginEdit rückgängig.
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub CancelEdit()
+    Public Sub CancelEdit() Implements IEditableObject.CancelEdit
         If Not DisableEdit Then
             Dim booDisablePropertyChanges As Boolean = HandlePropertyChanges
             HandlePropertyChanges = False
@@ -257,7 +257,7 @@ Public MustInherit Class ObjectBase
         End If
     End Sub
 
-    Public Sub EndEdit()
+    Public Sub EndEdit() Implements IEditableObject.EndEdit
         If Not DisableEdit Then
             Dim objUndoPoint As IUndoableObject.IUndoPoint = UndoPointManager.clearUndoToPreviousPoint()
             RaiseEvent UndoOperationCalled(Me, New UndoOperationEventArgs(UndoOperationEventArgs.UndoOperationAction.ClearUndoToPoint, objUndoPoint))
@@ -373,7 +373,7 @@ Public MustInherit Class ObjectBase
         ValidateObject(x, ValidationContext)
     End Sub
 
-    Public Sub ValidateObject()
+    Public Sub ValidateObject() Implements IValidation.ValidateObject
         Dim x As New List(Of Object)
         ValidateObject(x, Nothing)
     End Sub

@@ -112,7 +112,7 @@ Public NotInheritable Class ObjectList(Of T As IObjectBase)
     ''' Hinzugefügte Elemente seit der Zustandsänderung
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property AddedItems As ReadOnlyCollection(Of T)
+    Public ReadOnly Property AddedItems As ReadOnlyCollection(Of T) Implements IChangeTrackingList(Of T).AddedItems
         Get
             Return _lisAddedItemsReadOnly
         End Get
@@ -173,7 +173,7 @@ Public NotInheritable Class ObjectList(Of T As IObjectBase)
     ''' Gelöschte Elemente
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property DeletedItems As ReadOnlyCollection(Of T)
+    Public ReadOnly Property DeletedItems As ReadOnlyCollection(Of T) Implements IChangeTrackingList(Of T).DeletedItems
         Get
             Return _lisDeletedItemsReadOnly
         End Get
@@ -1160,7 +1160,7 @@ Public NotInheritable Class ObjectList(Of T As IObjectBase)
 
         End If
 
-        For Each item In _objPositionElements
+        For Each item As T In _objPositionElements
             ' Numbers are the index plus 1. The cast requires T to derive from
             ' PositionDataObjectBase.
             CType(CObj(item), PositionDataObjectBase).PositionNumberZuweisen(Me.IndexOf(item) + 1)

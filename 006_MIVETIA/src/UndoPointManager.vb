@@ -158,7 +158,7 @@ Public Class UndoPointManager
             ' Wenn Property per IUndoable als nicht zu beachten markiert ist
             If objAttrs.Count > 0 Then
                 Dim objIUndoable As IUndoableAttr = CType(objAttrs.First(), IUndoableAttr)
-                If objIUndoable.Mode = Mode.Ignore Then
+                If objIUndoable.Mode = Mode.None Then
                     Continue For
                 End If
             End If

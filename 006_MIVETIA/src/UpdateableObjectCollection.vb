@@ -16,6 +16,9 @@ Public MustInherit Class UpdateableObjectCollection(Of T As IObjectBase)
     <DataMember>
     Friend _objTimestamp As Timestamp = Nothing
 
+    Public MustOverride ReadOnly Property ObjectGuid As Guid Implements IUpdateableObject.ObjectGuid
+    Public MustOverride ReadOnly Property CurrentVersion As Integer Implements IUpdateableObject.CurrentVersion
+
     Protected Sub New()
         MyBase.New()
     End Sub

@@ -141,7 +141,7 @@ Public Class MessageBox
     ''' Escape acts only for OK, OKCancel and YesNo. In a YesNoCancel dialog it does nothing.
     ''' </summary>
     Private Sub MessageBox_KeyUp(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Me.KeyUp
-        If e.Key = Input.Key.Escape Then
+        If e.Key = Key.Escape Then
             Select Case _objMessageBoxButtons
                 Case IUserInterfaceFunctions.MessageBoxButton.OK, IUserInterfaceFunctions.MessageBoxButton.OKCancel, IUserInterfaceFunctions.MessageBoxButton.YesNo
                     e.Handled = True
@@ -156,7 +156,7 @@ Public Class MessageBox
     ''' wrap-around. In YesNoCancel, Abbrechen cannot be reached by arrow keys.
     ''' </summary>
     Private Sub MessageBox_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
-        If e.Key = Input.Key.Right Then
+        If e.Key = Key.Right Then
             _booWurdeKeyGedrueckt = True
             If JaButton.Visibility = Visibility.Visible Then
                 If JaButton.IsFocused Then
@@ -168,7 +168,7 @@ Public Class MessageBox
                     AbbrechenButton.Focus()
                 End If
             End If
-        ElseIf e.Key = Input.Key.Left Then
+        ElseIf e.Key = Key.Left Then
             _booWurdeKeyGedrueckt = True
             If NeinButton.Visibility = Visibility.Visible Then
                 If NeinButton.IsFocused Then
@@ -183,7 +183,7 @@ Public Class MessageBox
         End If
 
         ' Enter closes with True only for the single-OK dialog.
-        If e.Key = Input.Key.Enter AndAlso _objMessageBoxButtons = IUserInterfaceFunctions.MessageBoxButton.OK Then
+        If e.Key = Key.Enter AndAlso _objMessageBoxButtons = IUserInterfaceFunctions.MessageBoxButton.OK Then
             e.Handled = True
             Me.DialogResult = True
         End If

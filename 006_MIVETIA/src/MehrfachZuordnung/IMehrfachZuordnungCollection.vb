@@ -7,5 +7,7 @@ Public Interface IMehrfachZuordnungCollection(Of TItem As IObjectBase)
 
     Sub ClearSelektion()
 
+    Event SelektionChanged As EventHandler(Of SelektionChangedEventArgs(Of TItem))
+
 End Interface
 End Namespace

@@ -48,7 +48,7 @@ Namespace MehrfachZuordnung
     ''' <summary>
     ''' Wenn sich die Selektion innerhalb der Auswahlliste ändert.
     ''' </summary>
-    Public Event SelektionChanged As EventHandler(Of SelektionChangedEventArgs(Of TItem))
+    Public Event SelektionChanged As EventHandler(Of SelektionChangedEventArgs(Of TItem)) Implements IMehrfachZuordnungCollection(Of TItem).SelektionChanged
 
     Protected Overridable Function CreateHeaderInfo() As String
       Dim tmp = From r In Elements Where r.Selektiert Select r.Item

@@ -1,0 +1,5 @@
+Imports System.ComponentModel
+
+Public Interface IBindingObjectBase
+    Inherits INotifyPropertyChanged
+End Interface

@@ -1,0 +1,3 @@
+Public Interface IInfosObject
+    Inherits IInformation
+End Interface

@@ -1,0 +1,7 @@
+Imports System.Collections.ObjectModel
+
+Public Interface IObjectCollectionBase(Of T As IObjectBase)
+    Inherits IObjectBase, IEnumerable(Of T)
+
+    ReadOnly Property Elements As ReadOnlyObservableCollection(Of T)
+End Interface

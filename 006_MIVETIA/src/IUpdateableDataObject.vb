@@ -1,0 +1,3 @@
+Public Interface IUpdateableDataObject
+    Inherits IDataObjectBase, IUpdateableObject
+End Interface

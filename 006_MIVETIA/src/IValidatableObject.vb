@@ -1,0 +1,3 @@
+Public Interface IValidatableObject
+    Inherits IValidation
+End Interface

@@ -1,0 +1,16 @@
+Imports System.Runtime.CompilerServices
+
+''' <summary>
+''' Extension methods of the MIVETIA assembly.
+''' </summary>
+Public Module Extensions
+
+    ''' <summary>
+    ''' True when the text is not empty and holds only the digits 0 to 9.
+    ''' </summary>
+    <Extension()>
+    Public Function IsDigit(value As String) As Boolean
+        Return Not String.IsNullOrEmpty(value) AndAlso value.All(Function(c) c >= "0"c AndAlso c <= "9"c)
+    End Function
+
+End Module
