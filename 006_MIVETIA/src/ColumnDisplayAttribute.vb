@@ -40,6 +40,8 @@ Public NotInheritable Class ColumnDisplayAttribute
         Telefonnummer
         Ort
         Strasse
+        Ziffern = [Integer]
+        Buchstaben = NurBuchstaben
     End Enum
 
     Private Const StandardWidthType As ColumnWidthType = ColumnWidthType.Automatisch

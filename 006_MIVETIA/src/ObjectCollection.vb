@@ -48,6 +48,7 @@ Public Class ObjectCollection(Of T As IObjectBase)
     ''' <summary>
     ''' Returns the <see cref="ElementSource"/> 
     ''' </summary>
+    <Undoable(Mode.None)>
     Public ReadOnly Property ElementList As ObjectList(Of T)
         Get
             ' Returns the live inner list, not a copy. Edits made through it raise this

@@ -3,6 +3,9 @@ Public Enum Sonderfunktion
     MehrfachZuordnung
     PeriodenVergleich
     EditableCombobox
+    Abfrage
+    MehrfachauswahlListe
+    MonatJahrAuswahl
     ''' <summary>
     ''' CustomControl is fixed at 99, while the others count up from 0.
     ''' </summary>

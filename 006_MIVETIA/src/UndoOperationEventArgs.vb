@@ -12,6 +12,8 @@ Public Class UndoOperationEventArgs
         ClearUndoToFirstPoint
         IsUndoPointAvailable
         GetChangedValues
+        ClearUndoPoints = ClearUndoToFirstPoint
+        RemoveChanges = GetChangedValues
     End Enum
     Private _objAction As UndoOperationAction
     Private _objUndoPoint As IUndoableObject.IUndoPoint
