@@ -24,7 +24,7 @@ Partial Public Class AdminEingabeaufforderungBereichView
 			If GetType(AdminEingabeaufforderungBereichViewModel).IsAssignableFrom(e.NewValue.GetType) Then
 				_objVm = CType(DataContext, AdminEingabeaufforderungBereichViewModel)
 				' Lets the view model move focus to the password box.
-				AddHandler _objVm.Client.AdminViewSteuerung.SetFocusAdminViewEingabeSteuerung, AddressOf Me.PwdBox.Focus
+				AddHandler _objVm.Client.AdminViewSteuerung.SetFocusAdminViewEingabeSteuerung, Sub(s As Object, a As EventArgs) Me.PwdBox.Focus()
 			End If
 		End If
 	End Sub

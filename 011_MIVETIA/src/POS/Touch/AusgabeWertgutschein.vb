@@ -7,7 +7,7 @@ Namespace POS.Touch
 ''' Issues value vouchers. The total Betrag is the count times the unit value.
 ''' </summary>
 Public Class AusgabeWertgutschein
-    Inherits MIVETIA.POS.Touch.ObjectBase
+    Inherits MIVETIA.ObjectBase
     Implements IAusgabeWertgutschein
 
     Private _objPOSClient As MIVETIA.POS.Client.POSClientBase = Nothing

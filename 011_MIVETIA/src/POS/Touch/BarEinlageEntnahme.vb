@@ -5,7 +5,7 @@ Namespace POS.Touch
 ''' Ermöglicht Bareinlagen und -entnahmen mit Buchung in Kassabuch
 ''' </summary>
 Public Class BarEinlageEntnahme
-    Inherits MIVETIA.POS.Touch.ObjectBase
+    Inherits MIVETIA.ObjectBase
     Implements MIVETIA.POS.Touch.IBarEinlageEntnahme
 
     ''' <summary>

@@ -134,7 +134,7 @@ Public Class BonAbschlussBereichViewModel
             If MIVETIA.Caching.Client.CacheContainer.UIFunctions.ShowMessageBoxYesNo("Möchten Sie wirklich die Positionen verwerfen und einen neuen Barverkauf beginnen?") Then
                 ' An open voucher issue is closed and its values reset before the new sale starts.
                 If Me.Client.OnAbschlussWertgutschein Then
-                    Me.Client.OnAusgabeWertgutschein(POS.Client.OptionContext.Schliessen)
+                    Me.Client.OnAusgabeWertgutschein(OptionContext.Schliessen)
                     Me.Client.AusgabeWertgutschein.ResetWerte()
                 End If
                 Me.Client.NeuerBarverkauf()
@@ -155,7 +155,7 @@ Public Class BonAbschlussBereichViewModel
         Me.Client.SelectedBelegArt_AbschlussAuswahl = BegArt_Auswahl
 
         If (BegArt_Auswahl IsNot Nothing) Then
-            If BegArt_Auswahl.BelegArtType = MIVETIA.POS.Client.BelegArtType.Lieferschein Then
+            If BegArt_Auswahl.BelegArtType = BelegArtType.Lieferschein Then
                 If (Me.Client.Kunde Is Nothing) Then
                     Await DialogWindow.ShowDialogWindow(New KontaktsucheViewModel(Me.Client.CreateKundeSuchenClient), New KundeAuswahlView, True)
 

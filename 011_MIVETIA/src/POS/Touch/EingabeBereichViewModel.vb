@@ -291,15 +291,15 @@ Public Class EingabeBereichViewModel
     End Sub
 
     Private Async Sub WertgutscheinDialog(ByVal VM As WertgutscheinViewModel)
-        Await DialogWindow.ShowDialogWindow(VM, New MIVETIA.POS.Wertgutschein.WertgutscheinView)
+        Await DialogWindow.ShowDialogWindow(VM, New WertgutscheinView)
     End Sub
 
     Private Async Sub FormelEingebenDialog(ByVal VM As FormelEingebenDialogViewModel)
-        Await DialogWindow.ShowDialogWindow(VM, New MIVETIA.POS.FormelEingebenDialogView)
+        Await DialogWindow.ShowDialogWindow(VM, New FormelEingebenDialogView)
     End Sub
 
     Private Async Sub FunktionsbuttonDefinierenDialog(ByVal VM As FunktionsButtonDefinierenViewModel)
-        Await DialogWindow.ShowDialogWindow(VM, New MIVETIA.POS.FunktionsButtonDefinierenView)
+        Await DialogWindow.ShowDialogWindow(VM, New FunktionsButtonDefinierenView)
     End Sub
 
 #End Region

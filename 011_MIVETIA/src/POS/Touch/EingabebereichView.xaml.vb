@@ -114,7 +114,7 @@ Public Class EingabebereichView
     ''' PreviewTextInput tunnels, so when HandledKey returns True the character never reaches the
     ''' box.
     ''' </summary>
-    Private Sub EingabebereichView_PreviewTextInput(sender As Object, e As Input.TextCompositionEventArgs) Handles Me.PreviewTextInput
+    Private Sub EingabebereichView_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs) Handles Me.PreviewTextInput
         e.Handled = _objViewModel.Client.HandledKey(e.Text)
     End Sub
 End Class

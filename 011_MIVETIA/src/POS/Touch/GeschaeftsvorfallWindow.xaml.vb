@@ -158,8 +158,8 @@ Namespace POS.Touch
         Private Sub KollektionChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs)
             ' Renumbers every item after each change, including adding or removing "+", so "+"
             ' also gets an Index.
-            For Each item In Me
-                item.Index = Me.IndexOf(item)
+            For Each objButton In Me
+                objButton.Index = Me.IndexOf(objButton)
             Next
         End Sub
 

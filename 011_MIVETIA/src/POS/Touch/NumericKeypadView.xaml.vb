@@ -19,19 +19,19 @@ Public Class NumericKeypadView
 
                 ' ContextIdle defers the work until layout and binding have run, so Value and the
                 ' box are ready.
-                Me.Dispatcher.BeginInvoke(DispatcherPriority.ContextIdle, Sub()
+                Me.Dispatcher.BeginInvoke(New Action(Sub()
 
                                                                               Me.txtEingabe.SelectionStart = Me.txtEingabe.Value.ToString.Length
 
                                                                               Me.txtEingabe.SelectionLength = 0
 
                                                                               Me.txtEingabe.Focus()
-                                                                          End Sub)
+                                                                          End Sub), DispatcherPriority.ContextIdle)
 
             End If
 
             ' Queued at the same priority after the dialog work above, so it runs after it.
-            Me.Dispatcher.BeginInvoke(DispatcherPriority.ContextIdle, Sub()
+            Me.Dispatcher.BeginInvoke(New Action(Sub()
 
                                                                           ' Selects from the start, three characters past the
                                                                           ' value's text, e.g. 12.5 selects 7.
@@ -39,7 +39,7 @@ Public Class NumericKeypadView
 
                                                                           Me.txtEingabe.Focus()
 
-                                                                      End Sub)
+                                                                      End Sub), DispatcherPriority.ContextIdle)
 
         End If
 

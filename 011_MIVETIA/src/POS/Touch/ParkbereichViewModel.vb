@@ -48,7 +48,7 @@ Public Class ParkbereichViewModel
 
 		WeiterCommand = New Command(AddressOf Weiter)
 
-		SpeichernCommand = New Touch.Command(AddressOf Speichern)
+		SpeichernCommand = New Command(AddressOf Speichern)
 
 		TastaturCommand = New Command(AddressOf Tastatur)
 

@@ -142,7 +142,7 @@ Namespace POS.Touch
         End Property
         Private _booKassabuchAktiv As Boolean = False
 
-        Public ReadOnly Property AbschlussOptionVisible As Boolean
+        Public ReadOnly Property AbschlussOptionVisible As Boolean Implements ITagesabschluss.AbschlussOptionVisible
             Get
                 ' Hidden while an earlier day is pending or the current day is closed.
                 If TagNichtAbgeschlossen.HasValue Or _objPOSClient.TagAbgeschlossen Then

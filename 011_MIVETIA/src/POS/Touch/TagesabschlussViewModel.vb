@@ -36,7 +36,7 @@ Public Class TagesabschlussViewModel
         Me.Titel = String.Format("Tagesabschluss {0:dddd, dd.MM.yyyy}", MyBase.Client.Tagesabschluss.Tagesdatum)
         NumericKeyPad = New NumericKeyPadViewModel(Me.Client, True, True)
 
-        ZeichenLoeschenCommand = MyBase.CreateFunktionsCommand(Caching.Client.FunktionsType.ZeichenLoeschen)
+        ZeichenLoeschenCommand = MyBase.CreateFunktionsCommand(FunktionsType.ZeichenLoeschen)
 
         ' The edit begun here is cancelled in Abbrechen or ended after a successful closing, and
         ' it stays open while the window stays open.

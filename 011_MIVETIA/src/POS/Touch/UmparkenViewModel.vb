@@ -46,10 +46,10 @@ Public Class UmparkenViewModel
         ' counts as a table, and its GeparkterBon is taken. Any other type leaves the selection
         ' unchanged.
         If GetType(ITisch).IsAssignableFrom(value.GetType()) Then
-            Dim Tisch As Client.ITisch = CType(value, Client.ITisch)
+            Dim Tisch As ITisch = CType(value, ITisch)
             Me.Client.ParkFunktion.UmparkenSelectedBon = Tisch.GeparkterBon
-        ElseIf GetType(Client.IGeparkterBon).IsAssignableFrom(value.GetType()) Then
-            Dim geparkterBon As Client.IGeparkterBon = CType(value, Client.IGeparkterBon)
+        ElseIf GetType(IGeparkterBon).IsAssignableFrom(value.GetType()) Then
+            Dim geparkterBon As IGeparkterBon = CType(value, IGeparkterBon)
             Me.Client.ParkFunktion.UmparkenSelectedBon = geparkterBon
         End If
     End Sub

@@ -1,3 +1,4 @@
+Imports MIVETIA.Caching.Client.CacheContainer
 Imports System.IO
 
 Namespace POS.Touch

@@ -5,7 +5,7 @@ Namespace POS.Touch
 ''' Ermöglicht Einlage von Wechselgeld
 ''' </summary>
 Public Class WechselGeld
-    Inherits MIVETIA.POS.Touch.ObjectBase
+    Inherits MIVETIA.ObjectBase
     Implements IWechselgeld
 
 

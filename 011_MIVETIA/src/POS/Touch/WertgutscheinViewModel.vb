@@ -1,3 +1,4 @@
+Imports MIVETIA.Caching.Client.CacheContainer
 Namespace POS.Touch
 Public Class WertgutscheinViewModel
     Inherits POSViewModelBase

@@ -1,5 +1,4 @@
 Imports System
-Imports MIVETIA.PosService
 
 
 Namespace POS.Touch
@@ -12,11 +11,11 @@ Public Class WiederaufnahmeViewModel
         AllePosWaehlenCommand = New Command(AddressOf AllePosWaehlen)
         KeinePosWaehlenCommand = New Command(AddressOf KeinePosWaehlen)
 
-        TakeAllOfItem = New Command(Of PosService.GeparktePosition)(AddressOf AllOfItem)
-        TakeNothingOfItem = New Command(Of PosService.GeparktePosition)(AddressOf NothingOfItem)
+        TakeAllOfItem = New Command(Of IGeparktePosition)(AddressOf AllOfItem)
+        TakeNothingOfItem = New Command(Of IGeparktePosition)(AddressOf NothingOfItem)
 
-        MengeVerringernCommand = New Command(Of PosService.GeparktePosition)(AddressOf MengeVerringern)
-        MengeErhoehenCommand = New Command(Of PosService.GeparktePosition)(AddressOf MengeErhoehen)
+        MengeVerringernCommand = New Command(Of IGeparktePosition)(AddressOf MengeVerringern)
+        MengeErhoehenCommand = New Command(Of IGeparktePosition)(AddressOf MengeErhoehen)
         KellnerAusdruckCommand = New Command(AddressOf KellnerAusdruck)
         AuswahlLoeschenCommand = New Command(AddressOf AuswahlLoeschen)
         UmparkenCommand = New Command(AddressOf UmparkenDelegate)
@@ -30,11 +29,11 @@ Public Class WiederaufnahmeViewModel
     Public Property AllePosWaehlenCommand As Command
     Public Property KeinePosWaehlenCommand As Command
 
-    Public Property TakeAllOfItem As Command(Of PosService.GeparktePosition)
-    Public Property TakeNothingOfItem As Command(Of PosService.GeparktePosition)
+    Public Property TakeAllOfItem As Command(Of IGeparktePosition)
+    Public Property TakeNothingOfItem As Command(Of IGeparktePosition)
 
-    Public Property MengeVerringernCommand As Command(Of PosService.GeparktePosition)
-    Public Property MengeErhoehenCommand As Command(Of PosService.GeparktePosition)
+    Public Property MengeVerringernCommand As Command(Of IGeparktePosition)
+    Public Property MengeErhoehenCommand As Command(Of IGeparktePosition)
 
     Public Property KellnerAusdruckCommand As Command
     Public Property AuswahlLoeschenCommand As Command
@@ -42,7 +41,7 @@ Public Class WiederaufnahmeViewModel
     Public Property SpeichernCommand As Command
     Public Property ZurueckCommand As Command
 
-    Private Sub AllOfItem(Sender As PosService.GeparktePosition)
+    Private Sub AllOfItem(Sender As IGeparktePosition)
         ' The first tap only marks the position, and a second tap on a marked one takes its full
         ' quantity, e.g. Menge 3 with 1 chosen becomes 3.
         If Sender.Uebernehmen Then
@@ -52,16 +51,16 @@ Public Class WiederaufnahmeViewModel
         End If
     End Sub
 
-    Private Sub NothingOfItem(Sender As PosService.GeparktePosition)
+    Private Sub NothingOfItem(Sender As IGeparktePosition)
         ' Only the mark is removed, and MengeUebernehmen is left as it was.
         Sender.Uebernehmen = False
     End Sub
 
-    Private Sub MengeVerringern(GeparktePos As PosService.GeparktePosition)
+    Private Sub MengeVerringern(GeparktePos As IGeparktePosition)
         GeparktePos.MengeUebernahmeVerringern()
     End Sub
 
-    Private Sub MengeErhoehen(GeparktePos As PosService.GeparktePosition)
+    Private Sub MengeErhoehen(GeparktePos As IGeparktePosition)
         GeparktePos.MengeUebernahmeErhoehen()
     End Sub
 
