@@ -157,9 +157,22 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
-    Public Sub DateExtensions_CompareIgnoresUpToOneSecond()
+    Public Sub ChangeTrackingModeNone_PropertyLeavesHasChangesFalse()
+        Dim k = NeuerKunde()
+        k.ChangeTracking.BeginTracking()
+        k.Notiz = "nur Notiz"
+        Assert.False(k.HasChanges)
+    End Sub
+
+    <Fact>
+    Public Sub DataObjectBase_KeyAndCreatedDateAreSetOnce()
+        Dim b As New Beleg With {.ID = 7}
+        Assert.Throws(Of DataObjectBase.PrimaryKeyNotChangeableException)(Sub() b.ID = 8)
         Dim d As New Date(2024, 3, 5, 10, 0, 0)
-        Assert.Equal(0, d.MIVETIADateCompare(d.AddMilliseconds(900)))
-        Assert.Equal(-1, d.MIVETIADateCompare(d.AddSeconds(2)))
+        b.CreatedDate = d
+        b.CreatedDate = d.AddMilliseconds(900)
+        Assert.Equal(d, b.CreatedDate)
+        Assert.Throws(Of ArgumentException)(Sub() b.CreatedDate = d.AddSeconds(2))
+        Assert.Throws(Of ArgumentException)(Sub() b.LastModifiedDate = d.AddSeconds(-2))
     End Sub
 End Class

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Business objects of the tests: a customer with a required name and a list of contacts.
+''' Business objects of the tests: a customer with a required name and a list of contacts, a stored record.
 ''' </summary>
 Public Class Kunde
     Inherits ObjectBase
@@ -26,6 +26,17 @@ Public Class Kunde
         End Set
     End Property
 
+    Private _strNotiz As String
+    <ChangeTracking(Mode.None)>
+    Public Property Notiz As String
+        Get
+            Return _strNotiz
+        End Get
+        Set(value As String)
+            SetProperty(_strNotiz, value)
+        End Set
+    End Property
+
     Public ReadOnly Property Kontakte As New ObjectCollection(Of Kontakt)
 
     Public Overrides Function ToString() As String
@@ -49,4 +60,8 @@ Public Class Kontakt
     Public Overrides Function ToString() As String
         Return Name
     End Function
+End Class
+
+Public Class Beleg
+    Inherits DataObjectBase
 End Class
