@@ -1,3 +1,5 @@
+Namespace RegistrierungKundenkonto
+
 ''' <summary>
 ''' Same certificate members as IZertifikatsinformationen, plus the account's username and password.
 ''' </summary>
@@ -10,3 +12,5 @@ Public Interface IKundenKontoAntwortStruktur
   Property ZertifikatsseriennummerHex() As String
   Property alg() As String
 End Interface
+
+End Namespace

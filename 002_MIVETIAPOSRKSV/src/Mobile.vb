@@ -10,8 +10,12 @@ Imports Newtonsoft.Json
 Public Class Mobile
     Implements IMobile
 
-    ' PROD:
-    Public Const UrlRegMobile As String = "https://www.a-trust.at/asignrkonline/v2"
+    ' PROD: the default; the setting RKSVUrlRegMobile (appSettings) points it elsewhere.
+    Public Shared ReadOnly Property UrlRegMobile As String
+        Get
+            Return If(System.Configuration.ConfigurationManager.AppSettings("RKSVUrlRegMobile"), "https://www.a-trust.at/asignrkonline/v2")
+        End Get
+    End Property
 
     Private _strBenutzerName As String = String.Empty
     Private _strPasswort As String = String.Empty

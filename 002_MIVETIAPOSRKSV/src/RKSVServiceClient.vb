@@ -14,6 +14,7 @@ Public Class RKSVServiceClient
       ' Only host and port vary; the path must match the service endpoint.
       Dim RemoteAdress As String = String.Format("http://{0}:{1}/RKSV/services/IRegKaService", Computername, Port)
       Dim Fac As New ChannelFactory(Of T)(BasicHttp, RemoteAdress)
+      KnownTypesSerializerBehavior.Apply(Fac.Endpoint.Contract)
       Return Fac.CreateChannel
    End Function
 

@@ -1,6 +1,8 @@
 Imports System.Xml
 Imports System.Xml.Serialization
 
+Namespace RegistrierungKasseFile
+
 ''' <summary>
 ''' Speichert Anmeldung in XML File (RKTDaten)
 ''' </summary>
@@ -194,3 +196,5 @@ Public Class RegKasseXMLFile
     End Function
 
 End Class
+
+End Namespace

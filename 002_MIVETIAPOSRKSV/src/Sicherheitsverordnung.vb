@@ -312,6 +312,9 @@ Public Class Sicherheitsverordnung
                     Me._strSeriennummerZertifikat = Input.SeriennummernZertifikat(0)
                 End If
             Case ZugriffsArt.Mobile
+                ' Without the certificate info (service not reached at construction) the receipt is
+                ' marked as failed.
+                If Me._objZertInfoMobile Is Nothing Then Input.SicherheitseinrichtungAusgefallen = True
                 If Input.SicherheitseinrichtungAusgefallen Then
                     Me._strSeriennummerZertifikat = Input.SeriennummernZertifikat(0)
                 Else
@@ -390,9 +393,7 @@ Public Class Sicherheitsverordnung
 
     Public Function GetQRCodeRepForUnitTest(Input As ISignaturParameter, SignatureinrichtungAusgefallen As Boolean) As String Implements ISicherheitsverordnung.GetQRCodeRepForUnitTest
         Dim BelegdatenAufbereitet As String = AufbereitungBelegdaten(Input)
-        ' The failure flag is passed as a literal, so a failure found during signing is not
-        ' reported back. The signature part then holds the failure text.
-        Dim JWSSignatur As String = CreateJWSSignatur(BelegdatenAufbereitet, SignaturAusgefallen:=False)
+        Dim JWSSignatur As String = CreateJWSSignatur(BelegdatenAufbereitet, SignatureinrichtungAusgefallen)
         Dim MaschinenLesbarerCode = AufbereitungMaschinenLesbarerCode(BelegdatenAufbereitet, JWSSignatur)
         Return MaschinenLesbarerCode
     End Function
@@ -403,6 +404,7 @@ Public Class Sicherheitsverordnung
     ''' </summary>
     Private Sub Initialize(Input As IInputParameter)
         Me._objZugriffsArt = Input.Art
+        Me.LoggingEnabled = Input.Logging
         Select Case Me._objZugriffsArt
             '' Signaturerstellungseinheit gesteckt
             Case ZugriffsArt.Chip
