@@ -37,9 +37,9 @@ Public Class APDUFactory
         Dim objApdu As APDUResponse = Nothing
 
         Try
-            ' Only a first byte of &H80 is recognised. Anything else, or fewer than two bytes,
-            ' returns Nothing.
-            If (Data(0) = &H80) Then
+            ' A first byte of &H80 (done) or &H84 (the terminal's error answer) is recognised.
+            ' Anything else, or fewer than two bytes, returns Nothing.
+            If (Data(0) = &H80 OrElse Data(0) = &H84) Then
                 objApdu = New APDUResponse(Data(0), Data(1))
             End If
             Return objApdu

@@ -28,7 +28,7 @@ Public Class IntermediateStatusInformation
         Data.RemoveAt(0)
 
         If (Data.Count > 0) Then
-            Dim strMinutes As String = BCD.BCDToString(New Byte() {Data(1)}.ToList(), "")
+            Dim strMinutes As String = BCD.BCDToString(New Byte() {Data(0)}.ToList(), "")
             _intTimeoutMinutes = CInt(strMinutes)
             Data.RemoveAt(0)
         End If

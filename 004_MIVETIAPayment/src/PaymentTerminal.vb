@@ -185,7 +185,7 @@ Public Class PaymentTerminal
                 AddHandler _objCurrTransaction.TransactionCompleted, AddressOf TransactionComplete
                 _objCurrTransaction.Start()
             Case ActionCode.Refund
-                _objCurrTransaction = New RefundTransaction(_objApplicationProtocol, Data)
+                _objCurrTransaction = New RefundTransaction(_objApplicationProtocol, Data, _strPassword)
                 AddHandler _objCurrTransaction.TransactionStatusChanged, AddressOf TransactionStatusChanged
                 AddHandler _objCurrTransaction.TransactionCompleted, AddressOf TransactionComplete
                 _objCurrTransaction.Start()

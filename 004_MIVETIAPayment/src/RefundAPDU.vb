@@ -1,14 +1,16 @@
 Imports System.Collections.Generic
 
 ''' <summary>
-''' Refund (06 31): the authorisation's amount and fixed bytes, behind the password. No password
-''' reaches a refund, so "000000" is sent.
+''' Refund (06 31): the authorisation's amount and fixed bytes, behind the password.
 ''' </summary>
 Public Class RefundAPDU
     Inherits AuthorisationAPDU
 
-    Public Sub New(Amount As Decimal, CardType As Integer)
+    Private _strPassword As String
+
+    Public Sub New(Amount As Decimal, CardType As Integer, Password As String)
         MyBase.New(Amount, CardType)
+        _strPassword = Password
         APDUType = APDUType.Refund
         FunktionsNr = &H31
     End Sub
@@ -17,7 +19,7 @@ Public Class RefundAPDU
         Dim lstData = MyBase.GetBytes()
         ' 3 password bytes more than the authorisation's 10.
         lstData(2) = &HD
-        lstData.InsertRange(3, BCD.StringToBCD("000000"))
+        lstData.InsertRange(3, BCD.StringToBCD(_strPassword))
         Return lstData
     End Function
 

@@ -269,16 +269,18 @@ Public Class RefundTransaction
     Private _objResultData As New RefundTransactionResultData
 
     Private _data As RefundActionData
-    Public Sub New(ByVal AppProtocol As ApplicationProtocol, ByVal Data As RefundActionData)
+    Private _strPassword As String
+    Public Sub New(ByVal AppProtocol As ApplicationProtocol, ByVal Data As RefundActionData, ByVal Password As String)
         MyBase.New(TransactionType.RefundTransaction, AppProtocol)
 
         _data = Data
+        _strPassword = Password
     End Sub
 
     Public Overrides Sub Start()
         MyBase.Start()
 
-        Dim objData As New RefundAPDU(_data.Amount, 0)
+        Dim objData As New RefundAPDU(_data.Amount, 0, _strPassword)
         _objAppProtocol.Send(objData)
     End Sub
 

@@ -70,6 +70,19 @@ Public Class SerialConnection
                 Throw New ZVTConnectionException("Verbindungsaufbau fehlgeschlagen", ex)
             End Try
         End Try
+
+        ' Mono never raises DataReceived: this loop hands the bytes to the same handler until the
+        ' port is closed.
+        Dim objPort As SerialPort = Me.Port
+        Dim objReader As New Threading.Thread(Sub()
+                                                  While objPort.IsOpen
+                                                      Try
+                                                          If objPort.BytesToRead > 0 Then DataReceived(objPort, Nothing) Else Threading.Thread.Sleep(10)
+                                                      Catch ex As Exception
+                                                      End Try
+                                                  End While
+                                              End Sub) With {.IsBackground = True}
+        objReader.Start()
     End Sub
 #End Region
 
@@ -139,34 +152,36 @@ Public Class SerialConnection
     End Sub
 
     Private Sub DataReceived(sender As Object, e As SerialDataReceivedEventArgs)
-        Try
+        ' The event and the reading loop never read at the same time.
+        SyncLock _objSTPBuilder
+            Try
 
-            ' While a block is pending, every byte is read as its reply. Bytes other than 6 and 21
-            ' are dropped and never reach the builder.
-            While Me.Port IsNot Nothing AndAlso Me.Port.IsOpen AndAlso Me.Port.BytesToRead > 0
+                ' While a block is pending, every byte is read as its reply. Bytes other than 6 and 21
+                ' are dropped and never reach the builder.
+                While Me.Port IsNot Nothing AndAlso Me.Port.IsOpen AndAlso Me.Port.BytesToRead > 0
 
-                Dim intByte As Integer = Me.Port.ReadByte()
+                    Dim intByte As Integer = Me.Port.ReadByte()
 
-                If _objCurrSTPBlock IsNot Nothing Then
-                    If Not _objCurrSTPBlock.IsAcknowledged Then
-                        If intByte = 6 Then
-                            _objCurrSTPBlock.IsAcknowledged = True
-                            ' Clearing the block before raising the event sends later bytes to the
-                            ' builder, so a frame that follows the 6 is collected.
-                            ClearRequest()
-                            RaiseEvent SendSuccessful(Me, New SendSuccessfulEventArgs)
-                        ElseIf intByte = 21 Then
-                            ' A 21 drops the block without resending it and without raising
-                            ' SendTimeout.
-                            ClearRequest()
+                    If _objCurrSTPBlock IsNot Nothing Then
+                        If Not _objCurrSTPBlock.IsAcknowledged Then
+                            If intByte = 6 Then
+                                _objCurrSTPBlock.IsAcknowledged = True
+                                ' Clearing the block before raising the event sends later bytes to the
+                                ' builder, so a frame that follows the 6 is collected.
+                                ClearRequest()
+                                RaiseEvent SendSuccessful(Me, New SendSuccessfulEventArgs)
+                            ElseIf intByte = 21 Then
+                                ' A 21 writes the block again; it counts toward the three writes.
+                                WriteCurrSTPBlock()
+                            End If
                         End If
+                    Else
+                        _objSTPBuilder.AddToBuffer(intByte)
                     End If
-                Else
-                    _objSTPBuilder.AddToBuffer(intByte)
-                End If
-            End While
-        Catch ex As TimeoutException
-        End Try
+                End While
+            Catch ex As TimeoutException
+            End Try
+        End SyncLock
     End Sub
 
     Private Sub OnResend(sender As Object, e As STPBlockResendEventArgs)

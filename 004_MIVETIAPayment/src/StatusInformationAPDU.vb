@@ -141,7 +141,7 @@ Public Class StatusInformationAPDU
         Get
             ' Uses the bitmap 8B name first. When that is empty, it falls back to the first
             ' NameOfApplication object found anywhere in the TLV tree.
-            If TLV IsNot Nothing Then
+            If TLV IsNot Nothing OrElse Not String.IsNullOrEmpty(_strCardName) Then
                 If String.IsNullOrEmpty(_strCardName) Then
                     Dim ListF2s As List(Of DataObject) = _objTLV.SearchRecursive(DataObjectID.NameOfApplication)
                     If (ListF2s.Count > 0) Then
@@ -455,7 +455,7 @@ Public Class StatusInformationAPDU
                         ' of parsing.
                         _objTime = DateTime.ParseExact(strTempValue, "HHmmss", System.Globalization.CultureInfo.InvariantCulture)
                     Catch ex As Exception
-                        _objExpireDate = Nothing
+                        _objTime = Nothing
                     End Try
                     Data.RemoveRange(0, 3)
                 Case &HD 'Bitmap0D
@@ -464,7 +464,7 @@ Public Class StatusInformationAPDU
                     Try
                         _objDateVal = DateTime.ParseExact(strTempValue, "MMdd", System.Globalization.CultureInfo.InvariantCulture)
                     Catch ex As Exception
-                        _objExpireDate = Nothing
+                        _objDateVal = Nothing
                     End Try
                     Data.RemoveRange(0, 2)
                 Case &HE 'BitMap0E

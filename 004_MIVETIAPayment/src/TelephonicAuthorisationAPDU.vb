@@ -54,10 +54,11 @@ Public Class TelephonicAuthorisationAPDU
     Private Sub AddAmount(Data As List(Of Byte))
         Data.Add(4)
 
-        ' The amount gets ten integer digits and two decimals. With a comma decimal separator,
-        ' 12.5 gives "0000000012,50" and then "000000001250", which packs into six BCD bytes.
+        ' The amount gets ten integer digits and two decimals. Whatever the culture's decimal
+        ' separator, 12.5 gives "0000000012,50" or "0000000012.50" and then "000000001250", which
+        ' packs into six BCD bytes.
         Dim strAmount As String = String.Format("{0:0000000000.00}", _decAmount)
-        strAmount = strAmount.Replace(",", "")
+        strAmount = strAmount.Replace(",", "").Replace(".", "")
         ' A string longer than 12 characters keeps only its last 12.
         If (strAmount.Length >= 13) Then
             strAmount = strAmount.Remove(0, strAmount.Length - 12)

@@ -27,7 +27,7 @@ Public Class Transaction
         ' Handlers are attached in the constructor, before Start sends anything, so the first
         ' terminal message after the request reaches this object.
         AddHandler AppProtocol.APDUReceived, AddressOf Me.APDUReceived
-        AddHandler AppProtocol.APDUResponseReceived, AddressOf Me.APDUResponseReceived
+        AddHandler AppProtocol.APDUResponseReceived, AddressOf Me.ResponseReceived
         AddHandler AppProtocol.AppSendSuccessful, AddressOf Me.SendSuccessful
     End Sub
 
@@ -37,7 +37,7 @@ Public Class Transaction
     ''' </summary>
     Public Sub Destroy()
         RemoveHandler _objAppProtocol.APDUReceived, AddressOf Me.APDUReceived
-        RemoveHandler _objAppProtocol.APDUResponseReceived, AddressOf Me.APDUResponseReceived
+        RemoveHandler _objAppProtocol.APDUResponseReceived, AddressOf Me.ResponseReceived
         RemoveHandler _objAppProtocol.AppSendSuccessful, AddressOf Me.SendSuccessful
     End Sub
 
@@ -110,6 +110,19 @@ Public Class Transaction
 
     End Sub
 
+
+    ''' <summary>
+    ''' The terminal's error answer (84 xx) ends the transaction through OnError; any other
+    ''' response goes on to APDUResponseReceived.
+    ''' </summary>
+    Private Sub ResponseReceived(ByVal sender As Object, ByVal e As APDUResponseReceivedEventArgs)
+        If e.APDUResponseBlock IsNot Nothing AndAlso e.APDUResponseBlock.CCRC = &H84 Then
+            OnError(If(StatusCodeFactory.GetStatusCode(e.APDUResponseBlock.APRC),
+                       New TransactionStatus With {.CodeNumber = TransactionStatusCode.Failed, .Message = "Terminal error 84 " & Hex(e.APDUResponseBlock.APRC)}))
+        Else
+            APDUResponseReceived(sender, e)
+        End If
+    End Sub
 
     Public Overridable Sub APDUResponseReceived( _
         ByVal sender As Object, ByVal e As APDUResponseReceivedEventArgs)

@@ -16,8 +16,8 @@ Public Class FrameTests
 
     <Fact>
     Public Sub RefundSendsPasswordBeforeTheAmount()
-        Assert.Equal(New Byte() {6, &H31, &HD, 0, 0, 0, 4, 0, 0, 0, 0, &H12, &H50, &H49, 9, &H78},
-                     New RefundAPDU(12.5D, 0).GetBytes().ToArray())
+        Assert.Equal(New Byte() {6, &H31, &HD, &H12, &H34, &H56, 4, 0, 0, 0, 0, &H12, &H50, &H49, 9, &H78},
+                     New RefundAPDU(12.5D, 0, "123456").GetBytes().ToArray())
     End Sub
 
 End Class
