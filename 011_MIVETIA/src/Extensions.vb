@@ -13,4 +13,12 @@ Public Module Extensions
         Return Not String.IsNullOrEmpty(value) AndAlso value.All(Function(c) c >= "0"c AndAlso c <= "9"c)
     End Function
 
+    ''' <summary>
+    ''' Rounds commercially (half away from zero), as the till's amounts are rounded.
+    ''' </summary>
+    <Extension()>
+    Public Function Rounded(Value As Decimal, Optional Digits As Integer = 2) As Decimal
+        Return Math.Round(Value, Digits, MidpointRounding.AwayFromZero)
+    End Function
+
 End Module

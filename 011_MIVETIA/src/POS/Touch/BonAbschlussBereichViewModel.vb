@@ -106,12 +106,12 @@ Public Class BonAbschlussBereichViewModel
                     ' With a credit note selected, the user is asked about the reprint when
                     ' WiederholenGutschriftAusstellen is set. Otherwise the reprint is set without
                     ' asking.
-                    If Me.Client.WiederholenGutschriftAusstellen AndAlso Not Me.Client.SelectedBelegArt_AbschlussAuswahl Is Nothing AndAlso Me.Client.SelectedBelegArt_AbschlussAuswahl.BelegArtType = MIVETIA.POS.Client.BelegArtType.Gutschrift Then
+                    If Me.Client.WiederholenGutschriftAusstellen AndAlso Not Me.Client.SelectedBelegArt_AbschlussAuswahl Is Nothing AndAlso Me.Client.SelectedBelegArt_AbschlussAuswahl.BelegArtType = BelegArtType.Gutschrift Then
                         'beide True
                         If MIVETIA.Caching.Client.CacheContainer.UIFunctions.ShowMessageBoxYesNo("Soll auch die Gutschrift zum Einlösen erneut gedruckt werden?") Then
                             Me.Client.GutschriftNachdruck = True
                         End If
-                    ElseIf Not Me.Client.SelectedBelegArt_AbschlussAuswahl Is Nothing AndAlso Me.Client.SelectedBelegArt_AbschlussAuswahl.BelegArtType = MIVETIA.POS.Client.BelegArtType.Gutschrift Then
+                    ElseIf Not Me.Client.SelectedBelegArt_AbschlussAuswahl Is Nothing AndAlso Me.Client.SelectedBelegArt_AbschlussAuswahl.BelegArtType = BelegArtType.Gutschrift Then
                         'nur Gutschrift True
                         Me.Client.GutschriftNachdruck = True
                     End If
