@@ -3,26 +3,18 @@
 ' software signature card of SoftwareCard.vb, in this process.
 
 Public Enum SCardScope
-    User = 0
-    Terminal = 1
     System = 2
 End Enum
 
 Public Enum SCardShareMode
-    Exclusive = 1
     [Shared] = 2
-    Direct = 3
 End Enum
 
 Public Enum SCardProtocol
-    Unset = 0
-    T0 = 1
-    T1 = 2
     Any = 3
 End Enum
 
 Public Enum SCardError
-    Success = 0
     InvalidHandle = &H80100003
     UnknownReader = &H80100009
     NoSmartcard = &H8010000C
@@ -31,11 +23,8 @@ End Enum
 Public Class PCSCException
     Inherits Exception
 
-    Public ReadOnly Property SCardError As SCardError
-
     Public Sub New(err As SCardError)
         MyBase.New("PC/SC: " & err.ToString())
-        SCardError = err
     End Sub
 End Class
 
@@ -89,7 +78,7 @@ Namespace Iso7816
             If connect Then Me.Connect(readerName)
         End Sub
 
-        Public Sub Connect(readerName As String)
+        Private Sub Connect(readerName As String)
             If Not _context.GetReaders().Contains(readerName) Then Throw New PCSCException(SCardError.UnknownReader)
             _card = SoftwareCard.InReader()
             If _card Is Nothing Then Throw New PCSCException(SCardError.NoSmartcard)

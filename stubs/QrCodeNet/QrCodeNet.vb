@@ -5,10 +5,7 @@ Imports QRCoder
 Namespace Encoding
 
     Public Enum ErrorCorrectionLevel
-        L
         M
-        Q
-        H
     End Enum
 
     Public Class QrEncoder
@@ -39,8 +36,6 @@ Namespace Encoding.Windows.Render
 
     Public Enum QuietZoneModules
         Zero = 0
-        Two = 2
-        Four = 4
     End Enum
 
     Public Class FixedModuleSize
