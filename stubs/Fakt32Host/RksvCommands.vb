@@ -75,7 +75,7 @@ Partial Public Module HostCommands
             Console.WriteLine($"  code {result.MaschinenlesbarerCode}")
             Console.WriteLine($"  JWS  {result.Signatur}")
         Next
-        Console.WriteLine($"last error: {facade.GetLastError()}")
+        Console.WriteLine("GetLastError = " & facade.GetLastError())
     End Sub
 
     Public Sub RksvQRCode(args As String())
