@@ -44,7 +44,7 @@ Namespace POS.Touch
 
 
         ''' <summary>
-        ''' This is stored as set by the caller and is not counted from Positionen here.
+        ''' Counted by SummenBerechnen from Positionen, the new-entry placeholder left out.
         ''' </summary>
         Public Property AnzahlPositionen As Integer Implements IPOSBeleg.AnzahlPositionen
             Get
@@ -98,6 +98,7 @@ Namespace POS.Touch
                 _intRabattArt = value
 
                 OnPropertyChanged(NameOf(RabattArt))
+                SummenBerechnen()
             End Set
         End Property
 
@@ -121,6 +122,7 @@ Namespace POS.Touch
                 _decRabattSatz = value
 
                 OnPropertyChanged(NameOf(RabattSatz))
+                SummenBerechnen()
             End Set
         End Property
 
@@ -306,9 +308,9 @@ Namespace POS.Touch
                     Case ZahlungsmittelType.Gutschein
                         If Not Me.Wiederholen Then _objZahlungsdaten.Remove(item)
 
-                    ' Gift card and loyalty redemptions are always kept. Vouchers are kept only
-                    ' while Wiederholen is set.
-                    Case ZahlungsmittelType.GeschenkkarteEinlösen, ZahlungsmittelType.LoyalityEinlösen
+                    ' Gift card and loyalty redemptions are always kept, and so are the two fixed
+                    ' rows (change, amount open). Vouchers are kept only while Wiederholen is set.
+                    Case ZahlungsmittelType.GeschenkkarteEinlösen, ZahlungsmittelType.LoyalityEinlösen, ZahlungsmittelType.Retourgeld, ZahlungsmittelType.OffenerBetrag
 
                     Case Else
                         _objZahlungsdaten.Remove(item)
@@ -388,11 +390,52 @@ Namespace POS.Touch
         Public Event PositionAdded As EventHandler(Of EventArgs) Implements IPOSBeleg.PositionAdded
 #End Region
 
+        ''' <summary>
+        ''' The totals follow the positions: count and quantity of the lines, the subtotal of their
+        ''' amounts, the receipt discount (a percentage of the subtotal rounded to 2 places, or a
+        ''' fixed amount) and the total after it.
+        ''' </summary>
+        Private Sub SummenBerechnen()
+            Dim objPositionen = _objPositionen.Where(Function(p) Not p.PlatzhalterNeu).ToList
+            AnzahlPositionen = objPositionen.Count
+            GesamtMenge = objPositionen.Sum(Function(p) p.Menge)
+            Zwischensumme = objPositionen.Sum(Function(p) p.Betrag)
+            Select Case _intRabattArt
+                Case RabattArt.Prozent
+                    RabattBetrag = (Zwischensumme * _decRabattSatz / 100).Rounded(2)
+                Case RabattArt.Betrag
+                    RabattBetrag = _decRabattSatz
+                Case Else
+                    RabattBetrag = Decimal.Zero
+            End Select
+            GesamtSumme = Zwischensumme - _decRabattBetrag
+            TextRabatt = POSBelegFormatter.GetRabattText(_intRabattArt, _decRabattSatz, GesamtSumme)
+        End Sub
+
+        Private Sub Positionen_CollectionChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs)
+            If e.OldItems IsNot Nothing Then
+                For Each objPosition As INotifyPropertyChanged In e.OldItems
+                    RemoveHandler objPosition.PropertyChanged, AddressOf Position_PropertyChanged
+                Next
+            End If
+            If e.NewItems IsNot Nothing Then
+                For Each objPosition As INotifyPropertyChanged In e.NewItems
+                    AddHandler objPosition.PropertyChanged, AddressOf Position_PropertyChanged
+                Next
+            End If
+            SummenBerechnen()
+        End Sub
+
+        Private Sub Position_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
+            If e.PropertyName = "Betrag" OrElse e.PropertyName = "Menge" Then SummenBerechnen()
+        End Sub
+
         Public Sub New()
             ' The new empty placeholder position stays last so that AddPosition inserts before it.
             _objPositionen.Add(New POSPosition(True))
 
             InitZahlungen()
+            AddHandler _objPositionen.CollectionChanged, AddressOf Positionen_CollectionChanged
         End Sub
 
     End Class

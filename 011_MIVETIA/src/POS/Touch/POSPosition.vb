@@ -76,6 +76,22 @@ Public Class POSPosition
   Private Sub OnRabattChanged()
     OnPropertyChanged("TextRabatt")
     OnPropertyChanged("RabattBetrag")
+    BetragBerechnen()
+  End Sub
+  ''' <summary>
+  ''' The line amount after the position discount: a percentage of the displayed amount (rounded
+  ''' to 2 places) or a fixed amount, e.g. 10.00 with 10 % gives 9.00. Needs the till settings.
+  ''' </summary>
+  Private Sub BetragBerechnen()
+    If EinstellungenKassa Is Nothing OrElse PlatzhalterNeu Then Exit Sub
+    Select Case Me.RabattArt
+      Case MIVETIA.POS.Touch.RabattArt.Prozent
+        Me.Betrag = Me.AnzeigeBetrag - (Me.AnzeigeBetrag * Me.RabattSatz / 100).Rounded(2)
+      Case MIVETIA.POS.Touch.RabattArt.Betrag
+        Me.Betrag = Me.AnzeigeBetrag - Me.RabattSatz
+      Case Else
+        Me.Betrag = Me.AnzeigeBetrag
+    End Select
   End Sub
   ''' <summary>
   ''' Quantity and price feed the quantity text, the discount text, the displayed amount and the
@@ -87,6 +103,7 @@ Public Class POSPosition
     OnPropertyChanged("TextRabatt")
     OnPropertyChanged("AnzeigeBetrag")
     OnPropertyChanged("RabattBetrag")
+    BetragBerechnen()
 
   End Sub
   ''' <summary>
@@ -340,8 +357,7 @@ Public Class POSPosition
   Public ReadOnly Property RabattBetrag As Decimal Implements IPOSPosition.RabattBetrag
     Get
       ' This equals Betrag minus the displayed gross amount, so a discount comes out negative. For
-      ' example, AnzeigeBetrag 10.00 and Betrag 9.00 give -1.00. Betrag is assigned from outside
-      ' and is never derived from RabattSatz in this class.
+      ' example, AnzeigeBetrag 10.00 and Betrag 9.00 give -1.00 (Betrag from BetragBerechnen).
       Return (Me.AnzeigeBetrag - Me.Betrag.Rounded(2)) * -1
     End Get
   End Property

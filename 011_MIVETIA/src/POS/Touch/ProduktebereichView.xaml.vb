@@ -19,6 +19,7 @@ Public Class ProduktebereichView
     Private Sub VerfuegbarerProduktBereichSetzen(sender As Object, e As SizeChangedEventArgs) _
         Handles Produktbereich.SizeChanged
         Dispatcher.CurrentDispatcher.BeginInvoke(Sub()
+                                                     If _objVM IsNot Nothing Then _objVM.Client.ProduktButtonViewer.SetActualSize(CInt(Produktbereich.ActualWidth), CInt(Produktbereich.ActualHeight))
                                                  End Sub)
     End Sub
 End Class
