@@ -124,14 +124,14 @@ Namespace POS.Client
         ''' Moving lines in FunktionsButtonsInitialisieren changes which button comes back.
         ''' </summary>
         Public Function GetFunktionsButton(ByVal FunktionsType As FunktionsType) As IFunktionsButton
-            Return _objFunktionsButtons.Where(Function(d) d.FunktionsType = FunktionsType).FirstOrDefault
+            Return _objFunktionsButtons.Where(Function(d) d.Type = FunktionsType).FirstOrDefault
         End Function
         ''' <summary>
         ''' Picks the entry whose IstTabletAnsicht equals TabletButton. Returns Nothing if no button
         ''' of that type exists for that view.
         ''' </summary>
         Public Function GetFunktionsButton(ByVal FunktionsType As FunktionsType, TabletButton As Boolean) As IFunktionsButton
-            Return _objFunktionsButtons.Where(Function(d) d.FunktionsType = FunktionsType AndAlso d.IstTabletAnsicht = TabletButton).FirstOrDefault
+            Return _objFunktionsButtons.Where(Function(d) d.Type = FunktionsType AndAlso d.TabletButton = TabletButton).FirstOrDefault
         End Function
 
 #End Region
