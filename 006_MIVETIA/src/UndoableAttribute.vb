@@ -16,6 +16,14 @@ Public NotInheritable Class UndoableAttribute
 
 
     ''' <summary>
+    ''' Mode.Complete with OrderNumber 0.
+    ''' </summary>
+    Public Sub New()
+        Me.New(Mode.Complete)
+    End Sub
+
+
+    ''' <summary>
     ''' Omitting the mode means Mode.Complete.
     ''' </summary>
     Public Sub New(ByVal OrderNumber As Integer)

@@ -92,6 +92,8 @@ Public Interface IWebApiClient
 	''' </summary>
 	Sub SetCurrentSettings(ByVal settings As ConfigurationSettings)
 
+	ReadOnly Property CurrentSettings As ConfigurationSettings
+
 	Function GetKeywords() As Task(Of IEnumerable(Of Keyword))
 
 	Function StoreKeywords(ByVal data As StoreKeywordsRequestData) As Task

@@ -15,17 +15,17 @@ Partial Public Class WebApiClient
     ''' handed to CreateRequestMessage; the management calls pass no key.
     ''' </summary>
     Public Async Function RegisterConnectionAsync(siteUrl As String, licenseKey As String) As Task Implements IWebApiClient.RegisterConnectionAsync
-        Using request = CreateRequestMessage(HttpMethod.Post, $"Connection/Connect?siteUrl={siteUrl}", licenseKey)
+        Using request = CreateRequestMessage(HttpMethod.Post, $"Connection/Connect?siteUrl={System.Net.WebUtility.UrlEncode(siteUrl)}", licenseKey)
             Await SendRequestMessageAsync(request)
         End Using
     End Function
     Public Async Function UnregisterConnectionAsync(siteUrl As String, licenseKey As String) As Task Implements IWebApiClient.UnregisterConnectionAsync
-        Using request = CreateRequestMessage(HttpMethod.Post, $"Connection/Disconnect?siteUrl={siteUrl}", licenseKey)
+        Using request = CreateRequestMessage(HttpMethod.Post, $"Connection/Disconnect?siteUrl={System.Net.WebUtility.UrlEncode(siteUrl)}", licenseKey)
             Await SendRequestMessageAsync(request)
         End Using
     End Function
     Public Async Function CheckConnectionAvailabilityAsync(siteUrl As String, licenseKey As String) As Task(Of Boolean) Implements IWebApiClient.CheckConnectionAvailabilityAsync
-        Using request = CreateRequestMessage(HttpMethod.Post, $"Connection/CheckAvailability?siteUrl={siteUrl}", licenseKey)
+        Using request = CreateRequestMessage(HttpMethod.Post, $"Connection/CheckAvailability?siteUrl={System.Net.WebUtility.UrlEncode(siteUrl)}", licenseKey)
             Dim response = Await SendRequestMessageAsync(request)
             ' The body is parsed as a Boolean by the formatter, so a body that is not a
             ' Boolean value fails here rather than returning False.

@@ -11,7 +11,7 @@ Partial Public Class WebApiClient
 
     ' CurrentSettings is read when the request is built, so a library change applies to the next
     ' call.
-    Using request = CreateRequestMessage(HttpMethod.Post, $"Kontakt/UpdateKontaktInfoV2?documentLibraryName={CurrentSettings.DocumentLibraryName}")
+    Using request = CreateRequestMessage(HttpMethod.Post, $"Kontakt/UpdateKontaktInfoV2?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}")
       request.Content = New ObjectContent(Of KontaktInfo)(data, New JsonMediaTypeFormatter)
       Await SendRequestMessageAsync(request)
     End Using
@@ -49,7 +49,7 @@ Partial Public Class WebApiClient
 
     ' A Nothing id is interpolated as an empty string, so the query still carries the key with
     ' no value, for example "worxxKontaktId=&faktAdressenId=5".
-    Using request = CreateRequestMessage(HttpMethod.Get, $"Kontakt/GetKontaktDocumentsExists?documentLibraryName={CurrentSettings.DocumentLibraryName}&worxxKontaktId={worxxKontaktId}&faktAdressenId={faktAdressenId}")
+    Using request = CreateRequestMessage(HttpMethod.Get, $"Kontakt/GetKontaktDocumentsExists?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}&worxxKontaktId={worxxKontaktId}&faktAdressenId={faktAdressenId}")
       Using response = Await SendRequestMessageAsync(request)
         Dim result = Await response.Content.ReadAsAsync(Of Boolean)
         Return result
@@ -62,7 +62,7 @@ Partial Public Class WebApiClient
     deleteWorxxKontaktId As Integer?, deleteFaktAdressenId As Integer?) As Task
 
     ' Either id may be Nothing and is then sent as an empty query value.
-    Using request = CreateRequestMessage(HttpMethod.Get, $"Kontakt/UpdateOrDeleteKontaktInfo?documentLibraryName={CurrentSettings.DocumentLibraryName}&deleteWorxxKontaktId={deleteWorxxKontaktId}&deleteFaktAdressenId={deleteFaktAdressenId}")
+    Using request = CreateRequestMessage(HttpMethod.Get, $"Kontakt/UpdateOrDeleteKontaktInfo?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}&deleteWorxxKontaktId={deleteWorxxKontaktId}&deleteFaktAdressenId={deleteFaktAdressenId}")
       Await SendRequestMessageAsync(request)
     End Using
 
@@ -84,7 +84,7 @@ Partial Public Class WebApiClient
 
   Public Async Function GetProduktDocumentsExistsAsync(worxxProduktId As Integer?, faktArtikelId As Integer?) As Task(Of Boolean)
 
-    Using request = CreateRequestMessage(HttpMethod.Get, $"Produkt/GetProduktDocumentsExists?documentLibraryName={CurrentSettings.DocumentLibraryName}&worxxProduktId={worxxProduktId}&faktArtikelId={faktArtikelId}")
+    Using request = CreateRequestMessage(HttpMethod.Get, $"Produkt/GetProduktDocumentsExists?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}&worxxProduktId={worxxProduktId}&faktArtikelId={faktArtikelId}")
       Using response = Await SendRequestMessageAsync(request)
         Dim result = Await response.Content.ReadAsAsync(Of Boolean)
         Return result

@@ -11,7 +11,7 @@ Partial Public Class WebApiClient
     Public Async Function UpdateOrDeleteProduktInfoAsync(deleteWorxxProduktId As Integer?, deleteFaktArtikelId As Integer?) As Task
         ' A Nothing argument interpolates as an empty string, so the parameter is still sent
         ' but with no value (for example "deleteWorxxProduktId=&deleteFaktArtikelId=7").
-        Using request = CreateRequestMessage(HttpMethod.Get, $"Produkt/UpdateOrDeleteProduktInfo?documentLibraryName={CurrentSettings.DocumentLibraryName}&deleteWorxxProduktId={deleteWorxxProduktId}&deleteFaktArtikelId={deleteFaktArtikelId}")
+        Using request = CreateRequestMessage(HttpMethod.Get, $"Produkt/UpdateOrDeleteProduktInfo?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}&deleteWorxxProduktId={deleteWorxxProduktId}&deleteFaktArtikelId={deleteFaktArtikelId}")
             Await SendRequestMessageAsync(request)
         End Using
     End Function

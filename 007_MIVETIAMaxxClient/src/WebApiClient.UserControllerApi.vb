@@ -35,7 +35,7 @@ Partial Public Class WebApiClient
     Public Async Function CheckUserAsync(siteUrl As String, userName As String) As Task
         ' Unlike the other calls, this request is built with New HttpRequestMessage rather than
         ' CreateRequestMessage, and this method does not implement an IWebApiClient member.
-        Using request As HttpRequestMessage = New HttpRequestMessage(HttpMethod.Post, $"User/CheckUser?siteUrl={siteUrl}&userName={userName}")
+        Using request As HttpRequestMessage = New HttpRequestMessage(HttpMethod.Post, $"User/CheckUser?siteUrl={System.Net.WebUtility.UrlEncode(siteUrl)}&userName={System.Net.WebUtility.UrlEncode(userName)}")
             Await SendRequestMessageAsync(request)
         End Using
 
@@ -60,7 +60,7 @@ Partial Public Class WebApiClient
         Dim result As Dictionary(Of Integer, Boolean)
 
         ' The library name is read from CurrentSettings each time this method runs.
-        Using request As HttpRequestMessage = CreateRequestMessage(HttpMethod.Get, $"User/GetUserPermissions?documentLibraryName={CurrentSettings.DocumentLibraryName}&userName={userName}")
+        Using request As HttpRequestMessage = CreateRequestMessage(HttpMethod.Get, $"User/GetUserPermissions?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}&userName={System.Net.WebUtility.UrlEncode(userName)}")
             Dim response As HttpResponseMessage = Await SendRequestMessageAsync(request)
             result = Await response.Content.ReadAsAsync(Of Dictionary(Of Integer, Boolean))()
         End Using

@@ -13,10 +13,14 @@ Partial Public Class WebApiClient
     ''' <summary>
     ''' Shared by all instances. Url reads it only when a constructor runs, so changing it later
     ''' does not move clients that already exist.
+    ''' The setting MAXX_WEBAPI_URL (environment variable) selects Local and gives its address.
     ''' </summary>
-    Public Shared Property Environment As WebApiEnvironment = WebApiEnvironment.Test
+    Public Shared Property Environment As WebApiEnvironment = If(System.Environment.GetEnvironmentVariable("MAXX_WEBAPI_URL") Is Nothing, WebApiEnvironment.Test, WebApiEnvironment.Local)
 
-    Private Const UrlLocal As String = "https://localhost:44353/api/"
+    ''' <summary>
+    ''' Address of the Local service; settable, so that it can point at plain http on this machine.
+    ''' </summary>
+    Public Shared Property UrlLocal As String = If(System.Environment.GetEnvironmentVariable("MAXX_WEBAPI_URL"), "https://localhost:44353/api/")
     Private Const UrlCloudTest As String = "https://cloud-test.example/api/"
     Private Const UrlCloudProduction As String = "https://cloud.example/api/"
 
@@ -87,7 +91,7 @@ Partial Public Class WebApiClient
     End Property
     Private _CurrentDatabaseGuid As Guid = Nothing
 
-    Friend ReadOnly Property CurrentSettings As Management.ConfigurationSettings
+    Public ReadOnly Property CurrentSettings As Management.ConfigurationSettings Implements IWebApiClient.CurrentSettings
         Get
             ' Throws rather than returning Nothing, so no request is built without the connection
             ' settings.
@@ -135,7 +139,7 @@ Partial Public Class WebApiClient
 
     Public Async Function GetDocumentLibraryRootFolderNamesAsync() As Threading.Tasks.Task(Of IEnumerable(Of String)) Implements IWebApiClient.GetDocumentLibraryRootFolderNamesAsync
         ' The library name comes from CurrentSettings, so settings must be set before this call.
-        Using requestMessage = CreateRequestMessage(HttpMethod.Get, $"Management/GetDocumentLibraryRootFolderNames?documentLibraryName={CurrentSettings.DocumentLibraryName}")
+        Using requestMessage = CreateRequestMessage(HttpMethod.Get, $"Management/GetDocumentLibraryRootFolderNames?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}")
             Dim responseMessage = Await SendRequestMessageAsync(requestMessage)
             Return Await responseMessage.Content.ReadAsAsync(Of IEnumerable(Of String))
         End Using

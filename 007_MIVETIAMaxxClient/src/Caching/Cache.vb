@@ -167,8 +167,8 @@ Namespace Caching
 
 #Region "UserInfo"
 
-        Private Shared Property UserInfoCacheData As CacheData(Of IEnumerable(Of UserInfo)) = Nothing
-        Public Shared Async Function GetUserInfosAsync(webApiClient As IWebApiClient) As Task(Of IEnumerable(Of UserInfo))
+        Private Shared Property UserInfoCacheData As CacheData(Of IEnumerable(Of DataContracts.UserInfo)) = Nothing
+        Public Shared Async Function GetUserInfosAsync(webApiClient As IWebApiClient) As Task(Of IEnumerable(Of DataContracts.UserInfo))
             SyncLock SyncLockObject
                 If Not UserInfoCacheData Is Nothing AndAlso UserInfoCacheData.SettingsEquals(webApiClient.CurrentSettings) Then Return UserInfoCacheData.Data
             End SyncLock
@@ -177,7 +177,7 @@ Namespace Caching
             ' at the same time both fetch, and the one that finishes last wins.
             Dim newUserInfoData = Await webApiClient.GetUserInfosAsync()
             SyncLock SyncLockObject
-                UserInfoCacheData = New CacheData(Of IEnumerable(Of UserInfo))(webApiClient.CurrentSettings, newUserInfoData)
+                UserInfoCacheData = New CacheData(Of IEnumerable(Of DataContracts.UserInfo))(webApiClient.CurrentSettings, newUserInfoData)
                 Return newUserInfoData
             End SyncLock
         End Function
@@ -385,7 +385,7 @@ Namespace Caching
         Private Shared Property SiteUpgradeCacheData As CacheData(Of SiteUpgradeResult) = Nothing
         Public Shared Async Function GetSiteUpgradeInfoAsync(webApiClient As IWebApiClient) As Task(Of SiteUpgradeResult)
             SyncLock SyncLockObject
-                If (Not SiteUpgradeCacheData Is Nothing AndAlso SiteUpgradeCacheData.SettingsEquals(webApiClient.CurrentSettings)) Then Return Nothing
+                If (Not SiteUpgradeCacheData Is Nothing AndAlso SiteUpgradeCacheData.SettingsEquals(webApiClient.CurrentSettings)) Then Return SiteUpgradeCacheData.Data
             End SyncLock
 
             Dim newSiteUpgradeData = Await webApiClient.CheckSiteUpgradeAsync()

@@ -94,7 +94,7 @@ Public NotInheritable Class DocumentCache
          Case DataContracts.ProgramKey.Lohn
             Return Path.Combine(Path.GetTempPath(), "rzamaxx", "lohn")
          Case Else
-            Throw New InvalidOperationException(String.Format("Invalid program key '{0}'.", programKey))
+            Return Path.Combine(Path.GetTempPath(), "rzamaxx", programKey.ToString().ToLowerInvariant())
       End Select
    End Function
 

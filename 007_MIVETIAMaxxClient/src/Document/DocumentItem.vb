@@ -331,7 +331,7 @@ Public Class DocumentItem
 		End Get
 	End Property
 
-	Private Property RWAnzeigeJahr As Integer? Implements IDocumentItem.RWAnzeigeJahr
+	Friend Property RWAnzeigeJahr As Integer? Implements IDocumentItem.RWAnzeigeJahr
 		Get
 			Return GetValue(Of Integer?)("RWAnzeigenImMonat")
 		End Get
@@ -343,7 +343,7 @@ Public Class DocumentItem
 		End Set
 	End Property
 
-	Private Property RWAnzeigeMonat As Integer? Implements IDocumentItem.RWAnzeigeMonat
+	Friend Property RWAnzeigeMonat As Integer? Implements IDocumentItem.RWAnzeigeMonat
 		Get
 			Return GetValue(Of Integer?)("RWAnzeigenImJahr")
 		End Get

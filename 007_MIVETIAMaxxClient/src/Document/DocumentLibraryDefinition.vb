@@ -37,7 +37,7 @@ Public Class DocumentLibraryDefinition
     Public Const FieldTitleBelegBuchungsJahrMonat As String = "BelegBuchungsJahrMonat"
     Public Const FieldTitleBelegWorxxBelegkreisId As String = "BelegWorxxBelegkreisId"
 
-    Public Sub New(client As Microsoft.SharePoint.Client.ClientContext, title As String)
+    Public Sub New(client As ClientContext, title As String)
         MyBase.New(client, List.ListType.DocumentLibrary, title)
 
         Fields.Add(New FieldDefinition With {.Title = FieldTitleDocumentDate, .Type = FieldType.DateTime})

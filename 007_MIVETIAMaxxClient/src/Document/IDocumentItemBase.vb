@@ -8,7 +8,7 @@ Namespace Document
 		''' <summary>
 		''' Uses the first argument 1, the same number as DocumentDate in IDocumentItem.
 		''' </summary>
-		<List.ColumnDisplay(1, "Container")>
+		<ColumnDisplay(1, "Container")>
 		ReadOnly Property Folder As String
 
 	End Interface

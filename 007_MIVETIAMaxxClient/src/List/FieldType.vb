@@ -31,5 +31,9 @@ Namespace List
 		ReferenceMulti
 		Choice
 		PeopleAndGroups
+		''' <summary>
+		''' Currency, always without decimals
+		''' </summary>
+		Currency
 	End Enum
 End Namespace

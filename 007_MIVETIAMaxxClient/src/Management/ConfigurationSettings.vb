@@ -2,7 +2,7 @@ Imports System.ComponentModel.DataAnnotations
 
 Namespace Management
     Public Class ConfigurationSettings
-        Inherits MIVETIA.Base.ObjectBase
+        Inherits MIVETIA.ObjectBase
 
         Private _maxxIsActivated As Boolean = False
         Private _sharePointURL As String = String.Empty

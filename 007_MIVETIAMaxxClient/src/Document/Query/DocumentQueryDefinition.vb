@@ -1432,7 +1432,7 @@ Namespace Document.Query
 				' full first page moves the next StartRow to 50.
 				CurrentSearchResultStartRow += .ResultRows.Count
 
-				SetHasMorePages(CurrentSearchResultStartRow < .TotalRows - 1)
+				SetHasMorePages(CurrentSearchResultStartRow < .TotalRows)
 
 			End With
 
@@ -1919,7 +1919,7 @@ Namespace Document.Query
 
 			Else
 
-				If value.Where(Of IMehrfachZuordnung(Of AssignedToChoiceItem))(Function(a) a.Selektiert).Count = 0 Then
+				If value.Where(Function(a) a.Selektiert).Count = 0 Then
 
 					Return New ValidationResult("Bei Zuständigkeit muss zumindest ein Element ausgewählt werden!")
 
@@ -1935,7 +1935,7 @@ Namespace Document.Query
 			If DirectCast(context.ObjectInstance, DocumentQueryDefinition).CurrentQueryType <> QueryType.MaxxBoxx Then
 				Return ValidationResult.Success
 			Else
-				If value.Where(Of IMehrfachZuordnung(Of StateChoiceItem))(Function(a) a.Selektiert).Count = 0 Then
+				If value.Where(Function(a) a.Selektiert).Count = 0 Then
 					Return New ValidationResult("Beim Status muss zumindest ein Element ausgewählt werden!")
 				End If
 			End If

@@ -34,7 +34,7 @@ Public Class KontaktLibrary
         }
     End Function
 
-    Public Shared Async Function CreateKontaktLibraryAsync(client As Microsoft.SharePoint.Client.ClientContext) As Task(Of KontaktLibrary)
+    Public Shared Async Function CreateKontaktLibraryAsync(client As ClientContext) As Task(Of KontaktLibrary)
         Dim kontaktList = Await CustomList.CreateCustomListAsync(New KontaktListDefinition(client))
         Return New KontaktLibrary(kontaktList)
     End Function
@@ -145,6 +145,7 @@ Public Class KontaktLibrary
         End If
 
         If faktAdressenId.HasValue And KontaktList.Items.Count = 0 Then
+            KontaktList.ListQuery.ClearCustomFieldParameter()
             Dim paramFaktAdressenId = New QueryParameter(KontaktList.ListDefinition.GetFieldDefinitionByTitle("faktAdressenId"))
             paramFaktAdressenId.Value = faktAdressenId.Value
             KontaktList.ListQuery.AddCustomFieldParameter(paramFaktAdressenId)

@@ -129,6 +129,7 @@ Namespace List.Produkt
 
       ' The fakt number is searched only when the worxx number found nothing.
       If faktArtikelId IsNot Nothing And ProduktList.Items.Count = 0 Then
+        ProduktList.ListQuery.ClearCustomFieldParameter()
         Dim faktArtikelIdQueryParam As New QueryParameter(ProduktList.ListDefinition.GetFieldDefinitionByTitle("faktArtikelId"))
         faktArtikelIdQueryParam.Value = faktArtikelId.Value
         ProduktList.ListQuery.AddCustomFieldParameter(faktArtikelIdQueryParam)

@@ -127,7 +127,7 @@ Namespace POS.Client
             Return _objFunktionsButtons.Where(Function(d) d.Type = FunktionsType).FirstOrDefault
         End Function
         ''' <summary>
-        ''' Picks the entry whose IstTabletAnsicht equals TabletButton. Returns Nothing if no button
+        ''' Picks the entry whose TabletButton flag equals TabletButton. Returns Nothing if no button
         ''' of that type exists for that view.
         ''' </summary>
         Public Function GetFunktionsButton(ByVal FunktionsType As FunktionsType, TabletButton As Boolean) As IFunktionsButton

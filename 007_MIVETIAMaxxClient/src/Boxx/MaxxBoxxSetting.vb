@@ -1,0 +1,88 @@
+Imports Newtonsoft.Json
+Imports MIVETIA.MaxxClient.Document.Query
+
+Namespace Boxx
+    ''' <summary>
+    ''' What the MaxxBoxx (the user's document inbox) shows and does: the assignees and states it filters on, whether
+    ''' only current or also forwarded documents count, which state marks a document finished and whether new
+    ''' documents are notified. Kept as a JSON string in the user settings (IUserSettingsDocumentList).
+    ''' </summary>
+    Public Class MaxxBoxxSetting
+        Inherits ObjectBase
+
+        Public Property ParameterValuesAssignedTo As List(Of Guid)
+            Get
+                Return _parameterValuesAssignedTo
+            End Get
+            Set(value As List(Of Guid))
+                SetProperty(_parameterValuesAssignedTo, value)
+            End Set
+        End Property
+        Private _parameterValuesAssignedTo As New List(Of Guid)
+
+        Public Property ParameterValuesState As List(Of String)
+            Get
+                Return _parameterValuesState
+            End Get
+            Set(value As List(Of String))
+                SetProperty(_parameterValuesState, value)
+            End Set
+        End Property
+        Private _parameterValuesState As New List(Of String)
+
+        Public Property ParameterValueCurrentDocumentsOnly As Boolean
+            Get
+                Return _parameterValueCurrentDocumentsOnly
+            End Get
+            Set(value As Boolean)
+                SetProperty(_parameterValueCurrentDocumentsOnly, value)
+            End Set
+        End Property
+        Private _parameterValueCurrentDocumentsOnly As Boolean
+
+        Public Property ParameterValueForwardedDocuments As Boolean
+            Get
+                Return _parameterValueForwardedDocuments
+            End Get
+            Set(value As Boolean)
+                SetProperty(_parameterValueForwardedDocuments, value)
+            End Set
+        End Property
+        Private _parameterValueForwardedDocuments As Boolean
+
+        Public Property StateFinished As String
+            Get
+                Return _stateFinished
+            End Get
+            Set(value As String)
+                SetProperty(_stateFinished, value)
+            End Set
+        End Property
+        Private _stateFinished As String
+
+        Public Property NotificationIsEnabled As Boolean
+            Get
+                Return _notificationIsEnabled
+            End Get
+            Set(value As Boolean)
+                SetProperty(_notificationIsEnabled, value)
+            End Set
+        End Property
+        Private _notificationIsEnabled As Boolean
+
+        Public Shared Function FromJsonString(value As String) As MaxxBoxxSetting
+            Return JsonConvert.DeserializeObject(Of MaxxBoxxSetting)(value)
+        End Function
+
+        Public Function ToJsonString() As String
+            Return JsonConvert.SerializeObject(New With {ParameterValuesAssignedTo, ParameterValuesState, ParameterValueCurrentDocumentsOnly,
+                                                         ParameterValueForwardedDocuments, StateFinished, NotificationIsEnabled})
+        End Function
+
+        ''' <summary>An independent copy for editing; the query the box runs is left as it is.</summary>
+        Public Function Clone(query As DocumentQueryDefinition) As MaxxBoxxSetting
+            Return FromJsonString(ToJsonString())
+        End Function
+
+    End Class
+End Namespace
