@@ -2,7 +2,7 @@ Imports MIVETIA.POS.Touch
 
 Namespace POS.Client
 Public Class LogOnKeyManager
-    Inherits MIVETIA.Library.ObjectBase
+    Inherits MIVETIA.ObjectBase
 
 
     Private _objPOSClient As POSClientBase = Nothing

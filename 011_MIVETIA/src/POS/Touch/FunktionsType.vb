@@ -90,6 +90,17 @@ Namespace POS.Touch
         ProduktDetailSuche
         ZurueckBonSplitten
         TABLETOptionenEinblenden
+        PositionBearbeiten
+        PositionKopieren
+        Preisabfrage
+        Rabatt
+        MegaPlusUmtauschWechselgeld
+        MegaPlusUmtauschZahlung
+        BelegrabattEingeben
+        BelegrabattProzent
+        BelegrabattBetrag
+        BelegrabattAufheben
+        NachDatumSuchen
 
     End Enum
 End Namespace

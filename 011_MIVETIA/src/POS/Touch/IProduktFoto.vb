@@ -9,6 +9,7 @@ Namespace POS.Touch
         Inherits IImageContent
 
         ReadOnly Property Key As String
+        ReadOnly Property Dateipfad_Original As String
 
     End Interface
 

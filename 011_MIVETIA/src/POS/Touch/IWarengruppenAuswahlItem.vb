@@ -20,6 +20,7 @@ Namespace POS.Touch
         ReadOnly Property ID As Long
         ReadOnly Property ArtikelgruppenID As Long
         ReadOnly Property UntergruppenID As Long
+        ReadOnly Property Gruppe As Boolean
 
         Property Text As String
         Property Farbe As Integer

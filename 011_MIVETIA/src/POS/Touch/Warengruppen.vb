@@ -209,6 +209,15 @@ Namespace POS.Touch
 			End Get
 		End Property
 
+		''' <summary>
+		''' True for a main group (no subgroup).
+		''' </summary>
+		Public ReadOnly Property Gruppe As Boolean Implements IWarengruppenAuswahlItem.Gruppe
+			Get
+				Return ArtikelgruppenID <> 0 AndAlso UntergruppenID = 0
+			End Get
+		End Property
+
 		Public ReadOnly Property AuswahlText As String Implements IWarengruppenAuswahlItem.AuswahlText
 			Get
 				Return GetAuswahlText()

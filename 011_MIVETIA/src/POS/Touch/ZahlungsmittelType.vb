@@ -35,6 +35,8 @@ Namespace POS.Touch
         WertGutschein = 97 'Gutscheinverkauf
         OffenerBetrag = 98
         Retourgeld = 99
+        GeschenkkarteEinlösen = 100
+        LoyalityEinlösen = 101
     End Enum
 
 End Namespace
