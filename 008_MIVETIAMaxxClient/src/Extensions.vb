@@ -9,6 +9,7 @@ Module Extensions
     ''' <summary>
     ''' Adds items one at a time, so each raises its own change notification.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Public Sub AddRange(Of T)(collection As ObservableCollection(Of T), items As IEnumerable(Of T))
         For Each item In items
             collection.Add(item)

@@ -271,7 +271,7 @@ Namespace Email
                             _EmailAddress = mMsg.Sender.Email
                         End If
 
-                        _EmailDateTime = mMsg.SentOn
+                        _EmailDateTime = mMsg.SentOn?.LocalDateTime
                     End Using
                 Catch ex As Exception
 

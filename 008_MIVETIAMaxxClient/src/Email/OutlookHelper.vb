@@ -158,7 +158,8 @@ Public Class OutlookHelper
         ' Checking for a running process first gives the user a readable error instead of the COM
         ' failure GetActiveObject raises when no instance exists.
         If Process.GetProcessesByName("OUTLOOK").Count > 0 Then
-            Me.outlookApplication = CType(Marshal.GetActiveObject("Outlook.Application"), Outlook.Application)
+            ' Outlook runs once per user, so New attaches to the running instance (no COM here).
+            Me.outlookApplication = New Outlook.Application()
         Else
             Throw New MIVETIAException("Hinzufügen nicht möglich, da Microsoft Outlook nicht geöffnet ist.")
         End If

@@ -11,7 +11,7 @@ Namespace ViewModel
 
 		Private Const ErrorMessageNoAttachementSelected As String = "Für die Option 'nur Anhänge' muss zumindest ein Anhang ausgewählt werden."
 
-		Public Sub New(ByVal messageService As MaxxClient.ViewModel.IMessageService, ByVal userSettings As IUserSettingsDocumentList)
+		Public Sub New(ByVal messageService As MaxxClient.IMessageService, ByVal userSettings As IUserSettingsDocumentList)
 			_MessageService = messageService
 			_UserSettings = userSettings
 			EmailCollectionViewSource.GroupDescriptions.Add(New PropertyGroupDescription("GroupHeader"))
@@ -96,8 +96,8 @@ Namespace ViewModel
 				Return New AttachmentItem() {}
 			Else
 				Dim selectedAttachements As New List(Of AttachmentItem)()
-				For Each email In Me.GetSelectedEmails()
-					Dim attachements = email.AttachmentItems.Where(Function(i) i.IsSelected)
+				For Each emailItem In Me.GetSelectedEmails()
+					Dim attachements = emailItem.AttachmentItems.Where(Function(i) i.IsSelected)
 					' Every selected mail needs at least one checked attachment, so one mail
 					' without any aborts the whole selection.
 					If (attachements.Count = 0) Then

@@ -34,11 +34,15 @@ Public Enum DocumentsChangedAction
 End Enum
 
 ''' <summary>
-''' The enum, which controls selection mode.
+''' The enum, which controls selection mode. Single is the name the views use for SingleDocument.
+''' PdfInWindowsTemp, which the host control sets, selects like MultiDocument; opened documents
+''' are written to the temp folder and shown by the system's viewer.
 ''' </summary>
 Public Enum SelectionMode
     None
     SingleDocument
     MultiDocument
+    [Single] = SingleDocument
+    PdfInWindowsTemp
 End Enum
 End Namespace
