@@ -79,9 +79,17 @@ Namespace Boxx
                                                          ParameterValueForwardedDocuments, StateFinished, NotificationIsEnabled})
         End Function
 
-        ''' <summary>An independent copy for editing; the query the box runs is left as it is.</summary>
+        ''' <summary>
+        ''' An independent copy for editing, whose parameter values are the selections of the query (the reverse of
+        ''' DocumentQueryDefinition.SetMaxxBoxxParameterValues).
+        ''' </summary>
         Public Function Clone(query As DocumentQueryDefinition) As MaxxBoxxSetting
-            Return FromJsonString(ToJsonString())
+            Dim result = FromJsonString(ToJsonString())
+            result.ParameterValuesAssignedTo = query.AssignedTo.Where(Function(a) a.Selektiert).Select(Function(a) a.Item.ObjectId).ToList()
+            result.ParameterValuesState = query.State.Where(Function(s) s.Selektiert).Select(Function(s) s.Item.Value).ToList()
+            result.ParameterValueCurrentDocumentsOnly = query.CurrentDocumentsOnly
+            result.ParameterValueForwardedDocuments = query.ForwardedDocuments
+            Return result
         End Function
 
     End Class
