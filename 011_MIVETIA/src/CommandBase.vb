@@ -86,9 +86,11 @@ Public MustInherit Class CommandBase : Implements ICommand, INotifyPropertyChang
 End Class
 
 ''' <summary>
-''' Runs a parameterless action; the command parameter is ignored.
+''' Runs a parameterless action; the command parameter of the last Execute is kept in Parameter.
 ''' </summary>
 Public Class Command : Inherits CommandBase
+
+    Public Property Parameter As Object
 
     Private _objAction As Action = Nothing
     Public Sub New(Action As Action)
@@ -104,6 +106,7 @@ Public Class Command : Inherits CommandBase
         Me.Image = Image
     End Sub
     Public Overrides Sub Execute(parameter As Object)
+        Me.Parameter = parameter
         ' Without an action, Execute does nothing.
         If _objAction IsNot Nothing Then
             _objAction.Invoke
@@ -153,6 +156,7 @@ Public Class Command(Of T) : Inherits Command
         _objAction = Action
     End Sub
     Public Overrides Sub Execute(parameter As Object)
+        Me.Parameter = parameter
         If _objAction IsNot Nothing Then
             ' The parameter must be a T; any other type throws InvalidCastException.
             _objAction.Invoke(DirectCast(parameter, T))
