@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 Public Interface IBindingObjectBase
     Inherits INotifyPropertyChanged
 End Interface

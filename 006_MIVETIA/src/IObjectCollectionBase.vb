@@ -1,5 +1,3 @@
-Imports System.Collections.ObjectModel
-
 Public Interface IObjectCollectionBase(Of T As IObjectBase)
     Inherits IObjectBase, IEnumerable(Of T)
 

@@ -1,9 +1,7 @@
-Imports System.Windows.Controls
-
 ''' <summary>
 ''' Combo box that an ExtendedTreeView points at (ExtendedTreeView.ComboBoxTreeView): on Loaded the
 ''' tree selects the node of the combo box's SelectedItem.
 ''' </summary>
 Public Class ComboBoxTreeView
-    Inherits ComboBox
+    Inherits Controls.ComboBox
 End Class

@@ -1,5 +1,3 @@
-Imports System.Runtime.CompilerServices
-
 ''' <summary>
 ''' Extension methods of the MIVETIA assembly.
 ''' </summary>
@@ -8,7 +6,7 @@ Public Module Extensions
     ''' <summary>
     ''' True when the text is not empty and holds only the digits 0 to 9.
     ''' </summary>
-    <Extension()>
+    <Runtime.CompilerServices.Extension()>
     Public Function IsDigit(value As String) As Boolean
         Return Not String.IsNullOrEmpty(value) AndAlso value.All(Function(c) c >= "0"c AndAlso c <= "9"c)
     End Function
@@ -16,7 +14,7 @@ Public Module Extensions
     ''' <summary>
     ''' Rounds commercially (half away from zero), as the till's amounts are rounded.
     ''' </summary>
-    <Extension()>
+    <Runtime.CompilerServices.Extension()>
     Public Function Rounded(Value As Decimal, Optional Digits As Integer = 2) As Decimal
         Return Math.Round(Value, Digits, MidpointRounding.AwayFromZero)
     End Function

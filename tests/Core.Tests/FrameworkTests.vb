@@ -1,6 +1,3 @@
-Imports System.ComponentModel
-Imports System.ComponentModel.DataAnnotations
-
 Public Class FrameworkTests
 
     Private Shared Function NeuerKunde() As Kunde

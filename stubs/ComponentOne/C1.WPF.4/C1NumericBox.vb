@@ -1,6 +1,5 @@
 ' Stand-in for ComponentOne C1.WPF.4: numeric box, a standard WPF Control whose template holds
 ' a C1TextBoxBase part named "Text" bound two-way to Value.
-Imports System.Windows.Data
 
 Public Class C1NumericBox
     Inherits Control

@@ -1,6 +1,5 @@
 ' Stand-in for ComponentOne C1.WPF.4: tree view, a standard WPF ItemsControl whose containers are
 ' C1TreeViewItem. SelectedItem is the selected container (not the data item).
-Imports System.Windows.Controls.Primitives
 
 Public Class C1TreeView
     Inherits ItemsControl

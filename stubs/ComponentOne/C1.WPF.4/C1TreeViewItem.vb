@@ -1,6 +1,5 @@
 ' Stand-in for ComponentOne C1.WPF.4: tree node, a standard WPF HeaderedItemsControl that knows
 ' its tree and parent node, can be expanded and selected, and raises Click on a left mouse click.
-Imports System.Windows.Input
 
 Public Class C1TreeViewItem
     Inherits HeaderedItemsControl
