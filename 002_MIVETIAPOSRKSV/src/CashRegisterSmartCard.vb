@@ -1,6 +1,3 @@
-Imports System.Security.Cryptography.X509Certificates
-Imports PCSC.Iso7816
-
 ''' <summary>
 ''' Gives the card access for the signature card in a connected reader. Throws when the reader holds no card
 ''' with the signature application.

@@ -1,6 +1,3 @@
-Imports PCSC
-Imports PCSC.Iso7816
-
 ''' <summary>
 ''' Lists the card readers with the certificate serial (hex) of the card in each; a reader without a card has an
 ''' empty serial.

@@ -1,6 +1,3 @@
-Imports System.Runtime.Serialization
-Imports System.ServiceModel.Description
-
 ''' <summary>
 ''' Mono's WCF leaves the contract's known types out on synchronous operations, so a SignaturParameter is refused
 ''' as "not expected". This serializer behaviour adds them again on every operation; the wire format stays the same.

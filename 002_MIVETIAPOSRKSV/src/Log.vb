@@ -1,5 +1,3 @@
-Imports System.Configuration
-
 ''' <summary>
 ''' The library's log file. Its path is the setting RKSVLogFile (appSettings of the program's configuration),
 ''' else MIVETIA.POS.RKSV.log in the temp folder.

@@ -1,5 +1,3 @@
-Imports System.ServiceModel
-
 ''' <summary>
 ''' The network signature service: signs with the card in a reader of the machine it runs on, for cash registers
 ''' in ChipImNetzwerk mode. Host opens it at http://{Host}:{Port}/RKSV/services/IRegKaService.

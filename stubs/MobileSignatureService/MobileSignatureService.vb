@@ -1,7 +1,3 @@
-Imports System.Net
-Imports Newtonsoft.Json.Linq
-Imports PCSC
-
 ' Stand-in for the mobile signature service (a server, not rebuilt), on loopback over plain HTTP. Each account it
 ' opens gets a software card (P-256 key and self-signed certificate, in memory) and signs with ES256 for real.
 '   POST {base}/{partner}/Account      {partner_password, classification_key_type, classification_key, email, product_version}

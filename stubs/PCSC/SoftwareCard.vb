@@ -1,11 +1,3 @@
-Imports Org.BouncyCastle.Asn1.Sec
-Imports Org.BouncyCastle.Crypto.Generators
-Imports Org.BouncyCastle.Crypto.Parameters
-Imports Org.BouncyCastle.Crypto.Signers
-Imports Org.BouncyCastle.Math
-Imports Org.BouncyCastle.Security
-Imports Org.BouncyCastle.X509
-
 ' Stand-in for the signature smart card (a device, not rebuilt): a software card that really signs. Its P-256 key
 ' and self-signed certificate are made when it is first put into the simulated reader and kept in the card file
 ' (folder: environment variable SOFTCARD_DIR, else mivetia-softcard in the temp folder), so every process that

@@ -1,5 +1,3 @@
-Imports QRCoder
-
 ' Stand-in for the QR encoder library QrCode.Net (not served), with only the members that MIVETIA.POS.RKSV calls.
 ' Encoding and drawing are handed on to the served QRCoder.
 Namespace Encoding

@@ -1,5 +1,3 @@
-Imports PCSC
-
 ''' <summary>One test a job of the façade in chip mode, with the software card in the simulated reader.</summary>
 Public Class ChipJobTests
 

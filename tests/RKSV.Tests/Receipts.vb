@@ -1,8 +1,3 @@
-Imports Org.BouncyCastle.Crypto.Signers
-Imports Org.BouncyCastle.Math
-Imports Org.BouncyCastle.X509
-Imports PCSC
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>Calls the COM façade as the host does, and checks receipts with the signer's certificate.</summary>

@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Namespace POS.RKSV
 
     ''' <summary>
@@ -6,7 +5,8 @@ Namespace POS.RKSV
     ''' then the jobs. Card, network and mobile errors of a receipt give a receipt marked as failed; GetLastError
     ''' tells the last stored error.
     ''' </summary>
-    <Guid("A8274123-F555-4C0C-93E1-C4687E1DE6A2"), ComVisible(True), ClassInterface(ClassInterfaceType.AutoDual), ProgId("MIVETIA.POS.RKSV.Sicherheitsverordnung32")>
+    <Runtime.InteropServices.Guid("A8274123-F555-4C0C-93E1-C4687E1DE6A2"), Runtime.InteropServices.ComVisible(True),
+     Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.AutoDual), Runtime.InteropServices.ProgId("MIVETIA.POS.RKSV.Sicherheitsverordnung32")>
     Public Class Sicherheitsverordnung32
 
         Private _objSicherheitsverordnung As Sicherheitsverordnung
