@@ -153,6 +153,10 @@ Namespace ViewModel
                 Dim users = UserCollection.CreateUserCollection(Await Caching.Cache.GetUserInfosAsync(WebApiClient), Await Caching.Cache.GetUserGroupInfosAsync(WebApiClient))
                 Dim keywords = From k In Await Caching.Cache.GetKeywordsAsync(WebApiClient) Select New Taxonomy.KeywordItem(k.TermGuid, k.Name)
                 Await library.InitializeChoiceItemsAsync(users, keywords.ToList())
+                library.DocumentQuery.InitializeChoiceItemsBuchungsJahrMonat(DataService.GetMoeglicheWirtschaftsJahre(), DataService.GetWirtschaftsjahrBeginntMitMonat(),
+                                                                              DataService.GetAktuellesBuchungsMonat(), DataService.GetAktuellesBuchungsJahr())
+                library.DocumentQuery.SetSelectedParameter(If(DataService.GetSelectedParameterPropertyNames(), {}))
+                AddHandler DataService.SelectedParameterChanged, AddressOf DataService_SelectedParameterChanged
                 _KontaktLibrary = Await List.Kontakt.KontaktLibrary.CreateKontaktLibraryAsync(client)
                 _ProduktLibrary = Await List.Produkt.ProduktLibrary.CreateProduktLibraryAsync(client)
                 SetProperty(_DocumentLibrary, library, NameOf(DocumentLibrary))
@@ -186,6 +190,11 @@ Namespace ViewModel
                 IsBusy = False
             End Try
         End Function
+
+        ''' <summary>The host changed which filters the user chose.</summary>
+        Private Sub DataService_SelectedParameterChanged(sender As Object, e As EventArgs)
+            DocumentLibrary?.DocumentQuery.SetSelectedParameter(If(DataService.GetSelectedParameterPropertyNames(), {}))
+        End Sub
 
         ''' <summary>Waits until the lists are open; a failed start throws again here.</summary>
         Private Function WaitInitializedAsync() As Task
@@ -432,6 +441,7 @@ Namespace ViewModel
 
         Protected Overrides Sub OnDisposing()
             ShowNewDocumentsDelegate = Nothing
+            RemoveHandler DataService.SelectedParameterChanged, AddressOf DataService_SelectedParameterChanged
             _selectedDocumentsCollection.Clear()
             MyBase.OnDisposing()
         End Sub

@@ -245,11 +245,7 @@ Namespace ViewModel
             _EmailViewModel = emailViewModel
             If emailViewModel IsNot Nothing Then
                 _IsEmailImport = True
-                Dim selectedEmails = emailViewModel.GetSelectedEmails()
-                If selectedEmails.Count = 0 Then
-                    Throw New ArgumentException("No Emails selected.")
-                End If
-                AddEmailFiles(selectedEmails)
+                AddSelectedEmails(emailViewModel)
                 _DeleteSourceFileIsVisible = True
             Else
                 If emailDataItems IsNot Nothing Then
@@ -291,6 +287,18 @@ Namespace ViewModel
             ' document is loaded, and load errors are shown through the message service instead of
             ' being thrown to the caller.
             CreateNewDocument()
+        End Sub
+
+        ''' <summary>
+        ''' A method of its own, so that the file paths do not load the WPF-bound EmailViewModel
+        ''' (Mono has no WPF).
+        ''' </summary>
+        Private Sub AddSelectedEmails(emailViewModel As EmailViewModel)
+            Dim selectedEmails = emailViewModel.GetSelectedEmails()
+            If selectedEmails.Count = 0 Then
+                Throw New ArgumentException("No Emails selected.")
+            End If
+            AddEmailFiles(selectedEmails)
         End Sub
 
         ''' <summary>
