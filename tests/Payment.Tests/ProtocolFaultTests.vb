@@ -1,0 +1,51 @@
+Public Class ProtocolFaultTests
+
+    <Fact>
+    Public Sub IntermediateStatusReadsItsTimeoutFromTheByteAfterTheStatus()
+        Dim withText As New IntermediateStatusInformation()
+        withText.FromBytes(New List(Of Byte) From {4, &HFF, 10, &HA, 2, 6, 7, &H24, 5, 7, 3, &H41, &H42, &H43})
+        Assert.Equal((2, "ABC"), (withText.TimeoutMinutes.Value, withText.DisplayText))
+        Dim timeoutOnly As New IntermediateStatusInformation()
+        timeoutOnly.FromBytes(New List(Of Byte) From {4, &HFF, 2, &HA, 3})
+        Assert.Equal(3, timeoutOnly.TimeoutMinutes)
+    End Sub
+
+    <Fact>
+    Public Sub StatusInformationKeepsCardNameWithoutTlvAndExpiryDespiteABadTime()
+        Dim info As New StatusInformationAPDU()
+        info.FromBytes(New List(Of Byte) From {4, &HF, 15, &H27, 0, &HE, &H28, &H12, &HC, &H99, &H99, &H99, &H8B, &HF0, &HF4, &H56, &H49, &H53, &H41})
+        Assert.Equal(New Date(2028, 12, 1), info.ExpireDate.Value)
+        Assert.Null(info.Time)
+        Assert.Equal("VISA", info.CardName)
+    End Sub
+
+    <Fact>
+    Public Sub NakWritesThePendingFrameAgain()
+        Using pair As New PtyPair()
+            Dim connection As New SerialConnection()
+            connection.Connect(New ConnectionSettings With {.PortName = pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two, .ReadTimeout = 500, .WriteTimeout = 500})
+            Using far As New FileStream(pair.Far, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
+                  back As New FileStream(pair.Far, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
+                connection.Send(New List(Of Byte) From {6, &H70, 0}, False)
+                Dim frame = ReadBytes(far, 9)
+                back.WriteByte(&H15)
+                back.Flush()
+                Assert.Equal(frame, ReadBytes(far, 9))
+            End Using
+            connection.Close()
+        End Using
+    End Sub
+
+    ''' <summary>Count bytes from the far end, or Nothing when they don't come within 3 s.</summary>
+    Private Function ReadBytes(stream As FileStream, count As Integer) As Byte()
+        Dim reading = Task.Run(Function()
+                                   Dim bytes(count - 1) As Byte
+                                   For i = 0 To count - 1
+                                       bytes(i) = CByte(stream.ReadByte())
+                                   Next
+                                   Return bytes
+                               End Function)
+        Return If(reading.Wait(3000), reading.Result, Nothing)
+    End Function
+
+End Class
