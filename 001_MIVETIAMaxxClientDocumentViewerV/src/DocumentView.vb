@@ -17,7 +17,7 @@ Namespace Global.MIVETIA.MaxxClient.DocumentViewer
   xmlns:vm='clr-namespace:MIVETIA.MaxxClient.DocumentViewer.ViewModel;assembly=MIVETIA.MaxxClient.DocumentViewer'>
   <BooleanToVisibilityConverter x:Key='Visible'/>
   <DataTemplate DataType='{x:Type vm:PdfViewModel}'>
-    <TextBlock Margin='8' Text='{Binding PdfDocument.Content.Length, StringFormat=PDF-Dokument ({0} Bytes)}'/>
+    <TextBlock Margin='8' Text=""{Binding PdfDocument.Content.Length, StringFormat='PDF-Dokument ({0} Bytes)'}""/>
   </DataTemplate>
   <DataTemplate DataType='{x:Type vm:ImageViewModel}'>
     <DockPanel>
