@@ -78,7 +78,7 @@ Public Module Program
                                                    Do While listener.IsListening
                                                        Try
                                                            Dim context = listener.GetContext()
-                                                           Task.Run(Sub() Handle(context))
+                                                           Task.Run(Function() HandleAsync(context))
                                                        Catch ex As HttpListenerException
                                                        Catch ex As ObjectDisposedException
                                                        End Try
@@ -88,7 +88,7 @@ Public Module Program
         Return listener
     End Function
 
-    Private Sub Handle(context As HttpListenerContext)
+    Private Async Function HandleAsync(context As HttpListenerContext) As Task
         Dim response = context.Response
         Try
             Dim raw = context.Request.RawUrl
@@ -103,7 +103,7 @@ Public Module Program
                 body = reader.ReadToEnd()
             End Using
             Dim request As New Request(route.Substring(5), If(cut < 0, Nothing, raw.Substring(cut + 1)), context.Request.Headers, body)
-            Dim result = Endpoints.AnswerAsync(request).GetAwaiter().GetResult()
+            Dim result = Await Endpoints.AnswerAsync(request)
             If result Is Endpoints.NotFound Then
                 response.StatusCode = 404
             ElseIf result Is Endpoints.NoContent Then
@@ -119,7 +119,7 @@ Public Module Program
         Finally
             response.Close()
         End Try
-    End Sub
+    End Function
 
     Private Sub Write(response As HttpListenerResponse, status As Integer, contentType As String, text As String)
         Dim bytes = Encoding.UTF8.GetBytes(text)

@@ -50,10 +50,10 @@ Namespace Global.MaxxStubs.SharePoint
             Return list
         End Function
 
-        ''' <summary>Finds a user by login name (claims or plain), e-mail or principal name, adding it when unknown.</summary>
+        ''' <summary>Finds a user by login name (claims or plain), e-mail, principal name or display name, adding it when unknown.</summary>
         Public Function EnsureUser(login As String) As UserData
             Dim upn = login.Split("|"c).Last()
-            Dim user = Users.FirstOrDefault(Function(u) String.Equals(u.UserPrincipalName, upn, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(u.Email, upn, StringComparison.OrdinalIgnoreCase))
+            Dim user = Users.FirstOrDefault(Function(u) String.Equals(u.UserPrincipalName, upn, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(u.Email, upn, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(u.Title, upn, StringComparison.OrdinalIgnoreCase))
             If user Is Nothing Then
                 user = New UserData With {.Id = If(Users.Count = 0, 1, Users.Max(Function(u) u.Id) + 1), .UserPrincipalName = upn, .Email = upn,
                     .Title = upn.Split("@"c)(0), .AadObjectId = Guid.NewGuid}
