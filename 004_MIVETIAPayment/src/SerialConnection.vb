@@ -79,6 +79,7 @@ Public Class SerialConnection
                                                       Try
                                                           If objPort.BytesToRead > 0 Then DataReceived(objPort, Nothing) Else Threading.Thread.Sleep(10)
                                                       Catch ex As Exception
+                                                          Threading.Thread.Sleep(10)
                                                       End Try
                                                   End While
                                               End Sub) With {.IsBackground = True}

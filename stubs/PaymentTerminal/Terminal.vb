@@ -20,6 +20,7 @@ Module Terminal
     Private _receipt, _trace As Integer
     Private ReadOnly _batch As New List(Of Booking)
     Private _last As Booking
+    Private _next As List(Of Byte)
 
     Function Main(args As String()) As Integer
         If args.Length = 0 Then
@@ -42,7 +43,12 @@ Module Terminal
         Console.WriteLine("terminal ready on " & args(0))
         Try
             Do
-                Handle(ReadFrame())
+                Dim command = If(_next, ReadFrame())
+                _next = Nothing
+                Try
+                    Handle(command)
+                Catch ex As OperationCanceledException
+                End Try
             Loop
         Catch ex As EndOfStreamException
             Return 0
@@ -117,10 +123,16 @@ Module Terminal
         Return result
     End Function
 
-    ''' <summary>The terminal as master: one APDU, then the ECR's answer 80 00 00.</summary>
+    ''' <summary>
+    ''' The terminal as master: one APDU, then the ECR's answer 80 00 00. A new command from the ECR
+    ''' instead ends the current one and is handled next.
+    ''' </summary>
     Private Sub Say(cls As Byte, ins As Byte, data As IEnumerable(Of Byte))
         Send(Apdu(cls, ins, data))
-        ReadFrame()
+        Dim answer = ReadFrame()
+        If answer(0) = &H80 Then Return
+        _next = answer
+        Throw New OperationCanceledException("the ECR sent another command")
     End Sub
 
     Private Function Bcd(value As Long, bytes As Integer) As Byte()
