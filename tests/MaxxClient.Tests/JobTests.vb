@@ -120,6 +120,15 @@ Public Class JobTests
         Assert.Equal(3, BelegLibrary.ToBelegInfo(Await belege.GetListItemAsync(100)).WorxxBuchungsMonat)
         Dim library = Await OpenLibraryAsync(api, client)
         Assert.Equal({"Ausgang"}, library.DocumentQuery.BelegkreisChoiceItems)
+        Dim kontakt = Await kontakte.GetListItemAsync(7, Nothing)
+        Dim document = library.CreateDocument("Auftrag.txt", Encoding.UTF8.GetBytes("x"), False)
+        document.AddKontakt(kontakt)
+        Await document.ExecuteUpdateAsync()
+        Await UploadAsync(library, "Sonstiges.txt", "x")
+        Assert.True(Await api.GetKontaktDocumentsExistsAsync(7, Nothing))
+        library.DocumentQuery.KontaktItem = kontakt
+        Await library.ExecuteQueryAsync()
+        Assert.Equal({"Auftrag.txt"}, library.DocumentItems.Select(Function(d) d.Name))
 
         Await api.UpdateOrDeleteKontaktInfoAsync(7, 12)
         Assert.Null(Await api.GetKontaktInfoAsync(7, Nothing))
