@@ -74,6 +74,19 @@ Namespace ViewModel
             RaiseEvent CloseEvent(Me, New CloseEventArgs(cancelButton))
         End Sub
 
+        ''' <summary>Closes the view as after saving.</summary>
+        Public Sub Close()
+            Close(False)
+        End Sub
+
+        ''' <summary>What Enter in the view's filter fields does, such as running the query.</summary>
+        Public Property EnterKeyDown As Action
+
+        ''' <summary>Shows a failure to the user in a message box.</summary>
+        Protected Sub ShowException(ex As Exception)
+            System.Windows.MessageBox.Show(ex.Message, "maxx", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
+        End Sub
+
         Private _disposed As Boolean = False
 
         Protected Overridable Sub OnDisposing()
