@@ -90,7 +90,7 @@ Public Class FilterUserControl
         userControl.Orientation = Orientation.Vertical
         userControl.Resources.MergedDictionaries.Clear()
         Dim mergeDictionary As New ResourceDictionary()
-        mergeDictionary.Source = New Uri("/MIVETIA.MaxxClient.UI;component/Style/Style.xaml", UriKind.RelativeOrAbsolute)
+        mergeDictionary.Source = New Uri("/MIVETIA.MaxxClient;component/Style/Style.xaml", UriKind.RelativeOrAbsolute)
         userControl.Resources.MergedDictionaries.Add(mergeDictionary)
         ' Each parameter gets its own single-row grid. Grid clamps a row index past its last row,
         ' so every control built with zaehler still lands in that one row.
@@ -516,14 +516,14 @@ Public Class MaxxComboBox
         ' Back/Delete clear a non-editable selection, Return/Escape/Tab are left alone, and any
         ' other key opens the list so typing starts with it open.
         Select Case e.Key
-            Case Input.Key.Back, Input.Key.Delete
+            Case Key.Back, Key.Delete
                 If Not Me.IsEditable Then
                     If SetSelectedItemNothing Then
                         SelectedItem = Nothing
                         Return
                     End If
                 End If
-            Case Input.Key.Return, Input.Key.Escape, Input.Key.Tab
+            Case Key.Return, Key.Escape, Key.Tab
                 'do Nothing
             Case Else
                 If Not IsDropDownOpen Then

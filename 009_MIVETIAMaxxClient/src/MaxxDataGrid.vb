@@ -72,7 +72,7 @@ Public Class MaxxDataGrid
         ' Template Ressource Lazden
         Dim objTemplateRessource As New ResourceDictionary()
         ' The dictionary is loaded again on every rebuild.
-        objTemplateRessource.Source = New Uri("/MIVETIA.MaxxClient.UI;component/Style/Template.xaml", UriKind.RelativeOrAbsolute)
+        objTemplateRessource.Source = New Uri("/MIVETIA.MaxxClient;component/Style/Template.xaml", UriKind.RelativeOrAbsolute)
 
         'Hinzufügen Columns
         For Each setting In dataGrid.GridSettings.Columns.Where(Function(c) c.IsSelected = True AndAlso c.IsVisible = True)

@@ -39,7 +39,7 @@ Public Class DialogHelper
             Initialize(maxx32)
 
 
-            Dim objWebApiClient = New WebApiClient(DataContracts.ProgramKey.Maxx, Data.DataAccess32.GetDatabaseGuid)
+            Dim objWebApiClient = New WebApiClient(Data.DataAccess32.GetMaxxSettings(), DataContracts.ProgramKey.Maxx, Data.DataAccess32.GetDatabaseGuid)
             Dim keywordConfigViewModel As ViewModel.KeywordConfigViewModel = ViewModel.KeywordConfigViewModel.CreateKeywordConfigViewModel(objWebApiClient, New DataService, New MessageService,
                 Sub(ex)
                     ' View model initialisation errors reported through this callback are handled
@@ -92,7 +92,7 @@ Public Class DialogHelper
 
             Initialize(maxx32)
 
-            Dim objWebApiClient = New WebApiClient(DataContracts.ProgramKey.Maxx, Data.DataAccess32.GetDatabaseGuid)
+            Dim objWebApiClient = New WebApiClient(Data.DataAccess32.GetMaxxSettings(), DataContracts.ProgramKey.Maxx, Data.DataAccess32.GetDatabaseGuid)
             Dim userConfigViewModel As ViewModel.UserConfigViewModel = ViewModel.UserConfigViewModel.CreateUserConfigViewModel(objWebApiClient, DataContracts.ProgramKey.Fakt, Data.DataAccess32.GetDatabaseGuid, Data.DataAccess32.GetLicense, Sub(ex)
                                                                                                                                                                                                                                                CloseMaxxWindowOnInitializeFailure(ex)
                                                                                                                                                                                                                                            End Sub)
@@ -114,7 +114,7 @@ Public Class DialogHelper
             Mouse.OverrideCursor = Cursors.Wait
 
             Initialize(maxx32)
-            Dim objWebApiClient = New WebApiClient(DataContracts.ProgramKey.Maxx, Data.DataAccess32.GetDatabaseGuid)
+            Dim objWebApiClient = New WebApiClient(Data.DataAccess32.GetMaxxSettings(), DataContracts.ProgramKey.Maxx, Data.DataAccess32.GetDatabaseGuid)
             Dim userGroupConfigViewModel As ViewModel.UserGroupConfigViewModel = ViewModel.UserGroupConfigViewModel.CreateUserGroupConfigViewModel(objWebApiClient, New DataService,
                 Sub(ex)
                     CloseMaxxWindowOnInitializeFailure(ex)
@@ -144,15 +144,15 @@ Public Class DialogHelper
     End Sub
 
     ''' <summary>
-    ''' Nothing when no host object was passed. Otherwise the host is queried on every read, and the
-    ''' handle must fit into 32 bits because of CInt.
+    ''' Nothing when no host object was passed. Otherwise the host is queried on every read; a VB6
+    ''' Long (Int32) and a 64-bit handle both convert.
     ''' </summary>
     Private ReadOnly Property FaktMainWindow_hWnd() As IntPtr?
         Get
             Dim E_hWnd As IntPtr? = Nothing
             If Maxx32 IsNot Nothing Then
                 _currentDispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Normal, Sub()
-                                                                                                  E_hWnd = New IntPtr(CInt(CallByName(Maxx32, "FaktMainWindow_hWnd", CallType.Get)))
+                                                                                                  E_hWnd = New IntPtr(CLng(CallByName(Maxx32, "FaktMainWindow_hWnd", CallType.Get)))
                                                                                               End Sub)
             End If
             Return E_hWnd
@@ -175,7 +175,7 @@ Public Class DialogHelper
             If objDatabaseSettings.UseSQLServer Then
                 _settings32.InitialzeSQLDatabase(objDatabaseSettings.SQLServerName, objDatabaseSettings.SQLUserName, objDatabaseSettings.SQLUserPassword, objDatabaseSettings.SQLDatabaseName, objDatabaseSettings.SQLDatabaseNameBenutzer, objDatabaseSettings.BenutzerID)
             Else
-                _settings32.InitialzeJETDatabase(objDatabaseSettings.JETFileName, objDatabaseSettings.BenutzerID)
+                _settings32.InitialzeJETDatabase(objDatabaseSettings.JETFileName, objDatabaseSettings.BenutzerID, objDatabaseSettings.JETFileNameBenutzer)
             End If
         End If
     End Sub

@@ -141,7 +141,7 @@ Public Class DocumentListClientSettings
 	''' the column is also ticked and the grid refreshed only if a column bound to
 	''' "HitHighlightedSummary" exists.
 	''' </summary>
-	Public Sub SetColumnHitHighlightedSummaryVisibility(QueryDefinition As DocumentQueryDefinition)
+	Public Sub SetColumnHitHighlightedSummaryVisibility(QueryDefinition As DocumentQueryDefinition) Implements ViewModel.Document.IClientSettings.SetColumnHitHighlightedSummaryVisibility
 		If QueryDefinition.ContentIsEnabled AndAlso Not String.IsNullOrWhiteSpace(QueryDefinition.Content) Then
 			Me.GridSetting.SetColumnVisibility("HitHighlightedSummary", True)
 

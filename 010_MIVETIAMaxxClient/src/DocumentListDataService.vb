@@ -174,7 +174,7 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
                         If String.IsNullOrEmpty(_addressInfo32_DTO.EmailAddress) Then
                             Await Task.Run(Sub() _documentlistUserControll.UpdateKontaktEmailAddress(_addressInfo32_DTO.ID, emailAddress))
                         Else
-                            If MessageBox.Show("Soll die E-Mail-Adresse beim verknüpften Kontakt hinterlegt werden?", "maxx", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+                            If System.Windows.Forms.MessageBox.Show("Soll die E-Mail-Adresse beim verknüpften Kontakt hinterlegt werden?", "maxx", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                                 Await Task.Run(Sub() _documentlistUserControll.UpdateKontaktEmailAddress(_addressInfo32_DTO.ID, emailAddress))
                             End If
                         End If
@@ -182,7 +182,7 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
                 Else
                     ' The e-mail state of this address is not loaded here, so the user is
                     ' always asked.
-                    If MessageBox.Show("Soll die E-Mail-Adresse beim verknüpften Kontakt hinterlegt werden?", "maxx", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+                    If System.Windows.Forms.MessageBox.Show("Soll die E-Mail-Adresse beim verknüpften Kontakt hinterlegt werden?", "maxx", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                         Await Task.Run(Sub() _documentlistUserControll.UpdateKontaktEmailAddress(kontaktInfo.FaktAdressenId.Value, emailAddress))
                     End If
                 End If
@@ -190,7 +190,7 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
         Catch ex As Exception
             ' The exception ends here, so callers get a completed task even when storing
             ' failed.
-            MessageBox.Show("Das Hinterlegen der E-Mail-Adresse war nicht erfolgreich.", "maxx", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            System.Windows.Forms.MessageBox.Show("Das Hinterlegen der E-Mail-Adresse war nicht erfolgreich.", "maxx", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Function
 

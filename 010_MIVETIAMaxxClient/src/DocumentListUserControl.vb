@@ -57,7 +57,7 @@ Public Class DocumentListUserControl
         Get
             Dim result As IntPtr? = Nothing
             If Me.Maxx32 IsNot Nothing Then
-                _currentDispatcher.Invoke(DispatcherPriority.Normal, Sub() result = CType(CallByName(Me.Maxx32, "FaktMainWindow_hWnd", CallType.Get), IntPtr))
+                _currentDispatcher.Invoke(DispatcherPriority.Normal, Sub() result = New IntPtr(CLng(CallByName(Me.Maxx32, "FaktMainWindow_hWnd", CallType.Get))))
             End If
             Return result
         End Get
@@ -383,12 +383,26 @@ Public Class DocumentListUserControl
     End Sub
 
     ''' <summary>
+    ''' True when the user cancelled the sign-in dialog, also when wrapped (AggregateException); False
+    ''' for Nothing.
+    ''' </summary>
+    Public Shared Function IsUserCanceledAuthenticationException(ByVal ex As Exception) As Boolean
+        While ex IsNot Nothing
+            Dim adalException = TryCast(ex, Microsoft.IdentityModel.Clients.ActiveDirectory.AdalException)
+            If adalException IsNot Nothing AndAlso adalException.ErrorCode = Microsoft.IdentityModel.Clients.ActiveDirectory.AdalError.AuthenticationCanceled Then Return True
+            ex = ex.InnerException
+        End While
+        Return False
+    End Function
+
+    ''' <summary>
     ''' The user-cancelled authentication case skips the message but still closes the host window.
+    ''' Nothing (creation failed without an exception) shows no message.
     ''' InnerException is preferred so that wrapped errors such as the AggregateException from
     ''' Wait() show their cause.
     ''' </summary>
     Private Sub CloseMaxxWindowOnInitializeFailure(ByVal ex As Exception)
-        If Not IsUserCanceledAuthenticationException(ex) Then
+        If ex IsNot Nothing AndAlso Not IsUserCanceledAuthenticationException(ex) Then
             If ex.InnerException IsNot Nothing Then
                 UIFunction.ShowException(ex.InnerException)
             Else
@@ -420,7 +434,8 @@ Public Class DocumentListUserControl
                                                 settings32.BenutzerID)
             Else
                 _settings32.InitialzeJETDatabase(settings32.JETFileName,
-                                                settings32.BenutzerID)
+                                                settings32.BenutzerID,
+                                                settings32.JETFileNameBenutzer)
             End If
         End If
     End Sub

@@ -33,7 +33,8 @@ Public Class MaxxBoxxHelper32
                 setting32_DTO.BenutzerID)
         Else
             settings32.InitialzeJETDatabase(setting32_DTO.JETFileName,
-                                            setting32_DTO.BenutzerID)
+                                            setting32_DTO.BenutzerID,
+                                            setting32_DTO.JETFileNameBenutzer)
         End If
 
         ' Only reports the stored flag and, unlike MaxxBoxxHelper.InitializeNotification, changes

@@ -9,11 +9,11 @@ ClassInterface(ClassInterfaceType.AutoDual), _
 ComVisible(True)>
 Public NotInheritable Class MaxxCacheHelper
     ''' <summary>
-    ''' First clears document temp data for the MaxxFiBu program key only, then resets the shared
-    ''' cache.
+    ''' First clears the document temp data of the host's program key, where the list caches its
+    ''' documents, then resets the shared cache.
     ''' </summary>
     Public sub ClearMaxxCache()
-        DocumentCache.ClearTempData(DataContracts.ProgramKey.MaxxFiBu)
+        DocumentCache.ClearTempData(Data.DataAccess32.ProgrammKey)
         Caching.Cache.Reset
     End sub
 End Class

@@ -42,9 +42,9 @@ Public Class MessageService
     Public Function ShowFolderBrowserDialog() As String Implements IMessageService.ShowFolderBrowserDialog
         ' The Using block disposes the Windows Forms dialog on both return paths.
         Using fbd As New System.Windows.Forms.FolderBrowserDialog
-            Dim result As DialogResult = fbd.ShowDialog
+            Dim result As System.Windows.Forms.DialogResult = fbd.ShowDialog
 
-            If result = DialogResult.OK Then
+            If result = System.Windows.Forms.DialogResult.OK Then
                 Return fbd.SelectedPath
             Else
                 Return Nothing

@@ -54,7 +54,7 @@ Public Class OnBoardingDataService : Implements IOnBoardingDataService
     ''' <summary>
     ''' Settings stays Nothing until this task has run Initialize.
     ''' </summary>
-    Public Function ReadSettingsAsync() As Threading.Tasks.Task Implements IDataService.ReadSettingsAsync
+    Public Function ReadSettingsAsync() As Threading.Tasks.Task Implements IOnBoardingDataService.ReadSettingsAsync
         Return Threading.Tasks.Task.Run(Sub() Me.Initialize())
     End Function
 

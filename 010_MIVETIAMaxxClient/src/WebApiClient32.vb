@@ -225,7 +225,7 @@ Public Class WebApiClient32
         If (settings32.UseSQLServer = True) Then
             _settings32.InitialzeSQLDatabase(settings32.SQLServerName, settings32.SQLUserName, settings32.SQLUserPassword, settings32.SQLDatabaseName, settings32.SQLDatabaseNameBenutzer, settings32.BenutzerID)
         Else
-            _settings32.InitialzeJETDatabase(settings32.JETFileName, settings32.BenutzerID)
+            _settings32.InitialzeJETDatabase(settings32.JETFileName, settings32.BenutzerID, settings32.JETFileNameBenutzer)
         End If
     End Sub
 
@@ -241,8 +241,7 @@ Public Class WebApiClient32
                 WebApiClient.Environment = WebApiEnvironment.Local
 
             Case MaxxApiEnvironment.Test
-                ' Test maps to the Development endpoint.
-                WebApiClient.Environment = WebApiEnvironment.Development
+                WebApiClient.Environment = WebApiEnvironment.Test
 
             Case MaxxApiEnvironment.Production
                 WebApiClient.Environment = WebApiEnvironment.Production

@@ -9,6 +9,11 @@ Namespace Data
 	Public NotInheritable Class DataAccess32
 		Private Const SchluesselShowMaxxAsWindow As String = "ShowMaxxAsWindow"
 
+		''' <summary>
+		''' The host program whose data this access reads; its documents are cached under its key.
+		''' </summary>
+		Public Const ProgrammKey As DataContracts.ProgramKey = DataContracts.ProgramKey.Fakt
+
 		Private Shared _synlockObjetMaxxWindowSettings As New Object()
 		Private Shared _synlockObjectMaxxBoxxUserSettings As New Object()
 		Private Shared _synlockObject As New Object()

@@ -65,6 +65,14 @@ Public Class DatabaseConnection32
     Private Sub New(ByVal SQLServerName As String, ByVal SQLDatabaseName As String, ByVal SQLUserName As String, ByVal SQLUserPassword As String, ByVal ConnectTimeout As Integer)
         Me.DatabaseSystem = DatabaseSystems.SQL
 
+        ' Where no SQL Server is to be had, the setting MIVETIA_DATABASE=MariaDB puts the same
+        ' databases on MariaDB (stand-in in stubs/SqlOnMariaDb).
+        If SqlOnMariaDb.MariaDbConnection.IsChosen Then
+            _objDBConnection = New SqlOnMariaDb.MariaDbConnection(SQLServerName, SQLDatabaseName, SQLUserName, SQLUserPassword, ConnectTimeout)
+            Me.Initialize()
+            Return
+        End If
+
         Dim objConnectionBuilder As SqlConnectionStringBuilder = New SqlConnectionStringBuilder()
         objConnectionBuilder.DataSource = SQLServerName
         objConnectionBuilder.InitialCatalog = SQLDatabaseName
@@ -245,7 +253,7 @@ Public Class DatabaseConnection32
                     ' Runs through SqlDataAdapter so the output ID is copied into the row. The
                     ' adapter also accepts the row's changes. Every other path leaves the RowState
                     ' as it was.
-                    If objDataRow.RowState = DataRowState.Added And IDAutoIncrement = True And Settings32.UseSQLServer = True Then
+                    If objDataRow.RowState = DataRowState.Added And IDAutoIncrement = True And TypeOf objCommand Is SqlCommand Then
                         Dim daMysqlDataAdapter = New SqlDataAdapter
                         daMysqlDataAdapter.InsertCommand = CType(objCommand, SqlCommand)
                         intRowsAffected = daMysqlDataAdapter.Update(New DataRow() {objDataRow})

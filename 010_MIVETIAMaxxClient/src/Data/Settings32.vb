@@ -58,12 +58,12 @@ Namespace Data
 #End Region
 
 #Region "Public Methods"
-		Public Sub InitialzeJETDatabase(FileName As String, BenutzerID As Integer)
+		Public Sub InitialzeJETDatabase(FileName As String, BenutzerID As Integer, Optional FileNameBenutzer As String = Nothing)
 			Settings32.UseSQLServer = False
 
 			Settings32.JETFileName = FileName
-			' The user database path is derived from FileName instead of being passed in.
-			Settings32.JETFileNameBenutzer = GetFileName_BenutzerDB(FileName)
+			' The user database named by the host wins; without one it is derived from FileName.
+			Settings32.JETFileNameBenutzer = If(String.IsNullOrEmpty(FileNameBenutzer), GetFileName_BenutzerDB(FileName), FileNameBenutzer)
 			Settings32.BenutzerID = BenutzerID
 
 		End Sub

@@ -257,6 +257,8 @@ Namespace DataGrid
         Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = DependencyProperty.Register("ItemsSource", GetType(IEnumerable), GetType(C1DataGrid),
             New PropertyMetadata(Nothing, Sub(d, e) CType(d, C1DataGrid)._grid.ItemsSource = CType(e.NewValue, IEnumerable)))
         Public Shared ReadOnly CurrentCellProperty As DependencyProperty = DependencyProperty.Register("CurrentCell", GetType(DataGridCell), GetType(C1DataGrid))
+        Public Shared ReadOnly SelectedItemProperty As DependencyProperty = DependencyProperty.Register("SelectedItem", GetType(Object), GetType(C1DataGrid),
+            New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, Sub(d, e) CType(d, C1DataGrid)._grid.SelectedItem = e.NewValue))
         Public Shared ReadOnly AllowDraggingProperty As DependencyProperty = DependencyProperty.Register("AllowDragging", GetType(Boolean), GetType(C1DataGrid), New PropertyMetadata(False))
 
         Public Event LoadedRowPresenter As EventHandler(Of DataGridRowEventArgs)
@@ -300,6 +302,7 @@ Namespace DataGrid
                                             End Sub
             AddHandler _grid.SelectionChanged, Sub(s, e)
                                                    If e.OriginalSource IsNot _grid Then Return
+                                                   SelectedItem = _grid.SelectedItem
                                                    RaiseEvent SelectionChanged(Me, New DataGridSelectionChangedEventArgs(RangesOf(e.AddedItems), RangesOf(e.RemovedItems)))
                                                End Sub
             AddHandler _grid.CurrentCellChanged, Sub(s, e)
@@ -360,6 +363,15 @@ Namespace DataGrid
             End Get
             Set(value As DataGridCell)
                 SetValue(CurrentCellProperty, value)
+            End Set
+        End Property
+
+        Public Property SelectedItem As Object
+            Get
+                Return GetValue(SelectedItemProperty)
+            End Get
+            Set(value As Object)
+                SetValue(SelectedItemProperty, value)
             End Set
         End Property
 

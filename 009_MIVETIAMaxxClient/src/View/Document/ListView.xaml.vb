@@ -75,7 +75,7 @@ Namespace View.Document
 
         End Sub
 
-        Private Sub Handler_MouseRightButtonDown(sender As Object, e As Input.MouseButtonEventArgs)
+        Private Sub Handler_MouseRightButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
             Dim _senderRow As DataGridRowPresenter = CType(sender, DataGridRowPresenter)
             ' With several rows selected, right-click keeps that selection; otherwise the clicked
             ' row becomes selected.

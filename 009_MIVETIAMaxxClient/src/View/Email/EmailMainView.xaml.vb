@@ -17,10 +17,14 @@ Public Class EmailMainView
 
     Private _vm As ViewModel.EmailViewModel = Nothing
 
+    Private Sub Folders_SelectedItemChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Object))
+        _vm.Outlook.SelectedFolder = TryCast(e.NewValue, MIVETIA.MaxxClient.Email.OutlookFolder)
+    End Sub
+
     ''' <summary>
     ''' Only a double-click on a grid cell opens the mail, so headers and empty space are ignored.
     ''' </summary>
-    Private Sub grdMails_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles grdMails.MouseDoubleClick
+    Private Sub grdMails_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles grdMails.MouseDoubleClick
         If _vm.Outlook.SelectedEmailItem IsNot Nothing Then
             Dim p As Point
             p = e.GetPosition(Nothing)

@@ -380,7 +380,7 @@ Namespace ViewModel.Document
                     ' Busy is cleared before the callback runs, so the busy state is not held
                     ' while the master data is shown.
                     DocumentListViewModel.IsBusy = False
-                    ShowKontaktStammdatenDelegate(kontaktInfo.FaktAdressenId.Value)
+                    ShowKontaktStammdatenDelegate.Invoke(kontaktInfo.FaktAdressenId.Value)
                     Return
                 End If
 
@@ -420,7 +420,7 @@ Namespace ViewModel.Document
                 ' through to the info message.
                 If Not produktInfo Is Nothing AndAlso produktInfo.FaktArtikelId.HasValue AndAlso produktInfo.FaktArtikelId.Value <> 0 Then
                     DocumentListViewModel.IsBusy = False
-                    ShowProduktStammdatenDelegate(produktInfo.FaktArtikelId.Value)
+                    ShowProduktStammdatenDelegate.Invoke(produktInfo.FaktArtikelId.Value)
                     Return
                 End If
 

@@ -70,7 +70,7 @@ Public Class PropertiesViewModel
 
 #Region "ViewModels"
     Private _DocumentListViewModel As DocumentListViewModel = Nothing
-    Private _DocumentProperties As Document.DocumentPropertiesViewModel
+    Private _DocumentProperties As DocumentPropertiesViewModel
 #End Region
 
 #Region "Properties"
@@ -285,7 +285,7 @@ Public Class PropertiesViewModel
                 ' Id 0 marks a document that was never saved, so closing asks even when HasChanges
                 ' is False. Any answer other than Yes cancels the close.
                 If Me.DocumentProperties.CurrentDocument.Id = 0 OrElse Me.DocumentProperties.CurrentDocument.HasChanges Then
-                    If MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?", "maxx", MessageBoxButton.YesNo, MessageBoxImage.Question) <> MessageBoxResult.Yes Then
+                    If System.Windows.MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?", "maxx", MessageBoxButton.YesNo, MessageBoxImage.Question) <> MessageBoxResult.Yes Then
                         e.Cancel = True
                     End If
                 End If

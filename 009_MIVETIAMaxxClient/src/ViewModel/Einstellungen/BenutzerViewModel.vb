@@ -15,7 +15,7 @@ Public Class BenutzerViewModel
     ''' </summary>
     Private Sub BenutzerViewModel_Closing(sender As Object, e As CancelEventArgs) Handles MyBase.Closing
         If Me.UserConfig?.UserCollection IsNot Nothing AndAlso Me.UserConfig.UserCollection.HasChanges = True Then
-            e.Cancel = (MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?",
+            e.Cancel = (System.Windows.MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?",
                                         "maxx", MessageBoxButton.YesNo, MessageBoxImage.Question) <> MessageBoxResult.Yes)
         End If
     End Sub

@@ -16,7 +16,7 @@ Public Class BenutzergruppenViewModel
     ''' </summary>
     Private Sub BenutzergruppenViewModel_Closing(sender As Object, e As CancelEventArgs) Handles MyBase.Closing
         If If(Me.UserGroupConfig?.UserGroups?.HasChanges, False) Then
-            e.Cancel = (MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?",
+            e.Cancel = (System.Windows.MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?",
                                         "maxx", MessageBoxButton.YesNo, MessageBoxImage.Question) <> MessageBoxResult.Yes)
         End If
     End Sub

@@ -18,7 +18,7 @@ Public Class KategorienViewModel
         ' If Keywords or KeywordCollection is Nothing, the condition is treated as False, so the
         ' dialog closes without asking.
         If Keywords?.KeywordCollection?.HasChanges Then
-            e.Cancel = MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?", "maxx",
+            e.Cancel = System.Windows.MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?", "maxx",
                                        MessageBoxButton.YesNo, MessageBoxImage.Question) <> MessageBoxResult.Yes
         End If
     End Sub

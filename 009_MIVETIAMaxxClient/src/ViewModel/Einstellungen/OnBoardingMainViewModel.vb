@@ -40,7 +40,7 @@ Public Class OnBoardingMainViewModel
     Private Sub OnBoardingMainViewModel_Closing(sender As Object, e As ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Answering anything but Yes cancels the close and keeps the unsaved wizard state.
         If Not Me.OnBoarding Is Nothing AndAlso Me.OnBoarding.HasChanges Then
-            If MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?", "maxx",
+            If System.Windows.MessageBox.Show("Wollen Sie wirklich ohne Speichern beenden?", "maxx",
                                MessageBoxButton.YesNo, MessageBoxImage.Question) <> MessageBoxResult.Yes Then
                 e.Cancel = True
             End If

@@ -1,0 +1,228 @@
+Imports System.Collections.ObjectModel
+Imports MIVETIA.MaxxClient.Management
+
+Namespace ViewModel
+''' <summary>
+''' The settings wizard: step 0 connects the SharePoint site with the licence key, step 1 chooses the
+''' document library and its root folders; completing stores the settings and the licence through
+''' the data service.
+''' </summary>
+Public Class OnBoardingViewModel
+    Inherits ViewModelBase
+
+    Private _hasChanges As Boolean
+    Private _stepIndex As Integer
+    Private _licenseKey1 As String = String.Empty
+    Private _licenseKey2 As String = String.Empty
+    Private _licenseKey3 As String = String.Empty
+
+    Private Sub New(messageService As IMessageService, dataService As IOnBoardingDataService, webApiClient As IWebApiClient)
+        Me.MessageService = messageService
+        Me.DataService = dataService
+        Me.WebApiClient = webApiClient
+    End Sub
+
+    ''' <summary>
+    ''' Reads the stored settings in the background; a failure goes to onInitializeError.
+    ''' </summary>
+    Public Shared Function CreateOnBoardingViewModel(messageService As IMessageService, dataService As IOnBoardingDataService, webApiClient As IWebApiClient, onInitializeError As Action(Of Exception)) As OnBoardingViewModel
+        Dim viewModel As New OnBoardingViewModel(messageService, dataService, webApiClient)
+        viewModel.InitializeAsync(onInitializeError)
+        Return viewModel
+    End Function
+
+    Private Async Sub InitializeAsync(onInitializeError As Action(Of Exception))
+        Try
+            Me.IsBusy = True
+            Await Me.DataService.ReadSettingsAsync()
+            Me.WebApiClient.SetCurrentSettings(Me.Settings)
+            Dim key = If(Me.DataService.LicenseKey, String.Empty).Split("-"c)
+            If key.Length = 3 Then
+                Me.LicenseKey1 = key(0)
+                Me.LicenseKey2 = key(1)
+                Me.LicenseKey3 = key(2)
+            End If
+            For Each folder In Me.DataService.DefaultRootFolder
+                Me.RootFolders.Add(New RootFolderName With {.Name = folder})
+            Next
+            AddHandler Me.Settings.PropertyChanged, Sub(s, e) Me.HasChanges = True
+            Me.HasChanges = False
+            OnPropertyChanged(NameOf(Settings))
+            OnPropertyChanged(NameOf(IsConnected))
+        Catch ex As Exception
+            onInitializeError?.Invoke(ex)
+        Finally
+            Me.IsBusy = False
+        End Try
+    End Sub
+
+    Public ReadOnly Property MessageService As IMessageService
+    Public ReadOnly Property DataService As IOnBoardingDataService
+    Public ReadOnly Property WebApiClient As IWebApiClient
+
+    Public ReadOnly Property Settings As ConfigurationSettings
+        Get
+            Return Me.DataService.Settings
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True while the stored settings have maxx switched on.
+    ''' </summary>
+    Public ReadOnly Property IsConnected As Boolean
+        Get
+            Return Me.Settings IsNot Nothing AndAlso Me.Settings.MaxxIsActivated
+        End Get
+    End Property
+
+    Public Property HasChanges As Boolean
+        Get
+            Return _hasChanges
+        End Get
+        Set(value As Boolean)
+            SetProperty(_hasChanges, value)
+        End Set
+    End Property
+
+    Public Property StepIndex As Integer
+        Get
+            Return _stepIndex
+        End Get
+        Set(value As Integer)
+            SetProperty(_stepIndex, value)
+        End Set
+    End Property
+
+    Public Property LicenseKey1 As String
+        Get
+            Return _licenseKey1
+        End Get
+        Set(value As String)
+            If SetProperty(_licenseKey1, value) Then Me.HasChanges = True
+        End Set
+    End Property
+
+    Public Property LicenseKey2 As String
+        Get
+            Return _licenseKey2
+        End Get
+        Set(value As String)
+            If SetProperty(_licenseKey2, value) Then Me.HasChanges = True
+        End Set
+    End Property
+
+    Public Property LicenseKey3 As String
+        Get
+            Return _licenseKey3
+        End Get
+        Set(value As String)
+            If SetProperty(_licenseKey3, value) Then Me.HasChanges = True
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The three parts of six characters, joined by dashes.
+    ''' </summary>
+    Public ReadOnly Property LicenseKey As String
+        Get
+            Return String.Join("-", Me.LicenseKey1, Me.LicenseKey2, Me.LicenseKey3)
+        End Get
+    End Property
+
+    Public ReadOnly Property DocumentLibraryNames As New ObservableCollection(Of String)
+    Public ReadOnly Property RootFolders As New ObservableCollection(Of RootFolderName)
+
+    Public Sub StepBack()
+        If Me.StepIndex > 0 Then Me.StepIndex -= 1
+    End Sub
+
+    ''' <summary>
+    ''' Step 0 to 1: the site is checked and registered with the licence key, then its libraries are read.
+    ''' </summary>
+    Public Async Function StepForwardAsync() As Task
+        If Me.StepIndex <> 0 Then Return
+        If {Me.LicenseKey1, Me.LicenseKey2, Me.LicenseKey3}.Any(Function(k) k Is Nothing OrElse k.Trim().Length <> 6) Then
+            Throw New MIVETIAException("Bitte geben Sie den Lizenzschlüssel vollständig ein (3 x 6 Zeichen).")
+        End If
+        If String.IsNullOrWhiteSpace(Me.Settings.SharePointURL) Then Throw New MIVETIAException("Bitte geben Sie die SharePoint-Adresse ein.")
+        Try
+            Me.IsBusy = True
+            Me.WebApiClient.SetCurrentSettings(Me.Settings)
+            If Not Await Me.WebApiClient.CheckConnectionAvailabilityAsync(Me.Settings.SharePointURL, Me.LicenseKey) Then
+                Throw New MIVETIAException("Die Verbindung ist mit diesem Lizenzschlüssel nicht verfügbar.")
+            End If
+            Await Me.WebApiClient.RegisterConnectionAsync(Me.Settings.SharePointURL, Me.LicenseKey)
+            Me.DocumentLibraryNames.Clear()
+            For Each name In Await Me.WebApiClient.GetDocumentLibraryNamesAsync()
+                Me.DocumentLibraryNames.Add(name)
+            Next
+            Me.StepIndex = 1
+        Finally
+            Me.IsBusy = False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Switches maxx on and stores the settings with the licence key.
+    ''' </summary>
+    Public Async Function CompleteOnBoardingAsync() As Task
+        If String.IsNullOrWhiteSpace(Me.Settings.DocumentLibraryName) Then Throw New MIVETIAException("Bitte wählen Sie eine Bibliothek.")
+        Me.Settings.MaxxIsActivated = True
+        Await Me.DataService.SaveSettingsCompleteAsync(Me.LicenseKey)
+        Me.HasChanges = False
+        OnPropertyChanged(NameOf(IsConnected))
+    End Function
+
+    ''' <summary>
+    ''' Nothing while no connection exists.
+    ''' </summary>
+    Public Function CreateDisconnectViewModel() As DisconnectViewModel
+        If Not Me.IsConnected Then Return Nothing
+        Return New DisconnectViewModel(Me)
+    End Function
+
+    Friend Sub OnDisconnected()
+        Me.StepIndex = 0
+        Me.HasChanges = False
+        OnPropertyChanged(NameOf(IsConnected))
+    End Sub
+End Class
+
+''' <summary>
+''' One editable root folder name of the wizard's folder list.
+''' </summary>
+Public Class RootFolderName
+    Public Property Name As String
+End Class
+
+''' <summary>
+''' Removes the site's connection with the stored licence and switches maxx off.
+''' </summary>
+Public Class DisconnectViewModel
+    Inherits ViewModelBase
+
+    Private ReadOnly _onBoarding As OnBoardingViewModel
+
+    Friend Sub New(onBoarding As OnBoardingViewModel)
+        _onBoarding = onBoarding
+    End Sub
+
+    Public ReadOnly Property SharePointURL As String
+        Get
+            Return _onBoarding.Settings.SharePointURL
+        End Get
+    End Property
+
+    Public Async Function DisconnectAsync() As Task
+        Try
+            Me.IsBusy = True
+            Await _onBoarding.WebApiClient.UnregisterConnectionAsync(_onBoarding.Settings.SharePointURL, _onBoarding.DataService.LicenseKey)
+            _onBoarding.Settings.MaxxIsActivated = False
+            Await _onBoarding.DataService.SaveSettingsDisconnectAsync()
+            _onBoarding.OnDisconnected()
+        Finally
+            Me.IsBusy = False
+        End Try
+    End Function
+End Class
+End Namespace
