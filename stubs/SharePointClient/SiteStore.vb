@@ -230,7 +230,7 @@ Namespace Global.MaxxStubs.SharePoint
             Dim lockStream As FileStream = Nothing
             Do
                 Try
-                    lockStream = New FileStream(lockPath, FileMode.CreateNew, FileAccess.Write, FileShare.None, 1, FileOptions.DeleteOnClose)
+                    lockStream = New FileStream(lockPath, FileMode.CreateNew, FileAccess.Write, FileShare.Delete)
                 Catch ex As IOException
                     ' A lock older than ten seconds was left by a process that ended.
                     waited += 1
@@ -249,8 +249,9 @@ Namespace Global.MaxxStubs.SharePoint
                 IO.File.WriteAllText(path, JsonConvert.SerializeObject(site))
                 Return result
             Finally
+                ' Deleted while still held, so no other holder's lock file is ever removed.
+                IO.File.Delete(lockPath)
                 lockStream.Dispose()
-                If IO.File.Exists(lockPath) Then IO.File.Delete(lockPath)
             End Try
         End Function
 

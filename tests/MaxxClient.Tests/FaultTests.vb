@@ -1,3 +1,4 @@
+Imports System.ComponentModel.DataAnnotations
 Imports MIVETIA.MaxxClient.List.Kontakt
 Imports MIVETIA.MaxxClient.List.Produkt
 
@@ -40,6 +41,19 @@ Public Class FaultTests
         Dim produkte = Await ProduktLibrary.CreateProduktLibraryAsync(client)
         Dim produkt = Await produkte.AddListItemAsync(New ProduktInfo With {.Title = "Mutter", .FaktArtikelId = 8})
         Assert.Equal(produkt.Id, (Await produkte.GetOrCreateListItemAsync(New ProduktInfo With {.Title = "Mutter", .WorxxProduktId = 99, .FaktArtikelId = 8})).Id)
+    End Function
+
+    <Fact>
+    Public Async Function QueryValidationRejectsAnInvertedPeriodAndAnEmptyInbox() As Task
+        Dim api = NewSite()
+        Dim query = (Await OpenLibraryAsync(api, SignIn(api))).CreateQuery()
+        query.CreatedFrom = Date.Today
+        query.CreatedTo = Date.Today.AddDays(-1)
+        Assert.Equal("Zeitraum ungültig.", Assert.Throws(Of ValidationException)(Sub() query.ValidateObject()).Message)
+        query.CreatedTo = Nothing
+        query.ValidateObject()
+        query.SetMaxxBoxxParameterValues(New Boxx.MaxxBoxxSetting)
+        Assert.Throws(Of ValidationException)(Sub() query.ValidateObject())
     End Function
 
     <Fact>

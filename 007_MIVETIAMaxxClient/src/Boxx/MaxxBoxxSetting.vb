@@ -1,3 +1,4 @@
+Imports System.Runtime.Serialization
 Imports Newtonsoft.Json
 Imports MIVETIA.MaxxClient.Document.Query
 
@@ -7,9 +8,11 @@ Namespace Boxx
     ''' only current or also forwarded documents count, which state marks a document finished and whether new
     ''' documents are notified. Kept as a JSON string in the user settings (IUserSettingsDocumentList).
     ''' </summary>
+    <DataContract>
     Public Class MaxxBoxxSetting
         Inherits ObjectBase
 
+        <DataMember>
         Public Property ParameterValuesAssignedTo As List(Of Guid)
             Get
                 Return _parameterValuesAssignedTo
@@ -20,6 +23,7 @@ Namespace Boxx
         End Property
         Private _parameterValuesAssignedTo As New List(Of Guid)
 
+        <DataMember>
         Public Property ParameterValuesState As List(Of String)
             Get
                 Return _parameterValuesState
@@ -30,6 +34,7 @@ Namespace Boxx
         End Property
         Private _parameterValuesState As New List(Of String)
 
+        <DataMember>
         Public Property ParameterValueCurrentDocumentsOnly As Boolean
             Get
                 Return _parameterValueCurrentDocumentsOnly
@@ -40,6 +45,7 @@ Namespace Boxx
         End Property
         Private _parameterValueCurrentDocumentsOnly As Boolean
 
+        <DataMember>
         Public Property ParameterValueForwardedDocuments As Boolean
             Get
                 Return _parameterValueForwardedDocuments
@@ -50,6 +56,7 @@ Namespace Boxx
         End Property
         Private _parameterValueForwardedDocuments As Boolean
 
+        <DataMember>
         Public Property StateFinished As String
             Get
                 Return _stateFinished
@@ -60,6 +67,7 @@ Namespace Boxx
         End Property
         Private _stateFinished As String
 
+        <DataMember>
         Public Property NotificationIsEnabled As Boolean
             Get
                 Return _notificationIsEnabled
@@ -75,8 +83,7 @@ Namespace Boxx
         End Function
 
         Public Function ToJsonString() As String
-            Return JsonConvert.SerializeObject(New With {ParameterValuesAssignedTo, ParameterValuesState, ParameterValueCurrentDocumentsOnly,
-                                                         ParameterValueForwardedDocuments, StateFinished, NotificationIsEnabled})
+            Return JsonConvert.SerializeObject(Me)
         End Function
 
         ''' <summary>

@@ -16,6 +16,7 @@ Namespace Query
 
 #Region "IQueryDefinitionBase"
 
+        <CustomValidation(GetType(QueryDefinitionBase), "CreatedDateValidiation")>
         Public Property CreatedFrom As Date? Implements IQueryDefinitionBase.CreatedFrom
             Get
                 Return _createdFrom
@@ -30,6 +31,7 @@ Namespace Query
         End Property
         Private _createdFrom As Date?
 
+        <CustomValidation(GetType(QueryDefinitionBase), "CreatedDateValidiation")>
         Public Property CreatedTo As Date? Implements IQueryDefinitionBase.CreatedTo
             Get
                 Return _createdTo
@@ -53,6 +55,7 @@ Namespace Query
         End Property
         Private _createdBy As String
 
+        <CustomValidation(GetType(QueryDefinitionBase), "ModifiedDateValidiation")>
         Public Property ModifiedFrom As Date? Implements IQueryDefinitionBase.ModifiedFrom
             Get
                 Return _modifiedFrom
@@ -66,6 +69,7 @@ Namespace Query
         End Property
         Private _modifiedFrom As Date?
 
+        <CustomValidation(GetType(QueryDefinitionBase), "ModifiedDateValidiation")>
         Public Property ModifiedTo As Date? Implements IQueryDefinitionBase.ModifiedTo
             Get
                 Return _modifiedTo

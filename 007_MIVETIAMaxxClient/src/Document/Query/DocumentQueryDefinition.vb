@@ -1484,6 +1484,7 @@ Namespace Document.Query
 		''' Each date setter also notifies the other date, so the pair validation is evaluated again
 		''' for both fields.
 		''' </summary>
+		<CustomValidation(GetType(DocumentQueryDefinition), "DocumentDateValidiation")>
 		Public Property DocumentDateFrom As Date? Implements IDocumentQueryDefinition.DocumentDateFrom
 			Get
 				Return _documentDateFrom
@@ -1494,6 +1495,7 @@ Namespace Document.Query
 		End Property
 		Private _documentDateFrom As Date?
 
+		<CustomValidation(GetType(DocumentQueryDefinition), "DocumentDateValidiation")>
 		Public Property DocumentDateTo As Date? Implements IDocumentQueryDefinition.DocumentDateTo
 
 			Get
@@ -1505,6 +1507,7 @@ Namespace Document.Query
 		End Property
 		Private _documentDateTo As Date?
 
+		<CustomValidation(GetType(DocumentQueryDefinition), "FileNameValidiation")>
 		Public Property FileName As String Implements IDocumentQueryDefinition.FileName
 			Get
 				Return _fileName
@@ -1515,6 +1518,7 @@ Namespace Document.Query
 		End Property
 		Private _fileName As String = Nothing
 
+		<CustomValidation(GetType(DocumentQueryDefinition), "FileExtensionValidiation")>
 		Public Property FileExtension As String Implements IDocumentQueryDefinition.FileExtension
 			Get
 				Return _fileExtension
@@ -1543,6 +1547,7 @@ Namespace Document.Query
 #Region "State"
 
 		Private ReadOnly Property StateCollection As New Collection(Of StateChoiceItem)
+		<CustomValidation(GetType(DocumentQueryDefinition), "StateValidiation")>
 		Public ReadOnly Property State As IMehrfachZuordnungCollection(Of StateChoiceItem) Implements IDocumentQueryDefinition.State
 			Get
 				Return _state
@@ -1696,6 +1701,7 @@ Namespace Document.Query
 
 #Region "Assigned To"
 		Private ReadOnly Property AssignedToCollection As New Collection(Of AssignedToChoiceItem)
+		<CustomValidation(GetType(DocumentQueryDefinition), "AssignedToValidiation")>
 		Public ReadOnly Property AssignedTo As IMehrfachZuordnungCollection(Of AssignedToChoiceItem) Implements IDocumentQueryDefinition.AssignedTo
 			Get
 				Return _assignedTo
