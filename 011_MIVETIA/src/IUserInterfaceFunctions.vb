@@ -33,13 +33,13 @@ Public Interface IUserInterfaceFunctions
 
     Function ShowMessageBoxError(messageBoxText As String) As Boolean
 
-    Function ShowMessageBoxError(messageBoxText As String, FocusElement As FrameworkElement) As Boolean
+    Function ShowMessageBoxError(messageBoxText As String, FocusElement As Object) As Boolean
 
     Function ShowMessageBoxOKCancel(messageBoxText As String) As Boolean
 
     Function ShowMessageBox(messageBoxText As String, messageBoxButton As MessageBoxButton, messageBoxImage As MessageBoxIcon) As Boolean
 
-    Function ShowMessageBox(messageBoxText As String, messageBoxButton As MessageBoxButton, messageBoxImage As MessageBoxIcon, FocusedElement As FrameworkElement) As Boolean
+    Function ShowMessageBox(messageBoxText As String, messageBoxButton As MessageBoxButton, messageBoxImage As MessageBoxIcon, FocusedElement As Object) As Boolean
 
     Function ShowMessageBoxInfo(messageBoxText As String) As Boolean
 

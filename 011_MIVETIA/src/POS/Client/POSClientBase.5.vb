@@ -57,9 +57,7 @@ Namespace POS.Client
             _objBenutzerFunktionsButtons.AddRange(LoadBenutzerFunktionsButtons())
             NavigationsButtonsLaden()
             _objTagesabschluss = New Tagesabschluss(Me)
-            _objWechselGeld = New WechselGeld(Me)
             _objBarEinlageEntnahme = New BarEinlageEntnahme(Me)
-            _objAusgabeWertgutschein = New AusgabeWertgutschein(Me)
             _objOptionen = New OptionenSteuerung(Me)
             If EinstellungenKassa.EinstellungenKellnerSchluessel IsNot Nothing AndAlso EinstellungenKassa.KellnerSchluesselVerwenden Then
                 _objKeyManager = New LogOnKeyManager(Me)
@@ -97,7 +95,7 @@ Namespace POS.Client
         ''' <summary>
         ''' Hands a job to the host (receipt writes, prints, drawer, terminal).
         ''' </summary>
-        Protected Friend MustOverride Sub SendEventData(DataType As EventDataType, Data As Object)
+        Protected Friend MustOverride Sub OnSendEventData(DataType As EventDataType, Data As Object)
         Public MustOverride Sub WritePOSLog(Text As String)
 
 #End Region
@@ -149,8 +147,12 @@ Namespace POS.Client
             End Get
         End Property
 
+        ''' <summary>
+        ''' Made on first use (its screen values are WPF types).
+        ''' </summary>
         Public ReadOnly Property WechselGeld As WechselGeld
             Get
+                If _objWechselGeld Is Nothing Then _objWechselGeld = New WechselGeld(Me)
                 Return _objWechselGeld
             End Get
         End Property
@@ -163,6 +165,7 @@ Namespace POS.Client
 
         Public ReadOnly Property AusgabeWertgutschein As AusgabeWertgutschein
             Get
+                If _objAusgabeWertgutschein Is Nothing Then _objAusgabeWertgutschein = New AusgabeWertgutschein(Me)
                 Return _objAusgabeWertgutschein
             End Get
         End Property
@@ -215,7 +218,7 @@ Namespace POS.Client
             End Get
             Set(value As IVerkaeufer)
                 If SetProperty(_objVerkaeufer, value) Then
-                    SendEventData(EventDataType.VerkaueferChanged, value?.ID)
+                    OnSendEventData(EventDataType.VerkaueferChanged, value?.ID)
                     SetButtonsEnabled()
                 End If
             End Set
@@ -240,7 +243,7 @@ Namespace POS.Client
         ''' The log-on dialog (or the key) is done: without a seller nothing may be booked.
         ''' </summary>
         Public Sub LogOnDialogClosed(abgebrochen As Boolean)
-            SendEventData(EventDataType.LogonDialogClosed, Not abgebrochen)
+            OnSendEventData(EventDataType.LogonDialogClosed, Not abgebrochen)
             If abgebrochen AndAlso Verkaeufer Is Nothing Then Schliessen(ExitMode.KassaSchliessen)
             SetButtonsEnabled()
         End Sub
@@ -264,7 +267,7 @@ Namespace POS.Client
         Public Event ShowKassaSperre As Action
 
         Public Sub KassaSperren()
-            SendEventData(EventDataType.KassaSperren, Verkaeufer?.ID)
+            OnSendEventData(EventDataType.KassaSperren, Verkaeufer?.ID)
             RaiseEvent ShowKassaSperre()
         End Sub
 
@@ -313,6 +316,8 @@ Namespace POS.Client
                 If SetProperty(_booAdminModus, value) Then OnAdminModusChanged()
             End Set
         End Property
+
+        Public ReadOnly Property Sicherheitseinrichtung As ISicherheitseinrichtung = New Sicherheitseinrichtung(Me)
 
         Public Property BasicKassa As Boolean
         Public Property ErweitertesModul As Boolean
@@ -370,12 +375,12 @@ Namespace POS.Client
         End Sub
 
         Public Sub ShowSettings()
-            SendEventData(EventDataType.ShowSettings, Nothing)
+            OnSendEventData(EventDataType.ShowSettings, Nothing)
         End Sub
 
         Public Sub Schliessen(Mode As ExitMode)
             _objKeyManager?.ClosePort()
-            SendEventData(EventDataType.FensterSchliessen, CInt(Mode))
+            OnSendEventData(EventDataType.FensterSchliessen, CInt(Mode))
         End Sub
 
 #End Region
@@ -393,7 +398,7 @@ Namespace POS.Client
                 Return _strEingabeText
             End Get
             Set(value As String)
-                SetProperty(_strEingabeText, If(value, String.Empty))
+                If SetProperty(_strEingabeText, If(value, String.Empty)) Then RaiseEvent EingabeTextRefreshed(Me, EventArgs.Empty)
             End Set
         End Property
 
@@ -426,6 +431,40 @@ Namespace POS.Client
                 Return _enmAktuelleEingabeFunktion
             End Get
         End Property
+
+        Public Event EingabeTextRefreshed As EventHandler
+
+        ''' <summary>
+        ''' In the closing and in the value inputs the next key replaces the whole text.
+        ''' </summary>
+        Public ReadOnly Property SelectFullText As Boolean
+            Get
+                Return Abschluss OrElse AktuelleEingabeFunktion <> FunktionsType.ProduktEingeben
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' True when the typed character is refused: number inputs take digits, one decimal
+        ''' separator and a leading minus; product and text inputs take everything.
+        ''' </summary>
+        Public Function HandledKey(Zeichen As String) As Boolean
+            Select Case AktuelleEingabeFunktion
+                Case FunktionsType.ProduktEingeben, FunktionsType.TextEingeben, FunktionsType.KeyboardAnzeigen
+                    Return False
+            End Select
+            Return HandledKeyWithoutFunktion(Zeichen)
+        End Function
+
+        Public Function HandledKeyWithoutFunktion(Zeichen As String) As Boolean
+            If String.IsNullOrEmpty(Zeichen) Then Return False
+            If Zeichen = "-" Then Return EingabeText.Contains("-")
+            If Zeichen = "," OrElse Zeichen = "." Then Return EingabeText.Contains(",") OrElse EingabeText.Contains(".")
+            Return Not Zeichen.All(AddressOf Char.IsDigit)
+        End Function
+
+        Public Function HandleKeyInteger(Zeichen As String) As Boolean
+            Return Not String.IsNullOrEmpty(Zeichen) AndAlso Not Zeichen.All(AddressOf Char.IsDigit)
+        End Function
 
         Public Sub RaiseEventSetFocusEingabeText()
             RaiseEvent SetFocusEingabeText(Me, EventArgs.Empty)
@@ -592,7 +631,7 @@ Namespace POS.Client
             EingabeText = String.Empty
             AktuelleEingabeFunktion = FunktionsType.ProduktEingeben
             AktuellePosition = Platzhalter()
-            SendEventData(EventDataType.NeuerBarverkauf, Nothing)
+            OnSendEventData(EventDataType.NeuerBarverkauf, Nothing)
             RaiseEvent OnNeuerBeleg(Me, EventArgs.Empty)
             SetButtonsEnabled()
         End Sub
@@ -657,7 +696,7 @@ Namespace POS.Client
             Position.Menge = Menge
             Position.Preis = Button.Preis
             Position.PreisVorhanden = True
-            SendEventData(EventDataType.ProduktAuswaehlen, Position)
+            OnSendEventData(EventDataType.ProduktAuswaehlen, Position)
             PositionAbschliessen()
             Await Task.FromResult(0)
         End Function
@@ -697,13 +736,13 @@ Namespace POS.Client
             BelegBerechnen()
             AktuellePosition = Eingabe
             AktuelleEingabeFunktion = FunktionsType.ProduktEingeben
-            SendEventData(EventDataType.PositionAbschliessen, Neu)
+            OnSendEventData(EventDataType.PositionAbschliessen, Neu)
             SetButtonsEnabled()
         End Sub
 
         Public Sub OnPositionChanged(Position As IPOSPosition)
             BelegBerechnen()
-            SendEventData(EventDataType.PositionChanged, Position)
+            OnSendEventData(EventDataType.PositionChanged, Position)
             OnPropertyChanged(NameOf(AktuellePosition))
         End Sub
 
@@ -712,7 +751,7 @@ Namespace POS.Client
             Beleg.RemovePosition(Position)
             BelegBerechnen()
             AktuellePosition = Platzhalter()
-            SendEventData(EventDataType.PositionLoeschen, Position)
+            OnSendEventData(EventDataType.PositionLoeschen, Position)
             SetButtonsEnabled()
         End Sub
 
@@ -725,7 +764,7 @@ Namespace POS.Client
             If plus Then Position.Menge += 1D
             If minus Then Position.Menge -= 1D
             BelegBerechnen()
-            SendEventData(EventDataType.MengePlusMinus, Position)
+            OnSendEventData(EventDataType.MengePlusMinus, Position)
         End Sub
 
         Public Sub SelectNextPosition()
@@ -748,7 +787,7 @@ Namespace POS.Client
         End Property
 
         Public Sub KontoGewaehlt(ID As Long)
-            SendEventData(EventDataType.KontoGewaehlt, ID)
+            OnSendEventData(EventDataType.KontoGewaehlt, ID)
         End Sub
 
         Public Sub SelectedKontoUebernehmen()
@@ -779,7 +818,7 @@ Namespace POS.Client
         End Sub
 
         Public Sub OnBelegAbschlussChanged()
-            SendEventData(EventDataType.BelegAbschlussChanged, Beleg)
+            OnSendEventData(EventDataType.BelegAbschlussChanged, Beleg)
         End Sub
 
 #End Region
@@ -886,7 +925,7 @@ Namespace POS.Client
             SetAktuellesZahlungsmittel(Zahlungsmittel)
             If Zahlungsmittel.Type = ZahlungsmittelType.PaymentTerminal Then
                 BankomatTerminal.StartTimer()
-                SendEventData(EventDataType.ButtonBankomatZahlungStarten, Beleg.OffenerBetrag)
+                OnSendEventData(EventDataType.ButtonBankomatZahlungStarten, Beleg.OffenerBetrag)
                 Exit Sub
             End If
             If EingabeText <> String.Empty Then EingabeZahlungUebernehmen()
@@ -950,11 +989,11 @@ Namespace POS.Client
         ''' </summary>
         Public Sub ButtonBankomatTerminal(Button As Integer)
             BankomatTerminal.Aktiv = Button <> BankomatTerminal.CancelButton OrElse BankomatTerminal.Aktiv
-            SendEventData(EventDataType.ButtonBankomatTerminal, Button)
+            OnSendEventData(EventDataType.ButtonBankomatTerminal, Button)
         End Sub
 
         Public Sub BankomatStornoStarten()
-            SendEventData(EventDataType.ButtonBankomatStornoStarten, GetSummeKarte())
+            OnSendEventData(EventDataType.ButtonBankomatStornoStarten, GetSummeKarte())
         End Sub
 
         ''' <summary>
@@ -1012,7 +1051,7 @@ Namespace POS.Client
             PositionAbschliessen()
             _booAbschlussWertgutschein = (Art = ArtAbschluss.WertgutscheinAbschluss)
             Abschluss = True
-            SendEventData(EventDataType.AbschlussAnzeigen, CInt(Art))
+            OnSendEventData(EventDataType.AbschlussAnzeigen, CInt(Art))
             If Art = ArtAbschluss.SchnellAbschluss Then BonAbschlussFertigstellen(Art)
         End Sub
 
@@ -1025,7 +1064,7 @@ Namespace POS.Client
                 NeuerBarverkauf()
                 Beleg.BelegInfo = "Nullbeleg"
             End If
-            SendEventData(EventDataType.BelegAbschliessen, New BelegAbschlussDaten With {
+            OnSendEventData(EventDataType.BelegAbschliessen, New BelegAbschlussDaten With {
                 .Beleg = Beleg, .Art = Art, .Nullbeleg = Nullbeleg, .Kunde = Kunde, .Verkaeufer = Verkaeufer,
                 .Belegart = If(SelectedBelegArt_AbschlussAuswahl Is Nothing, BelegArtType.Rechnung, SelectedBelegArt_AbschlussAuswahl.BelegArtType),
                 .Tagesdatum = Tagesdatum})
@@ -1035,15 +1074,15 @@ Namespace POS.Client
         End Sub
 
         Public Sub ZweitschriftDrucken()
-            SendEventData(EventDataType.ZweitschriftDrucken, Beleg)
+            OnSendEventData(EventDataType.ZweitschriftDrucken, Beleg)
         End Sub
 
         Public Sub LadeOffnen()
-            SendEventData(EventDataType.LadeOffnen, Nothing)
+            OnSendEventData(EventDataType.LadeOffnen, Nothing)
         End Sub
 
         Public Sub KellnerAusdruck()
-            SendEventData(EventDataType.KellnerAusdruck, Beleg)
+            OnSendEventData(EventDataType.KellnerAusdruck, Beleg)
         End Sub
 
 #End Region
@@ -1058,42 +1097,42 @@ Namespace POS.Client
 
         Public Function BelegWiederholen(Beleg As IPOSBelegInfo) As Task
             Bon_Wiederholung = True
-            SendEventData(EventDataType.BelegWiederholen, Beleg.BelegID)
+            OnSendEventData(EventDataType.BelegWiederholen, Beleg.BelegID)
             Return Task.FromResult(0)
         End Function
 
         Public Function BelegStornieren(BelegID As Long) As Task
-            SendEventData(EventDataType.BelegStornieren, BelegID)
+            OnSendEventData(EventDataType.BelegStornieren, BelegID)
             Return Task.FromResult(0)
         End Function
 
         Public Function LieferscheineAbrechnen(BelegIDs As IEnumerable(Of Long)) As Task
             Bon_aus_Lieferschein = True
-            SendEventData(EventDataType.LieferscheineAbrechnen, BelegIDs.ToArray())
+            OnSendEventData(EventDataType.LieferscheineAbrechnen, BelegIDs.ToArray())
             Return Task.FromResult(0)
         End Function
 
         Public Sub BelegNachdruck(Beleg As IPOSBelegInfo)
             Select Case CType(Beleg.Kennzeichen, POSBelegKennzeichen)
                 Case POSBelegKennzeichen.Wertgutschein
-                    SendEventData(EventDataType.AusgabeWertgutscheinNachdruck, Beleg.BelegID)
+                    OnSendEventData(EventDataType.AusgabeWertgutscheinNachdruck, Beleg.BelegID)
                 Case POSBelegKennzeichen.None
-                    SendEventData(EventDataType.ZweitschriftDrucken, Beleg.BelegID)
+                    OnSendEventData(EventDataType.ZweitschriftDrucken, Beleg.BelegID)
                 Case Else
-                    SendEventData(EventDataType.BarEinlageEntnahmeNachdruck, Beleg.BelegID)
+                    OnSendEventData(EventDataType.BarEinlageEntnahmeNachdruck, Beleg.BelegID)
             End Select
         End Sub
 
         Public Function Schnellparken(Verkaeufer As IVerkaeufer) As Task
             PositionAbschliessen()
             If Beleg.AnzahlPositionen = 0 Then Return Task.FromResult(0)
-            SendEventData(EventDataType.Schnellparken, New ParkDaten With {.Beleg = Beleg, .Verkaeufer = Verkaeufer, .Kunde = Kunde})
+            OnSendEventData(EventDataType.Schnellparken, New ParkDaten With {.Beleg = Beleg, .Verkaeufer = Verkaeufer, .Kunde = Kunde})
             NeuerBarverkauf()
             Return Task.FromResult(0)
         End Function
 
         Public Sub GeparktePositionenLoeschen()
-            SendEventData(EventDataType.GeparktePositionenLoeschen, ParkFunktion.AktuellerBon?.ID)
+            OnSendEventData(EventDataType.GeparktePositionenLoeschen, ParkFunktion.AktuellerBon?.ID)
         End Sub
 
         ''' <summary>
@@ -1114,11 +1153,11 @@ Namespace POS.Client
                         CacheContainer.UIFunctions.ShowMessageBoxError("Dieser Tag wurde bereits abgeschlossen.")
                         Exit Sub
                     End If
-                    SendEventData(EventDataType.Tagesabschluss, New TagesabschlussDaten With {.Tagesdatum = Tagesdatum,
+                    OnSendEventData(EventDataType.Tagesabschluss, New TagesabschlussDaten With {.Tagesdatum = Tagesdatum,
                         .SollKassastand = Tagesabschluss.SollKassastand, .IstKassastand = Tagesabschluss.IstKassastand, .Verkaeufer = Verkaeufer})
                     TagAbgeschlossen = True
                 Case ArtTagesabschluss.JournalDrucken
-                    SendEventData(EventDataType.Tagesabschluss, Tagesabschluss.JournalKassastand.ToList())
+                    OnSendEventData(EventDataType.Tagesabschluss, Tagesabschluss.JournalKassastand.ToList())
                 Case ArtTagesabschluss.Schliessen
                     Tagesabschluss.Anzeigen = False
             End Select
@@ -1128,7 +1167,7 @@ Namespace POS.Client
             Select Case Context
                 Case OptionContext.Anzeigen : WechselGeld.Anzeigen = True
                 Case OptionContext.Speichern, OptionContext.SpeichernDrucken
-                    SendEventData(EventDataType.WechselGeld, WechselGeld.Betrag)
+                    OnSendEventData(EventDataType.WechselGeld, WechselGeld.Betrag)
                     WechselGeld.Anzeigen = False
                 Case Else : WechselGeld.Anzeigen = False
             End Select
@@ -1142,7 +1181,7 @@ Namespace POS.Client
                         CacheContainer.UIFunctions.ShowMessageBoxError("Dieser Tag wurde bereits abgeschlossen.")
                         Exit Sub
                     End If
-                    SendEventData(If(BarEinlageEntnahme.Bon_Wiederholung, EventDataType.BarEinlageEntnahmeWiederholen, EventDataType.BarEinlageEntnahme),
+                    OnSendEventData(If(BarEinlageEntnahme.Bon_Wiederholung, EventDataType.BarEinlageEntnahmeWiederholen, EventDataType.BarEinlageEntnahme),
                                   New BarbewegungDaten With {.ArtBetrag = BarEinlageEntnahme.ArtBetrag, .Betrag = BarEinlageEntnahme.Betrag,
                                   .Text = BarEinlageEntnahme.Text, .Drucken = (Context = OptionContext.SpeichernDrucken), .Tagesdatum = Tagesdatum})
                     BarEinlageEntnahme.Anzeigen = False
@@ -1154,7 +1193,7 @@ Namespace POS.Client
             Select Case Context
                 Case OptionContext.Anzeigen : AusgabeWertgutschein.Anzeigen = True
                 Case OptionContext.Speichern, OptionContext.SpeichernDrucken
-                    SendEventData(If(AusgabeWertgutschein.Bon_Wiederholung, EventDataType.AusgabeWertgutscheinWiederholen, EventDataType.AusgabeWertgutschein),
+                    OnSendEventData(If(AusgabeWertgutschein.Bon_Wiederholung, EventDataType.AusgabeWertgutscheinWiederholen, EventDataType.AusgabeWertgutschein),
                                   New BarbewegungDaten With {.Betrag = AusgabeWertgutschein.Betrag, .Anzahl = AusgabeWertgutschein.Anzahl,
                                   .Drucken = (Context = OptionContext.SpeichernDrucken), .Tagesdatum = Tagesdatum})
                     AusgabeWertgutschein.Anzeigen = False

@@ -295,11 +295,11 @@ Namespace POS.Client
                     _objPOSClient.Wiederaufnahme = True
                     _objPOSClient.BelegBerechnen()
                     _objPOSClient.AktuellePosition = _objPOSClient.Platzhalter()
-                    _objPOSClient.SendEventData(Fakt32.Client.EventDataType.GeparktePositionenLoeschen, SelectedBons.Select(Function(b) b.ID).ToArray())
+                    _objPOSClient.OnSendEventData(Fakt32.Client.EventDataType.GeparktePositionenLoeschen, SelectedBons.Select(Function(b) b.ID).ToArray())
                 Else
                     If _objPOSClient.Beleg.AnzahlPositionen = 0 Then Exit Sub
                     If AktuellerBon Is Nothing Then AktuellerBon = GeparkterBon.CreateNeuenFreiDefinierbarenBon(_objPOSClient.Kunde?.Name)
-                    _objPOSClient.SendEventData(Fakt32.Client.EventDataType.PositionenParken, New ParkDaten With {
+                    _objPOSClient.OnSendEventData(Fakt32.Client.EventDataType.PositionenParken, New ParkDaten With {
                         .Beleg = _objPOSClient.Beleg, .Bon = AktuellerBon, .Verkaeufer = _objPOSClient.Verkaeufer, .Kunde = _objPOSClient.Kunde})
                     _objPOSClient.NeuerBarverkauf()
                 End If
@@ -333,7 +333,7 @@ Namespace POS.Client
             ''' </summary>
             Public Sub UmparkenFertigstellen(OK As Boolean)
                 If OK AndAlso AktuellerBon IsNot Nothing AndAlso UmparkenSelectedBon IsNot Nothing Then
-                    _objPOSClient.SendEventData(Fakt32.Client.EventDataType.PositionenParken, New ParkDaten With {.Bon = AktuellerBon, .UmparkenNach = UmparkenSelectedBon, .Verkaeufer = _objPOSClient.Verkaeufer})
+                    _objPOSClient.OnSendEventData(Fakt32.Client.EventDataType.PositionenParken, New ParkDaten With {.Bon = AktuellerBon, .UmparkenNach = UmparkenSelectedBon, .Verkaeufer = _objPOSClient.Verkaeufer})
                 End If
                 UmparkenAnzeigen = False
             End Sub

@@ -43,7 +43,7 @@ Namespace POS.Touch
         ''' </summary>
         Private _enuMessageBoxFunction As IUserInterfaceFunctions.MessageBoxFocus = IUserInterfaceFunctions.MessageBoxFocus.No
 
-        Function ShowMessageBox(messageBoxText As String, messageBoxButton As IUserInterfaceFunctions.MessageBoxButton, messageBoxImage As IUserInterfaceFunctions.MessageBoxIcon, FocusedElement As FrameworkElement) As Boolean Implements IUserInterfaceFunctions.ShowMessageBox
+        Function ShowMessageBox(messageBoxText As String, messageBoxButton As IUserInterfaceFunctions.MessageBoxButton, messageBoxImage As IUserInterfaceFunctions.MessageBoxIcon, FocusedElement As Object) As Boolean Implements IUserInterfaceFunctions.ShowMessageBox
             Dim _objMessageBox As New MessageBox(messageBoxText, messageBoxButton, messageBoxImage, _enuMessageBoxFunction)
 
             _objMessageBox.Style = CType(_objMessageBox.Resources("WindowStyle"), Style)
@@ -61,7 +61,7 @@ Namespace POS.Touch
             Return Me.ShowMessageBox(messageBoxText, IUserInterfaceFunctions.MessageBoxButton.OK, IUserInterfaceFunctions.MessageBoxIcon.Error)
 
         End Function
-        Function ShowMessageBoxError(messageBoxText As String, FocusElement As FrameworkElement) As Boolean Implements IUserInterfaceFunctions.ShowMessageBoxError
+        Function ShowMessageBoxError(messageBoxText As String, FocusElement As Object) As Boolean Implements IUserInterfaceFunctions.ShowMessageBoxError
             _enuMessageBoxFunction = IUserInterfaceFunctions.MessageBoxFocus.OK
             Return Me.ShowMessageBox(messageBoxText, IUserInterfaceFunctions.MessageBoxButton.OK, IUserInterfaceFunctions.MessageBoxIcon.Error, FocusElement)
         End Function

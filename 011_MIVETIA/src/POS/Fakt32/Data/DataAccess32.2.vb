@@ -416,7 +416,7 @@ Namespace POS.Fakt32.Data
             Using DBV = DatabaseConnection32.CreateDataAccess
                 Dim DtDD = DBV.GetData("SELECT * FROM DiverseDaten WHERE Kennzeichen = 82")
                 For Each Row As DataRow In DtDD.Rows
-                    Dim V = Verkaeufer.Where(Function(b) b.ID = CLng(Row("WertMemo"))).FirstOrDefault
+                    Dim V = Verkaeufer.Where(Function(b) b.ID = CLng(Row("WertLong"))).FirstOrDefault
                     If Not V Is Nothing Then
                         V.KeyCode = CStr(Row("WertMemo"))
                     End If

@@ -71,7 +71,12 @@ Namespace POS.Fakt32.Data
             builder.MultipleActiveResultSets = True
             builder.PersistSecurityInfo = True
             builder.ConnectTimeout = ConnectTimeout
-            _objDBConnection = New System.Data.SqlClient.SqlConnection(builder.ConnectionString)
+            ' The setting MIVETIA_DATABASE=MariaDB puts the same server data on the MariaDB stand-in.
+            If SqlOnMariaDb.MariaDbConnection.IsChosen Then
+                _objDBConnection = New SqlOnMariaDb.MariaDbConnection(SQLServerName, SQLDatabaseName, SQLUserName, SQLUserPassword, ConnectTimeout)
+            Else
+                _objDBConnection = New System.Data.SqlClient.SqlConnection(builder.ConnectionString)
+            End If
             Initialize()
         End Sub
         ''' <summary>
@@ -204,9 +209,17 @@ Namespace POS.Fakt32.Data
                             ' The adapter also accepts the row, so it ends Unchanged. It throws
                             ' DBConcurrencyException on zero affected rows. Other paths leave row
                             ' states for the caller.
-                            Dim da As New SqlDataAdapter
-                            da.InsertCommand = cmd
-                            Result = da.Update(New DataRow() {row})
+                            If TypeOf cmd Is SqlCommand Then
+                                Dim da As New SqlDataAdapter
+                                da.InsertCommand = cmd
+                                Result = da.Update(New DataRow() {row})
+                            Else
+                                ' The stand-in fills the output parameter with the new ID.
+                                Dim IDParam = cmd.Parameters.Cast(Of IDataParameter).First(Function(p) p.Direction = ParameterDirection.Output)
+                                Result = cmd.ExecuteNonQuery
+                                row("ID") = IDParam.Value
+                                row.AcceptChanges()
+                            End If
                         Else
                             Result = cmd.ExecuteNonQuery
                         End If
