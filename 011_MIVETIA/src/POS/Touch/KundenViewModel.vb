@@ -165,6 +165,9 @@ Namespace POS.Touch
         Public Sub New(CurrentClient As MIVETIA.POS.Client.OptionButtonDefinitionClient)
             _objClient = CurrentClient
             Titel = "Optionen verwalten"
+            ' The product-group choice of the button is built from the till's groups.
+            OptionsButton.Warengruppen = CurrentClient.POSClient.WarengruppenAuswahl
+            CurrentClient.OptionsButton.InitializeAdminMode()
 		End Sub
 
 		''' <summary>
