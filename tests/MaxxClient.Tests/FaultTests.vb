@@ -57,6 +57,21 @@ Public Class FaultTests
     End Function
 
     <Fact>
+    Public Async Function RenameInTheLibraryRootSavesNameAndFields() As Task
+        Dim api = NewSite()
+        Dim library = Await OpenLibraryAsync(api, SignIn(api))
+        Await UploadAsync(library, "Scan.txt", "x")
+        Await library.ExecuteQueryAsync()
+        Dim document = library.DocumentItems.Single()
+        document.Name = "Rechnung.txt"
+        document.Comment = "umbenannt"
+        Await document.ExecuteUpdateAsync()
+        Await library.ExecuteQueryAsync()
+        Assert.Equal("Rechnung.txt", library.DocumentItems.Single().Name)
+        Assert.Equal("umbenannt", library.DocumentItems.Single().Comment)
+    End Function
+
+    <Fact>
     Public Async Function ClearTempDataClearsEveryProgramsFolder() As Task
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "rzamaxx", "maxxfibu")
         IO.Directory.CreateDirectory(IO.Path.Combine(folder, "doc"))

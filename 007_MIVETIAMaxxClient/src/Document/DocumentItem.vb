@@ -876,7 +876,7 @@ Public Class DocumentItem
 		SPListItem.File.MoveTo(targetServerRelativeName, MoveOperations.None)
 		Await ListDefinition.Client.Context.ExecuteQueryAsync
 		SetProperty(_url, $"{ListDefinition.Client.ServerUrl}{targetServerRelativeName}", NameOf(Url))
-		SetFolder(FolderItem.Name)
+		SetFolder(If(FolderItem?.Name, String.Empty))
 	End Function
 
 	''' <summary>
