@@ -74,6 +74,7 @@ Namespace ViewModel.Document
 
             _queryViewModel = New QueryViewModel(DocumentListViewModel, Boxx)
             _listViewModel = New ListViewModel(DocumentListViewModel, Boxx)
+            _vorschauViewModel = New VorschauViewModel(DocumentListViewModel)
 
             ' Enter in the search pane refreshes the list through the list view model's
             ' RefreshCommand.
@@ -120,6 +121,7 @@ Namespace ViewModel.Document
 
             Me.ListViewModel.Dispose()
             Me.QueryViewModel.Dispose()
+            Me.VorschauViewModel.Dispose()
 
             'Löschen des Boxx-Dokuments aus der Documentliste,
             'da Boxx-Dokumente nicht in einem anderen Fenster geöffnet werden können
@@ -199,6 +201,13 @@ Namespace ViewModel.Document
         Public ReadOnly Property ListViewModel As ListViewModel
             Get
                 Return _listViewModel
+            End Get
+        End Property
+
+        Dim _vorschauViewModel As VorschauViewModel = Nothing
+        Public ReadOnly Property VorschauViewModel As VorschauViewModel
+            Get
+                Return _vorschauViewModel
             End Get
         End Property
 

@@ -1,0 +1,8 @@
+Namespace View.Document
+    ''' <summary>
+    ''' The list's preview pane (VorschauViewModel).
+    ''' </summary>
+    Public Class VorschauView
+        Inherits MaxxUserControl
+    End Class
+End Namespace
