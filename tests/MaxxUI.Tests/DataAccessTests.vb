@@ -36,14 +36,14 @@ Public Class DataAccessTests
         DataAccess32.StoreMaxxUserSetting("maxxDokumenteListe", settings)
 
         Dim stored = DataAccess32.GetMaxxUserSettings("maxxDokumenteListe")
-        Assert.Equal(120.0, stored.FilterHeight)
-        Assert.Equal(300.0, stored.VorschauWidth)
+        Assert.Equal(120.0, stored.FilterHeight.Value)
+        Assert.Equal(300.0, stored.VorschauWidth.Value)
 
         ' The grid takes the stored columns and widths (DocumentListClientSettings.Initialize).
         Dim grid As New DataGridSetting(GetType(MIVETIA.MaxxClient.Document.IDocumentItem))
         grid.SetSelectedColumns(stored.SelectedGridColumns)
         Assert.Equal({"Name", "State"}, grid.Columns.Where(Function(c) c.IsSelected).Select(Function(c) c.Name))
-        Assert.Equal(250.0, grid.Columns.First(Function(c) c.Name = "Name").AcutalPixelWidth)
+        Assert.Equal(250.0, grid.Columns.First(Function(c) c.Name = "Name").AcutalPixelWidth.Value)
         Assert.Equal("Datum", grid.Columns.First(Function(c) c.Name = "DocumentDate").ColumnHeaderText)
     End Sub
 

@@ -10,7 +10,7 @@ Imports MIVETIA.MaxxClient.Management
 ''' </summary>
 <Collection("Maxx")>
 Public Class WebApiClient32Tests
-    Private Shared ReadOnly Server As New Lazy(Of String)(
+    Friend Shared ReadOnly Server As New Lazy(Of String)(
         Function()
             Dim url = Environment.GetEnvironmentVariable("MAXX_WEBAPI_URL")
             If url Is Nothing Then

@@ -163,9 +163,11 @@ Public Class OnBoardingViewModel
     End Function
 
     ''' <summary>
-    ''' Switches maxx on and stores the settings with the licence key.
+    ''' Switches maxx on and stores the settings with the licence key; only after the site was
+    ''' registered with that key (step 1).
     ''' </summary>
     Public Async Function CompleteOnBoardingAsync() As Task
+        If Me.StepIndex <> 1 Then Throw New MIVETIAException("Bitte stellen Sie zuerst die Verbindung zu SharePoint her (Weiter).")
         If String.IsNullOrWhiteSpace(Me.Settings.DocumentLibraryName) Then Throw New MIVETIAException("Bitte wählen Sie eine Bibliothek.")
         Me.Settings.MaxxIsActivated = True
         Await Me.DataService.SaveSettingsCompleteAsync(Me.LicenseKey)
