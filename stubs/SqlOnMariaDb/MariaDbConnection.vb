@@ -37,11 +37,14 @@ Public Class MariaDbConnection
 
     ''' <summary>
     ''' T-SQL into MariaDB: "SELECT TOP n …" becomes "SELECT … LIMIT n"; "SET @p = SCOPE_IDENTITY()" is
-    ''' answered by the command after the insert (see MariaDbCommand).
+    ''' answered by the command after the insert (see MariaDbCommand); string + and LIKE escapes.
     ''' </summary>
     Public Shared Function Rewrite(sql As String) As String
         Dim top = Regex.Match(sql, "^\s*SELECT\s+TOP\s+(\d+)\s+(.*?);?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         If top.Success Then sql = $"SELECT {top.Groups(2).Value} LIMIT {top.Groups(1).Value}"
+        ' + beside a string literal joins strings ('||' under sql_mode MSSQL); the LIKE escapes [_] [%] [-] [''] ["] become MariaDB's.
+        sql = Regex.Replace(Regex.Replace(sql, "(?<=')\s*\+", " ||"), "\+\s*(?=')", "|| ")
+        sql = Regex.Replace(sql, "\[(''|[-_%""])\]", Function(m) If(m.Groups(1).Value = "_" OrElse m.Groups(1).Value = "%", "\" & m.Groups(1).Value, m.Groups(1).Value))
         Return Regex.Replace(sql, ";\s*SET\s+@\w+\s*=\s*SCOPE_IDENTITY\(\)\s*;?", "", RegexOptions.IgnoreCase)
     End Function
 

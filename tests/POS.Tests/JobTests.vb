@@ -19,4 +19,90 @@ Public Class JobTests
         Assert.Equal(2, k.Events.Where(Function(e) e.Item1 = EventDataType.PositionAbschliessen).Count())
     End Sub
 
+    <Fact>
+    Public Sub Zahlung_MitRetourgeld_BelegAbgeschlossen()
+        Dim k As New Kassa()
+        k.Eingabe(FunktionsType.ProduktEingeben, "300")
+        k.Eingabe(FunktionsType.ProduktEingeben, "100")
+        k.Bezahlen("10")
+        Dim Daten = CType(k.Erwarte(EventDataType.BelegAbschliessen), BelegAbschlussDaten)
+        Assert.NotNull(Daten)
+        Assert.Equal(7.7D, Daten.Beleg.GesamtSumme)
+        Assert.Equal(2.3D, Daten.Beleg.Zahlungsdaten.First(Function(z) z.ZahlungsmittelType = ZahlungsmittelType.Retourgeld).Betrag)
+        Assert.False(CBool(k.Client.GetValue("Belegbearbeitung_erlaubt")))
+        k.Aufruf("NeuerBarverkauf")
+        Assert.Equal(0, CType(k.Client.GetValue("Beleg"), IPOSBeleg).AnzahlPositionen)
+    End Sub
+
+    <Fact>
+    Public Sub Parken_UndWiederaufnehmen()
+        Dim k As New Kassa()
+        k.Eingabe(FunktionsType.ProduktEingeben, "200")
+        k.Aufruf("ParkFunktion.ParkenAktivieren", False)
+        Dim Tisch = k.POS.ParkFunktion.AktuellerTischBereich.Tische(1)
+        k.Aufruf("ParkFunktion.GeparkterBonGewaehlt", GeparkterBon.CreateNeuenTischBon(1, Tisch.Nummer, "Tisch 2", 0))
+        k.Aufruf("ParkFunktion.ParkenFertigstellen", True)
+        Dim Park = CType(k.Erwarte(EventDataType.PositionenParken), ParkDaten)
+        Assert.Equal(2, Park.Bon.TischNummer)
+        Assert.Equal("Tee", Park.Beleg.Positionen(0).Text)
+        Assert.Equal(0, CType(k.Client.GetValue("Beleg"), IPOSBeleg).AnzahlPositionen)
+
+        ' The host has written the bon; taking it up brings its position back.
+        Kassa.Ausfuehren(Kassa.Datenbank, "INSERT INTO POSGeparkteBons (ID, AnzahlPositionen, BenutzerID, Betrag, TischBereichID, TischNummer, Text) VALUES (5, 1, 2, 2.8, 1, 2, 'Tisch 2');
+            INSERT INTO POSGeparktePositionen (BonID, PosIndex, Menge, Text, ArtikelID) VALUES (5, 1, 1, 'Tee', 2)")
+        k.Aufruf("ParkFunktion.ParkenAktivieren", True)
+        Dim Bon = k.POS.ParkFunktion.AktuellerTischBereich.Tische(1).GeparkterBon
+        k.Aufruf("ParkFunktion.GeparkterBonGewaehlt", Bon)
+        k.Aufruf("ParkFunktion.ParkenFertigstellen", True)
+        Dim Beleg = CType(k.Client.GetValue("Beleg"), IPOSBeleg)
+        Assert.Equal(2.8D, Beleg.GesamtSumme)
+        Assert.True(Beleg.Positionen(0).GeparktePosition)
+        Assert.Equal(New Long() {5}, CType(k.Erwarte(EventDataType.GeparktePositionenLoeschen), Long()))
+    End Sub
+
+    <Fact>
+    Public Sub Tagesabschluss_SollKassastandUndAbschluss()
+        Dim heute = CInt(Date.Today.ToOADate)
+        Dim k As New Kassa($"INSERT INTO BewegungenKassa (BelegkreisID, Datum, Kennzeichen, Betrag) VALUES (1, {heute}, 5, 50), (1, {heute}, 4, 20);")
+        k.Aufruf("OnTagesabschluss", POSClientBase.ArtTagesabschluss.Anzeigen)
+        Dim Tagesabschluss = k.POS.Tagesabschluss
+        Dim Ende = Date.Now.AddSeconds(5)
+        Do While Not Tagesabschluss.Anzeigen AndAlso Date.Now < Ende
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.Equal(130D, Tagesabschluss.SollKassastand)
+        Tagesabschluss.IstKassastand = 130D
+        k.Aufruf("OnTagesabschluss", POSClientBase.ArtTagesabschluss.Durchfuehren)
+        Dim Daten = CType(k.Erwarte(EventDataType.Tagesabschluss), TagesabschlussDaten)
+        Assert.Equal(130D, Daten.IstKassastand)
+        Assert.True(CBool(k.Client.GetValue("TagAbgeschlossen")))
+    End Sub
+
+    <Fact>
+    Public Sub BarEinlageEntnahme_AnDenHost()
+        Dim k As New Kassa()
+        Dim Bar = k.POS.BarEinlageEntnahme
+        Bar.ArtBetrag = ArtBetrag.Bareinlage
+        Bar.Betrag = 25D
+        Bar.Text = "Einlage"
+        Assert.True(CBool(k.Aufruf("BarEinlageEntnahme.BarEinlageEntnahmeSpeichern")))
+        Dim Daten = CType(k.Erwarte(EventDataType.BarEinlageEntnahme), BarbewegungDaten)
+        Assert.Equal(25D, Daten.Betrag)
+        Assert.Equal(ArtBetrag.Bareinlage, Daten.ArtBetrag)
+    End Sub
+
+    <Fact>
+    Public Sub Kundensuche_UndAuswahl()
+        Dim k As New Kassa()
+        Dim Suche = CType(k.Aufruf("CreateKundeSuchenClient"), KundeSuchenClient)
+        Suche.FilterKundenSuche.Name = "Hub"
+        Suche.KundenSucheStarten().Wait()
+        Dim Kunde = Assert.Single(Suche.Treffer)
+        Assert.Equal("Wien", Kunde.Ort)
+        k.Aufruf("KundeAuswaehlen", Kunde, False)
+        Assert.Same(Kunde, k.Client.GetValue("Kunde"))
+        k.Aufruf("GetKundenNotizen")
+        Assert.Equal("Stammgast", Kunde.Notizen)
+    End Sub
+
 End Class

@@ -53,12 +53,19 @@ Namespace POS.Client
                     Throw New MIVETIAException($"Zu viele Treffer ({Daten.KundenStammCountInfo}). Bitte die Suche einschränken.")
                 End If
                 Treffer = If(Daten.KundeSuchergebnis, Enumerable.Empty(Of IKundeSuchergebnis)()).ToList()
-                If _objKunden IsNot Nothing Then Kunden.Source = Treffer
+                If _objKunden IsNot Nothing Then KundenAktualisieren()
                 OnPropertyChanged(NameOf(Kunden))
             Finally
                 IsBusy = False
             End Try
         End Function
+
+        ''' <summary>
+        ''' Kept apart: the view is WPF, the search is not.
+        ''' </summary>
+        Private Sub KundenAktualisieren()
+            Kunden.Source = Treffer
+        End Sub
 
         Public Sub Move_Up_SelectedKunde()
             Kunden.View.MoveCurrentToPrevious()

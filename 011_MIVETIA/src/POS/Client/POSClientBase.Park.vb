@@ -283,7 +283,9 @@ Namespace POS.Client
                     If Positionen.Count = 0 Then Exit Sub
                     For Each p In Positionen
                         Dim Menge = If(p.MengeUebernehmen <> 0D, p.MengeUebernehmen, p.Menge)
-                        Dim Produkt = If(String.IsNullOrEmpty(p.ProduktNummer), Nothing, _objPOSClient.ProduktSuchen(p.ProduktNummer)?.ProduktButtons?.FirstOrDefault(Function(b) b.Nummer = p.ProduktNummer))
+                        ' Parked numbers read "group/subgroup/number"; the price is the article's.
+                        Dim Nummer = If(p.ProduktNummer, String.Empty).Split("/"c).Last()
+                        Dim Produkt = If(Nummer = String.Empty, Nothing, _objPOSClient.ProduktSuchen(Nummer)?.ProduktButtons?.FirstOrDefault(Function(b) b.Nummer = Nummer))
                         Dim Neu As New POSPosition With {.ProduktNummer = p.ProduktNummer, .Text = p.Text, .Menge = Menge, .GeparktePosition = True,
                             .ProduktID = If(Produkt Is Nothing, 0, Produkt.DatensatzID), .Preis = If(Produkt Is Nothing, 0D, Produkt.Preis), .PreisVorhanden = True}
                         If p.RabattBetrag <> 0D Then
