@@ -187,7 +187,7 @@ Public Class MaxxDataGrid
 
 #Region "ColumnResized"
     ''' <summary>
-    ''' Writes a resized width back to the setting whose display name equals the column text. A star
+    ''' Writes a resized width back to the setting whose header text equals the column text. A star
     ''' width clears the stored width, so the column stays proportional on rebuild; otherwise the
     ''' actual pixel width is stored.
     ''' </summary>
@@ -199,7 +199,7 @@ Public Class MaxxDataGrid
             'Get affected GridSetting
             Dim objGridSetting As DataGridColumnSetting =
                 (From s As DataGridColumnSetting In GridSettings.Columns
-                 Where s.ColumnDisplayAttribute.DisplayName.Equals(strColumnInternalEditingName)).FirstOrDefault
+                 Where s.ColumnHeaderText.Equals(strColumnInternalEditingName)).FirstOrDefault
 
             If Not objGridSetting Is Nothing Then
 
