@@ -32,7 +32,7 @@ Public Class DocumentListTests
     End Function
 
     <Fact>
-    Public Async Function Selection_DeletesOnlyConfirmedSelectedDocuments() As Task
+    Public Async Function Selection_IsDownloaded_AndDeletedOnlyWhenConfirmed() As Task
         Dim data = Await MaxxSite.NewLibraryAsync("Auswahl")
         Dim messages As New TestMessageService With {.Answer = False}
         Using list = Await MaxxSite.OpenListAsync(data, messages)
@@ -47,6 +47,10 @@ Public Class DocumentListTests
             list.AddSelectedDocument(first)
             Assert.Equal(2, list.SelectedDocuments.Count)
             Assert.Null(list.SelectedDocument)
+            messages.Folder = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "maxx-download-" & Guid.NewGuid().ToString("N"))).FullName
+            Await list.DownloadSelectedDocumentsAsync()
+            Assert.Equal("b.txt", IO.File.ReadAllText(IO.Path.Combine(messages.Folder, "b.txt")))
+            Assert.Equal(2, IO.Directory.GetFiles(messages.Folder).Length)
 
             Await list.DeleteSelectedDocumentsAsync()
             Assert.Contains("2 ausgewählten", messages.Questions.Single())

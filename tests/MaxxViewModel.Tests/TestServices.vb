@@ -106,11 +106,14 @@ Public Class TestMessageService
     Public Sub ShowInfoMessageBox(message As String) Implements IMessageService.ShowInfoMessageBox
     End Sub
 
+    ''' <summary>The folder the user picks in the save dialogs.</summary>
+    Public Property Folder As String = IO.Path.GetTempPath()
+
     Public Function ShowSaveFileDialog(initialFileName As String) As String Implements IMessageService.ShowSaveFileDialog
-        Return IO.Path.Combine(IO.Path.GetTempPath(), initialFileName)
+        Return IO.Path.Combine(Folder, initialFileName)
     End Function
 
     Public Function ShowFolderBrowserDialog() As String Implements IMessageService.ShowFolderBrowserDialog
-        Return IO.Path.GetTempPath()
+        Return Folder
     End Function
 End Class

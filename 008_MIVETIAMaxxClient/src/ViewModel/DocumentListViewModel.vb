@@ -225,12 +225,18 @@ Namespace ViewModel
             _selectedDocumentsCollection.Clear()
             _currentDocument = Nothing
             RaiseSelectionChanged()
-            Await DocumentLibrary.ExecuteQueryAsync(queryType)
-            OnPropertyChanged(NameOf(HasMorePages))
-            If Boxx IsNot Nothing AndAlso queryType = QueryType.MaxxBoxx Then
-                Dim newDocuments = Await Boxx.RefreshReadStatesAsync()
-                If newDocuments.Any() AndAlso Boxx.NotificationIsEnabled Then ShowNewDocumentsDelegate?.Invoke()
-            End If
+            Dim wasBusy = IsBusy
+            IsBusy = True
+            Try
+                Await DocumentLibrary.ExecuteQueryAsync(queryType)
+                OnPropertyChanged(NameOf(HasMorePages))
+                If Boxx IsNot Nothing AndAlso queryType = QueryType.MaxxBoxx Then
+                    Dim newDocuments = Await Boxx.RefreshReadStatesAsync()
+                    If newDocuments.Any() AndAlso Boxx.NotificationIsEnabled Then ShowNewDocumentsDelegate?.Invoke()
+                End If
+            Finally
+                IsBusy = wasBusy
+            End Try
         End Function
 
         Public ReadOnly Property HasMorePages As Boolean Implements IAutoPaging.HasMorePages
