@@ -1,9 +1,9 @@
 ' Stand-in for Microsoft Outlook and its interop assembly (a host program that is not here): only
 ' the members that 008/Email calls. The mail store is a folder tree on disk, by default
 ' <temp>/outlook-store or the folder named by the environment variable OUTLOOK_STORE: each folder
-' is a mail folder and each .msg file in it a mail item, read with the served MsgReader. Deleting
-' moves the file to the "Deleted Items" folder. There is no Outlook window, so ActiveExplorer
-' returns Nothing.
+' is a mail folder and each .msg file in it a mail item, read with the served MsgReader; the
+' folders at the top are the mailboxes. Deleting moves the file to the first mailbox's
+' "Gelöschte Elemente" folder. There is no Outlook window, so ActiveExplorer returns Nothing.
 Imports System.IO
 Imports Storage = MsgReader.Outlook.Storage
 
@@ -68,7 +68,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Friend ReadOnly Property DeletedItemsPath As String
             Get
-                Dim result = Path.Combine(_root, "Deleted Items")
+                Dim mailbox = If(Directory.GetDirectories(_root).OrderBy(Function(d) d).FirstOrDefault(), Path.Combine(_root, "Postfach"))
+                Dim result = Path.Combine(mailbox, "Gelöschte Elemente")
                 Directory.CreateDirectory(result)
                 Return result
             End Get
