@@ -157,7 +157,7 @@ Namespace Boxx
             Dim removed As New List(Of DocumentItem)
             For Each document As DocumentItem In documents
                 Await document.ExecuteUpdateAsync()
-                document.EndEdit()
+                If document.EditInProgress() Then document.EndEdit()
                 If Not DocumentQuery.DocumentEqualsMaxxBoxxParameterValues(document) Then
                     DocumenListViewModel.RemoveSelectedDocument(document)
                     DocumenListViewModel.DocumentLibrary.RemoveDocument(document)
