@@ -96,7 +96,7 @@ Namespace POS.Fakt32.Client
         Private Shared Function Umwandeln(Wert As Object, Typ As Type) As Object
             If Wert Is Nothing OrElse Typ.IsInstanceOfType(Wert) Then Return Wert
             Dim Ziel = If(Nullable.GetUnderlyingType(Typ), Typ)
-            If Ziel.IsEnum Then Return [Enum].ToObject(Ziel, Convert.ToInt32(Wert))
+            If Ziel.IsEnum Then Return If(TypeOf Wert Is String, [Enum].Parse(Ziel, CStr(Wert), True), [Enum].ToObject(Ziel, Convert.ToInt32(Wert)))
             Return Convert.ChangeType(Wert, Ziel, Globalization.CultureInfo.InvariantCulture)
         End Function
 
