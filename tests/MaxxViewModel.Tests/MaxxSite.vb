@@ -24,7 +24,7 @@ Public NotInheritable Class MaxxSite
             Try
                 MaxxWebApi.Program.Start($"http://127.0.0.1:{port}/")
                 Exit Do
-            Catch ex As Net.HttpListenerException
+            Catch ex As Exception When port < 47999
                 port += 1
             End Try
         Loop

@@ -9,7 +9,8 @@ Public Class TestDataService
     Implements IDocumentListDataService(Of Object)
 
     Public Property Settings As ConfigurationSettings Implements IDataService.Settings
-    Public Property ProgramKey As ProgramKey = ProgramKey.Fakt Implements IDataService.ProgramKey
+    ''' <summary>Lohn: its temp folder is not the one the Fakt host's tests clear.</summary>
+    Public Property ProgramKey As ProgramKey = ProgramKey.Lohn Implements IDataService.ProgramKey
     Public Property DatabaseGuid As Guid = Guid.NewGuid() Implements IDataService.DatabaseGuid
     Public Property UserSettings As IUserSettingsDocumentList = New TestUserSettings Implements IDocumentListDataService.UserSettings
     Public Property CurrentKontakt As KontaktInfo Implements IDocumentListDataService.CurrentKontakt
