@@ -1,0 +1,57 @@
+Imports System.ComponentModel.DataAnnotations
+Imports MIVETIA.POS.Fakt32.Client
+
+''' <summary>
+''' Cash movements of the till (vouchers, cash in and out, day closing) on the register's client,
+''' as POSClient32 joins them, without a database.
+''' </summary>
+Public Class KassaTests
+
+    Private ReadOnly _objClient As New POSClient32
+
+    Public Sub New()
+        ' The host sets the till's settings by path, as it sets any client value.
+        CType(_objClient, IPOSClient32).SetValue("EinstellungenKassa", New EinstellungenKassa)
+    End Sub
+
+    <Fact>
+    Public Sub WertgutscheinBetragIstAnzahlMalWert()
+        Dim objGutschein As New AusgabeWertgutschein(_objClient) With {.Anzahl = 3, .Wert = 20D}
+        Assert.Equal(60D, objGutschein.Betrag)
+        objGutschein.Anzahl = 0
+        Assert.Equal(0D, objGutschein.Betrag)
+    End Sub
+
+    <Fact>
+    Public Async Function BarEinlageEntnahmeVerlangtArtBetragUndText() As Task
+        Dim objBewegung As New BarEinlageEntnahme(_objClient) With {.Betrag = 50D}
+        Dim ex = Await Assert.ThrowsAsync(Of ValidationException)(Function() objBewegung.BarEinlageEntnahmeSpeichern())
+        Assert.Contains("Einlage oder Entnahme", ex.Message)
+
+        objBewegung.ArtBetrag = ArtBetrag.Bareinlage
+        Assert.StartsWith("Bareinlage ", objBewegung.Text)
+        objBewegung.Betrag = 0D
+        ex = Await Assert.ThrowsAsync(Of ValidationException)(Function() objBewegung.BarEinlageEntnahmeSpeichern())
+        Assert.Contains("Betrag", ex.Message)
+
+        objBewegung.Betrag = 50D
+        objBewegung.Text = "x"
+        ex = Await Assert.ThrowsAsync(Of ValidationException)(Function() objBewegung.BarEinlageEntnahmeSpeichern())
+        Assert.Contains("min. 2 Stellen", ex.Message)
+    End Function
+
+    <Fact>
+    Public Sub TagesabschlussDifferenzIstGezaehltMinusErwartet()
+        Dim objAbschluss As New Tagesabschluss(_objClient) With {.SollKassastand = 100D}
+        objAbschluss.IstKassastand = 95D
+        Assert.Equal(-5D, objAbschluss.KassastandDifferenz)
+        objAbschluss.IstKassastand = 102.5D
+        Assert.Equal(2.5D, objAbschluss.KassastandDifferenz)
+
+        ' With the cash book in use but not active, no difference is shown.
+        _objClient.EinstellungenKassa.KassabuchVerwenden = True
+        objAbschluss.IstKassastand = 90D
+        Assert.Equal(0D, objAbschluss.KassastandDifferenz)
+    End Sub
+
+End Class
