@@ -105,4 +105,41 @@ Public Class JobTests
         Assert.Equal("Stammgast", Kunde.Notizen)
     End Sub
 
+    <Fact>
+    Public Sub Anmeldung_MitKellnerschluessel()
+        Dim Ordner = IO.Path.Combine(IO.Path.GetTempPath(), "key-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Ordner)
+        Dim Kasse = IO.Path.Combine(Ordner, "kasse"), Schluessel = IO.Path.Combine(Ordner, "schluessel")
+        Using Paar = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("socat", $"pty,raw,echo=0,link={Kasse} pty,raw,echo=0,link={Schluessel}") With {.UseShellExecute = False})
+            Try
+                Warte(Function() IO.File.Exists(Kasse) AndAlso IO.File.Exists(Schluessel))
+                Environment.SetEnvironmentVariable("MIVETIA_COM7", Kasse)
+                Dim k As New Kassa("UPDATE EinstellungenKassaPC SET KellnerschluesselPort = 7;")
+                Dim Eva = k.POS.VerkaeuferCollection.First(Function(v) v.ID = 2)
+                Assert.Equal("AB1234567890", Eva.KeyCode)
+                k.Client.SetValue("Verkaeufer", k.POS.VerkaeuferCollection.First(Function(v) v.ID = 1))
+                IO.File.WriteAllText(Schluessel, "01AB1234567890" & vbCr)
+                Warte(Function() k.Client.GetValue("Verkaeufer") Is Eva)
+                Assert.Same(Eva, k.Client.GetValue("Verkaeufer"))
+                Assert.True(CBool(k.Client.GetValue("KeyManagerAnmeldung")))
+                Assert.NotNull(k.Erwarte(EventDataType.LogonDialogClosed))
+            Finally
+                Paar.Kill()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Lets the till's dispatcher run (the key's reports come through it) until the condition holds.
+    ''' </summary>
+    Private Shared Sub Warte(Bedingung As Func(Of Boolean))
+        Dim Ende = Date.Now.AddSeconds(5)
+        Do Until Bedingung() OrElse Date.Now > Ende
+            Dim Frame As New Windows.Threading.DispatcherFrame()
+            Windows.Threading.Dispatcher.CurrentDispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Background, New Action(Sub() Frame.Continue = False))
+            Windows.Threading.Dispatcher.PushFrame(Frame)
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
 End Class

@@ -62,9 +62,9 @@ Public Class LogOnKeyManager
 
             '// Zeige den einfachen Kellner Login
             If Me.AnwendungsArt = LoginKeyAnwendungsArt.Dauerhaft AndAlso _objPOSClient.Tagesabschluss.AbschlussTagNichtAbgeschlossen = False Then
-                _objPOSClient.CurrentDispatcher.BeginInvoke(Sub()
+                _objPOSClient.CurrentDispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, New Action(Sub()
                                                                 _objPOSClient.RaiseEvent_AutoStartBenutzerLogOn()
-                                                            End Sub)
+                                                            End Sub))
             End If
         Else
 
@@ -79,7 +79,7 @@ Public Class LogOnKeyManager
                 ' BeginInvoke only queues this block, so the client login and
                 ' KellnerSchuesselGesteckt happen after the property notifications below have
                 ' already fired.
-                _objPOSClient.CurrentDispatcher.BeginInvoke(Sub()
+                _objPOSClient.CurrentDispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, New Action(Sub()
 
                                                                 _objPOSClient.Verkaeufer = _objVerkaufer
                                                                 _objPOSClient.KeyManagerAnmeldung = True
@@ -87,7 +87,7 @@ Public Class LogOnKeyManager
 
                                                                 RaiseEvent KellnerSchuesselGesteckt(Me, EventArgs.Empty)
 
-                                                            End Sub)
+                                                            End Sub))
 
             Else
                 _booSchluesselSteckt = False

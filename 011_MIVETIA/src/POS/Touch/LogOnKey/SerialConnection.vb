@@ -97,7 +97,8 @@ Namespace POS.Touch.LogOnKey
             ' An already open port keeps its current settings, and the new ones are ignored.
             If Me.COMPort.IsOpen = False Then
                 With Settings
-                    Me.COMPort.PortName = .PortName
+                    ' The setting MIVETIA_COM<n> points the port at a device of this machine.
+                    Me.COMPort.PortName = If(Environment.GetEnvironmentVariable("MIVETIA_" & .PortName), .PortName)
                     Me.COMPort.BaudRate = .BaudRate
                     Me.COMPort.Parity = .Parity
                     Me.COMPort.DataBits = .DataBits
@@ -110,6 +111,10 @@ Namespace POS.Touch.LogOnKey
                     Me.COMPort.Open()
                     Me.COMPort.ReadTimeout = 2000
                     Me.COMPort.DtrEnable = True
+                    If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                        Dim Leser As New System.Threading.Thread(AddressOf Lesen) With {.IsBackground = True}
+                        Leser.Start()
+                    End If
                 Catch ex As Exception
                     CacheContainer.UIFunctions.ShowException(ex)
                 End Try
@@ -141,6 +146,24 @@ Namespace POS.Touch.LogOnKey
             End If
         End Sub
 
+        ''' <summary>
+        ''' SerialPort.DataReceived never fires under Mono: this loop raises the same handler while
+        ''' the port is open.
+        ''' </summary>
+        Private Sub Lesen()
+            Do While Me.COMPort.IsOpen
+                Try
+                    If Me.COMPort.BytesToRead > 0 Then
+                        OnSerialDataReceivedEventHandler(Me.COMPort, Nothing)
+                    Else
+                        System.Threading.Thread.Sleep(50)
+                    End If
+                Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is IO.IOException
+                    Exit Do
+                End Try
+            Loop
+        End Sub
+
         Private Sub OnSerialDataReceivedEventHandler(sender As Object, e As SerialDataReceivedEventArgs)
             ' The wait lets the rest of a message arrive, because DataReceived can fire after only
             ' part of it.
@@ -153,8 +176,8 @@ Namespace POS.Touch.LogOnKey
             Dim _strState As String = Encoding.ASCII.GetString(_bytBuffer)
 
             ' The decoded text is captured and the event raised on the dispatcher thread, so
-            ' handlers can touch the UI.
-            _objDispatcher.BeginInvoke(Sub()
+            ' handlers can touch the UI. (The overload with a priority is the one Mono has.)
+            _objDispatcher.BeginInvoke(DispatcherPriority.Normal, New Action(Sub()
                                            If _strState.StartsWith("OUT") Then
                                                ' A message starting with OUT is reported with empty
                                                ' arguments.
@@ -166,7 +189,7 @@ Namespace POS.Touch.LogOnKey
                                                ' the dispatcher thread.
                                                RaiseEvent StateChanged(Me, New StateChangedEventArgs(_strState.Substring(2, 12)))
                                            End If
-                                       End Sub)
+                                       End Sub))
 
         End Sub
 
