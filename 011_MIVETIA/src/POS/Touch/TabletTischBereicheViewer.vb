@@ -26,8 +26,19 @@ Public Class TabletTischBereicheViewer
     End Sub
 
     Public Sub Initialize() Implements ITabletTischBereicheViewer.Initialize
+        Dim objAlt = TryCast(_objTischBereiche, Specialized.INotifyCollectionChanged)
+        If objAlt IsNot Nothing Then RemoveHandler objAlt.CollectionChanged, AddressOf OnTischBereicheChanged
         _objTischBereiche = _objParkfunktionSteuerung.TischBereiche
         _booInitialized = _objTischBereiche IsNot Nothing
+        Dim objNeu = TryCast(_objTischBereiche, Specialized.INotifyCollectionChanged)
+        If objNeu IsNot Nothing Then AddHandler objNeu.CollectionChanged, AddressOf OnTischBereicheChanged
+        OnTischBereicheChanged(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Areas loaded or changed later are paged from the first page again.
+    ''' </summary>
+    Private Sub OnTischBereicheChanged(sender As Object, e As EventArgs)
         SetPageCount()
         _intPageNumber = 1
         UpdateCurrentPage()
