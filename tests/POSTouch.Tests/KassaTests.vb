@@ -2,7 +2,7 @@ Imports System.ComponentModel.DataAnnotations
 Imports MIVETIA.POS.Fakt32.Client
 
 ''' <summary>
-''' Cash movements of the till (vouchers, cash in and out, day closing) on the register's client,
+''' Cash movements of the till (vouchers, cash in and out, day closing) and the tablet's table areas on the register's client,
 ''' as POSClient32 joins them, without a database.
 ''' </summary>
 Public Class KassaTests
@@ -52,6 +52,26 @@ Public Class KassaTests
         _objClient.EinstellungenKassa.KassabuchVerwenden = True
         objAbschluss.IstKassastand = 90D
         Assert.Equal(0D, objAbschluss.KassastandDifferenz)
+    End Sub
+
+    <Fact>
+    Public Sub TischbereicheWerdenSeitenweiseGezeigt()
+        Dim objPark = _objClient.ParkFunktion
+        For i = 1 To 5
+            objPark.TischBereiche.Add(New TischBereich(4, "Bereich " & i, i, 1, Nothing))
+        Next
+        Dim objViewer = objPark.TabletTischBereicheViewer
+        objViewer.Initialize()
+        objViewer.SetActualSize(3 * objViewer.ButtonWidth + 10)
+        Assert.Equal(2, objViewer.PageCount)
+        Assert.Equal({"Bereich 1", "Bereich 2", "Bereich 3"}, objViewer.TischBereicheCurrentPage.Select(Function(b) b.Bezeichnung).ToArray())
+        objViewer.NextPage()
+        Assert.Equal({"Bereich 4", "Bereich 5"}, objViewer.TischBereicheCurrentPage.Select(Function(b) b.Bezeichnung).ToArray())
+        Assert.False(objViewer.NextPageEnabled)
+
+        objPark.TischBereiche.Add(New TischBereich(4, "Bereich 6", 6, 1, Nothing))
+        Assert.Equal(1, objViewer.PageNumber)
+        Assert.Equal(2, objViewer.PageCount)
     End Sub
 
 End Class

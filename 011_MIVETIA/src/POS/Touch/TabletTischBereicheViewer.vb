@@ -87,11 +87,11 @@ Public Class TabletTischBereicheViewer
     End Property
 
     ''' <summary>
-    ''' The previous/next buttons take the last cell of the row.
+    ''' The previous/next buttons sit right of the row.
     ''' </summary>
     Public ReadOnly Property PrevNextButtonPositionX As Integer Implements ITabletTischBereicheViewer.PrevNextButtonPositionX
         Get
-            Return Math.Max(0, PageSize - 1) * ButtonWidth
+            Return PageSize * ButtonWidth
         End Get
     End Property
 
@@ -160,21 +160,11 @@ Public Class TabletTischBereicheViewer
         OnPropertyChanged("ButtonWidth")
     End Sub
 
-    ''' <summary>
-    ''' With more areas than cells, one cell of each page is left for the previous/next buttons.
-    ''' </summary>
-    Private ReadOnly Property BereicheProSeite As Integer
-        Get
-            If _objTischBereiche.Count > PageSize AndAlso PageSize > 1 Then Return PageSize - 1
-            Return PageSize
-        End Get
-    End Property
-
     Private Sub SetPageCount()
         If Not _booInitialized Then
             _intPageCount = 0
         Else
-            _intPageCount = Math.Max(1, CInt(Math.Ceiling(_objTischBereiche.Count / BereicheProSeite)))
+            _intPageCount = Math.Max(1, CInt(Math.Ceiling(_objTischBereiche.Count / PageSize)))
         End If
         OnPropertyChanged("PageCount")
     End Sub
@@ -182,7 +172,7 @@ Public Class TabletTischBereicheViewer
     Private Sub UpdateCurrentPage()
         _objCurrentPage.Clear()
         If _booInitialized Then
-            For Each objBereich In _objTischBereiche.Skip((PageNumber - 1) * BereicheProSeite).Take(BereicheProSeite)
+            For Each objBereich In _objTischBereiche.Skip((PageNumber - 1) * PageSize).Take(PageSize)
                 _objCurrentPage.Add(objBereich)
             Next
         End If
