@@ -16,7 +16,6 @@ Namespace POS.Client
         Protected _objNavigationsButtons As INavigationsButtonsCollection
         Protected _decGeldAusgangUrspruenglich As Decimal
         Protected _decSummeBargeldUrsprünglich As Decimal
-        Private _decLetzterGesamtbetrag As Decimal
 
         Protected Sub New()
             _objFunktionsButtons = New List(Of IFunktionsButton)
@@ -248,17 +247,6 @@ Namespace POS.Client
             SetButtonsEnabled()
         End Sub
 
-        ''' <summary>
-        ''' Seller log-on with a password (the cashier change dialog).
-        ''' </summary>
-        Public Function Anmelden(VerkaeuferID As Long, Kennwort As String) As Boolean
-            Dim v = VerkaeuferCollection.FirstOrDefault(Function(x) x.ID = VerkaeuferID)
-            If v Is Nothing OrElse Not String.Equals(v.Kennwort, Kennwort) Then Return False
-            Verkaeufer = v
-            LogOnDialogClosed(False)
-            Return True
-        End Function
-
         Public Event AutoStartBenutzerLogOn As Action
         Public Sub RaiseEvent_AutoStartBenutzerLogOn()
             RaiseEvent AutoStartBenutzerLogOn()
@@ -360,18 +348,11 @@ Namespace POS.Client
             Return Verkaeufer Is Nothing OrElse Verkaeufer.Einstellungen.EinstellungenEnabled OrElse Verkaeufer.Einstellungen.KonfigmodusEnabled
         End Function
 
-        Public Event ButtonsEnabledChanged As EventHandler(Of EventArgs)
-
         Public Sub SetButtonsEnabled()
-            If _objFunktionsButtons Is Nothing Then Exit Sub
-            For Each b In _objFunktionsButtons.Concat(If(_objBenutzerFunktionsButtons, New List(Of IFunktionsButton))).ToList()
-                Try
-                    b.Enabled = Beleg IsNot Nothing AndAlso EinstellungenKassa IsNot Nothing AndAlso FunktionErlaubt(b)
-                Catch ex As NullReferenceException
-                    b.Enabled = False
-                End Try
+            If Beleg Is Nothing OrElse EinstellungenKassa Is Nothing Then Exit Sub
+            For Each b In _objFunktionsButtons.Concat(_objBenutzerFunktionsButtons).ToList()
+                b.Enabled = FunktionErlaubt(b)
             Next
-            RaiseEvent ButtonsEnabledChanged(Me, EventArgs.Empty)
         End Sub
 
         Public Sub ShowSettings()
@@ -1033,16 +1014,12 @@ Namespace POS.Client
             Return GetZahlungBarBetrag() - Retour
         End Function
 
+        ''' <summary>
+        ''' The quick closing leaves the last total on the customer display (the host shows it).
+        ''' </summary>
         Public Sub SetLetzterGesamtbetrag(Zuruecksetzen As Boolean)
-            _decLetzterGesamtbetrag = If(Zuruecksetzen, 0D, Beleg.GesamtSumme)
-            OnPropertyChanged("LetzterGesamtbetrag")
+            OnSendEventData(EventDataType.SummeAnzeigen, If(Zuruecksetzen, 0D, Beleg.GesamtSumme))
         End Sub
-
-        Public ReadOnly Property LetzterGesamtbetrag As Decimal
-            Get
-                Return _decLetzterGesamtbetrag
-            End Get
-        End Property
 
         ''' <summary>
         ''' Opens the closing; the quick closing pays the whole amount in cash and closes at once.
