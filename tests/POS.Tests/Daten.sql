@@ -17,3 +17,4 @@ INSERT INTO VerkäuferKassa (KassaID, FiliallagerID, BenutzerID) VALUES (1, 1, 1
 INSERT INTO DiverseDaten (Kennzeichen, WertLong, WertMemo) VALUES (82, 2, 'AB1234567890');
 INSERT INTO POSBereichTische (ID, Bezeichnung, Anzahl, AbNummer) VALUES (1, 'Terrasse', 4, 1);
 INSERT INTO BewegungenKassa (BelegkreisID, Datum, Kennzeichen, Betrag, Text) VALUES (1, @heute, 3, 100, 'Wechselgeld');
+INSERT INTO POSNavButtons (ID, ArtikelgruppenID, Favorit, Text, OrderNumber) VALUES (1, 1, 0, '', 0);

@@ -8,7 +8,8 @@ Public Class JobTests
     <Fact>
     Public Sub Verkauf_ZweiProdukteMitMengeUndRabatt()
         Dim k As New Kassa()
-        k.Eingabe(FunktionsType.ProduktEingeben, "300")
+        ' The first group's products show on the product keys; one by key, one on the keypad.
+        k.Aufruf("ProduktButtonGewaehlt", k.POS.ProduktButtonViewer.ProduktButtons.First(Function(b) b.Nummer = "300"))
         k.Eingabe(FunktionsType.MengeEingeben, "2")
         k.Eingabe(FunktionsType.ProduktEingeben, "100")
         k.Eingabe(FunktionsType.PositionsRabattProzent, "10")

@@ -64,6 +64,8 @@ Namespace POS.Client
             End If
             NeuerBarverkauf()
             CheckTagesabschluss(False)
+            ' As after the admin mode: the first visible navigation key shows its products.
+            If Not EinstellungenKassa.TabletModusHochformat AndAlso VisibleNavigationsButtons.Count > 0 Then AktuellerNavigationsButton = VisibleNavigationsButtons.First()
         End Sub
 
         Protected Overridable Sub NavigationsButtonsLaden()
