@@ -143,4 +143,15 @@ Public Class JobTests
         Loop
     End Sub
 
+    <Fact>
+    Public Sub BelegListe_Wiederholen()
+        Dim k As New Kassa($"INSERT INTO Formulare (ID, AdressenID, BelegkreisID, Brutto, Jahr, Nummer, Datum) VALUES (7, 10, 1, 12.5, {Date.Today.Year}, 42, {CInt(Date.Today.ToOADate)});")
+        Dim Liste = CType(k.Aufruf("CreatePOSBelegInfoClient", False), POSBelegInfoClient)
+        Dim Beleg = Assert.Single(Liste.Belege)
+        Assert.Equal(12.5D, Beleg.GesamtSumme)
+        k.Aufruf("BelegWiederholen", Beleg)
+        Assert.Equal(7L, k.Erwarte(EventDataType.BelegWiederholen))
+        Assert.True(CBool(k.Client.GetValue("Bon_Wiederholung")))
+    End Sub
+
 End Class

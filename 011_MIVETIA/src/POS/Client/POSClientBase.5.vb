@@ -1070,7 +1070,7 @@ Namespace POS.Client
 
         Public Async Function CreatePOSBelegInfoClient(Lieferscheine As Boolean) As Task(Of POSBelegInfoClient)
             Dim Client As New POSBelegInfoClient(Me, Lieferscheine)
-            Await Task.FromResult(0)
+            Await Client.Initialize()
             Return Client
         End Function
 
