@@ -29,9 +29,16 @@ Public Class POSTouchUserControl
     ''' </summary>
     Public Property View As Object
 
+    ''' <summary>
+    ''' Readies the till; with a screen, the cashier logs on first, then enters the change money.
+    ''' </summary>
     Public Sub Initialize(TabletModus As Integer) Implements IPOSTouchUserControl.Initialize
         _objClient.Initialisieren()
         ChangeModus(TabletModus)
+        If View IsNot Nothing Then
+            _objClient.WechselGeld.Initialisierung = True
+            _objClient.RaiseEvent_AutoStartBenutzerLogOn()
+        End If
     End Sub
 
     Public Sub ChangeModus(TabletModus As Integer) Implements IPOSTouchUserControl.ChangeModus

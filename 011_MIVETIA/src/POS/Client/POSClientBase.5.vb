@@ -246,6 +246,12 @@ Namespace POS.Client
         Public Sub LogOnDialogClosed(abgebrochen As Boolean)
             OnSendEventData(EventDataType.LogonDialogClosed, Not abgebrochen)
             If abgebrochen AndAlso Verkaeufer Is Nothing Then Schliessen(ExitMode.KassaSchliessen)
+            ' After the first log-on the till asks for the change money (cancelling it closes the till).
+            If Not abgebrochen AndAlso _objWechselGeld IsNot Nothing AndAlso _objWechselGeld.Initialisierung Then
+                _objWechselGeld.KassabuchAktiv = EinstellungenKassa.KassabuchVerwenden
+                _objWechselGeld.AbfrageMoeglich = True
+                OnWechselGeld(OptionContext.Anzeigen)
+            End If
             SetButtonsEnabled()
         End Sub
 
@@ -1148,6 +1154,7 @@ Namespace POS.Client
                 Case OptionContext.Speichern, OptionContext.SpeichernDrucken
                     OnSendEventData(EventDataType.WechselGeld, WechselGeld.Betrag)
                     WechselGeld.Anzeigen = False
+                    WechselGeld.Initialisierung = False
                 Case Else : WechselGeld.Anzeigen = False
             End Select
         End Sub
