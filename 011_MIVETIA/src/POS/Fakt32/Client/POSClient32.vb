@@ -53,6 +53,12 @@ Namespace POS.Fakt32.Client
             Dim Ergebnis = Methode.Invoke(Ziel, Argumente)
             Dim Aufgabe = TryCast(Ergebnis, Task)
             If Aufgabe IsNot Nothing Then
+                ' On the screens' thread the job's continuations need its dispatcher: keep it running.
+                Do While Not Aufgabe.IsCompleted AndAlso TypeOf Threading.SynchronizationContext.Current Is Windows.Threading.DispatcherSynchronizationContext
+                    Dim Frame As New Windows.Threading.DispatcherFrame()
+                    Aufgabe.ContinueWith(Sub(t) Frame.Continue = False)
+                    Windows.Threading.Dispatcher.PushFrame(Frame)
+                Loop
                 Aufgabe.GetAwaiter().GetResult()
                 Dim ResultProperty = Aufgabe.GetType().GetProperty("Result")
                 Ergebnis = If(Methode.ReturnType.IsGenericType, ResultProperty.GetValue(Aufgabe), Nothing)
