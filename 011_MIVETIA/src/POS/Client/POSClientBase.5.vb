@@ -68,10 +68,12 @@ Namespace POS.Client
             If Not EinstellungenKassa.TabletModusHochformat AndAlso VisibleNavigationsButtons.Count > 0 Then AktuellerNavigationsButton = VisibleNavigationsButtons.First()
         End Sub
 
-        Protected Overridable Sub NavigationsButtonsLaden()
-        End Sub
-
 #Region "Data hooks"
+
+        ''' <summary>
+        ''' Product groups, their tree (WarengruppenAuswahl) and the navigation keys.
+        ''' </summary>
+        Protected MustOverride Sub NavigationsButtonsLaden()
 
         Protected MustOverride Function LoadEinstellungenKassa() As IEinstellungenKassa
         Protected MustOverride Function LoadVerkaeufer() As IEnumerable(Of IVerkaeufer)
