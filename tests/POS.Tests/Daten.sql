@@ -12,7 +12,7 @@ INSERT INTO Adressen (ID, Name1, Vorname, PLZ, Ort, Liefersperre) VALUES (11, 'M
 INSERT INTO BezeichnungArtikelgruppen (ID, Nummer, Bezeichnung) VALUES (1, '1', 'Getränke');
 INSERT INTO Artikelstamm (ID, ArtikelgruppenID, Nummer, Kurztext, Bezeichnung, StandardVK) VALUES
   (1, 1, '100', 'Kaffee', 'Kaffee', 3.20), (2, 1, '200', 'Tee', 'Tee', 2.80), (3, 1, '300', 'Kuchen', 'Kuchen', 4.50);
-INSERT INTO Benutzernamen (ID, Benutzername, Kennwort) VALUES (1, 'Admin', ''), (2, 'Eva', '');
+INSERT INTO Benutzernamen (ID, Benutzername, Kennwort) VALUES (1, 'Admin', ''), (2, 'Eva', '2A2C3E203D24');
 INSERT INTO VerkäuferKassa (KassaID, FiliallagerID, BenutzerID) VALUES (1, 1, 1), (1, 1, 2);
 INSERT INTO DiverseDaten (Kennzeichen, WertLong, WertMemo) VALUES (82, 2, 'AB1234567890');
 INSERT INTO POSBereichTische (ID, Bezeichnung, Anzahl, AbNummer) VALUES (1, 'Terrasse', 4, 1);

@@ -18,6 +18,14 @@ Public Class FehlerTests
         k.Eingabe(FunktionsType.ProduktEingeben, "300")
         k.Bezahlen("")
         KeinAbschluss(k, "Minus-Kassastand")
+
+        ' A withdrawal beyond the drawer (float 100) is refused the same way.
+        Dim Bar = k.POS.BarEinlageEntnahme
+        Bar.ArtBetrag = ArtBetrag.Barentnahme
+        Bar.Betrag = 150D
+        Bar.Text = "Entnahme"
+        Assert.False(CBool(k.Aufruf("BarEinlageEntnahme.BarEinlageEntnahmeSpeichern")))
+        Assert.Null(k.Erwarte(EventDataType.BarEinlageEntnahme, 0))
     End Sub
 
     <Fact>

@@ -154,4 +154,13 @@ Public Class JobTests
         Assert.True(CBool(k.Client.GetValue("Bon_Wiederholung")))
     End Sub
 
+    <Fact>
+    Public Sub KassaSperre_MitKennwortAufheben()
+        Dim k As New Kassa()
+        k.Aufruf("KassaSperren")
+        Assert.Equal(2L, k.Erwarte(EventDataType.KassaSperren))
+        Assert.False(CBool(k.Aufruf("KassaSperreAufheben", "falsch", False)))
+        Assert.True(CBool(k.Aufruf("KassaSperreAufheben", "geheim", False)))
+    End Sub
+
 End Class

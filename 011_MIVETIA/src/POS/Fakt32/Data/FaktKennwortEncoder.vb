@@ -9,11 +9,6 @@ Namespace POS.Fakt32.Data
         Private Sub New()
         End Sub
 
-        Public Shared Function Verschluesseln(Key As String, Text As String) As String
-            Dim Bytes = Umkehren(Key, Encoding.UTF8.GetBytes(Text))
-            Return String.Concat(Bytes.Select(Function(b) b.ToString("X2")))
-        End Function
-
         Public Shared Function Entschluesseln(Key As String, Text As String) As String
             If String.IsNullOrEmpty(Text) Then Return String.Empty
             Dim Bytes = Enumerable.Range(0, Text.Length \ 2).Select(Function(i) Convert.ToByte(Text.Substring(i * 2, 2), 16)).ToArray()
