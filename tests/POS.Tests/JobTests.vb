@@ -163,4 +163,18 @@ Public Class JobTests
         Assert.True(CBool(k.Aufruf("KassaSperreAufheben", "geheim", False)))
     End Sub
 
+    <Fact>
+    Public Sub Admin_NeuerNavigationsButton()
+        Dim k As New Kassa()
+        k.Client.SetValue("AdminModus", True)
+        Dim Definition = CType(k.Aufruf("CreateNavigationsButtonDefinitionClient", False), NavigationsButtonDefinitionClient)
+        Definition.NavigationsButton.Type = NavigationsButtonType.Favorit
+        Definition.NavigationsButton.Text = "Frühstück"
+        Definition.Speichern().Wait()
+        Assert.NotEqual(0L, Definition.NavigationsButton.ID)
+        Assert.Contains(Definition.NavigationsButton, k.POS.NavigationsButtons)
+        Dim Neu = DataAccess32.GetNavigationsButtons(New WarengruppenCollection()).Single(Function(b) b.ID = Definition.NavigationsButton.ID)
+        Assert.Equal("Frühstück", Neu.Text)
+    End Sub
+
 End Class

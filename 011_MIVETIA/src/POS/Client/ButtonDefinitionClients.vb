@@ -46,15 +46,27 @@ Namespace POS.Client
             Me.NavigationsButton = NavigationsButton
             Me.NavigationsButtons = NavigationsButtons
             Me.WarengruppenAuswahl = WarengruppenAuswahl
+            ' A new key offers the tills and branches it may show on.
+            If NavigationsButton.KassenAuswahl.Count = 0 Then
+                Dim Kassen As New List(Of INavigationsButtonKassaDataItem), Filiallager As New List(Of IFiliallager), Belegkreise As New List(Of IKassaBelegkreis)
+                POSClient.OnNavigationsButtonsAdminModus(Kassen, Filiallager, Belegkreise)
+                NavigationsButton.KassenAuswahl.Add(New NavigationsButtonKassaItem(Kassen, Filiallager, Belegkreise, NavigationsButton.ID))
+            End If
         End Sub
 
         Public ReadOnly Property NavigationsButton As INavigationsButton
         Public ReadOnly Property NavigationsButtons As INavigationsButtonsCollection
         Public ReadOnly Property WarengruppenAuswahl As IWarengruppenAuswahl
 
+        ''' <summary>
+        ''' Stores the key (and where it shows); a new key joins the navigation bar.
+        ''' </summary>
         Public Async Function Speichern() As Task
             Await DataService.NavigationsButtonSpeichern(NavigationsButton, POSClient.EinstellungenKassa)
-            If Not NavigationsButtons.Contains(NavigationsButton) Then NavigationsButtons.AddNavigationsButton(NavigationsButton)
+            If Not NavigationsButtons.Contains(NavigationsButton) Then
+                NavigationsButton.KassenAuswahl.Clear()
+                NavigationsButtons.AddNavigationsButton(NavigationsButton)
+            End If
         End Function
 
         Public Async Function Loeschen() As Task

@@ -94,7 +94,7 @@ Namespace POS.Client
         Protected MustOverride Function LoadKundenNotizen(KundenID As Long) As String
         Public MustOverride Function GetLeerzeilenLaufkundschaft() As Task(Of Integer)
         Public MustOverride Function GetNavigationsButtonKassaDataItems() As Task(Of IEnumerable(Of INavigationsButtonKassaDataItem))
-        Protected MustOverride Sub OnNavigationsButtonsAdminModus(KassaDataItems As List(Of INavigationsButtonKassaDataItem), Filiallager As List(Of IFiliallager), Belegkreise As List(Of IKassaBelegkreis))
+        Protected Friend MustOverride Sub OnNavigationsButtonsAdminModus(KassaDataItems As List(Of INavigationsButtonKassaDataItem), Filiallager As List(Of IFiliallager), Belegkreise As List(Of IKassaBelegkreis))
         ''' <summary>
         ''' Hands a job to the host (receipt writes, prints, drawer, terminal).
         ''' </summary>

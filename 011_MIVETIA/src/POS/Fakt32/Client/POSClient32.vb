@@ -230,7 +230,7 @@ Namespace POS.Fakt32.Client
             Return Task.Run(Function() DataAccess32.GetNavigationsButtonKassaDataItems(Nothing))
         End Function
 
-        Protected Overrides Sub OnNavigationsButtonsAdminModus(KassaDataItems As List(Of INavigationsButtonKassaDataItem), Filiallager As List(Of IFiliallager), Belegkreise As List(Of IKassaBelegkreis))
+        Protected Friend Overrides Sub OnNavigationsButtonsAdminModus(KassaDataItems As List(Of INavigationsButtonKassaDataItem), Filiallager As List(Of IFiliallager), Belegkreise As List(Of IKassaBelegkreis))
             DataAccess32.OnNavigationsButtonsAdminModus(KassaDataItems, Filiallager, Belegkreise)
         End Sub
 
