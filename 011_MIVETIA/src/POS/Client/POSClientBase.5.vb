@@ -321,10 +321,46 @@ Namespace POS.Client
         Public Property ErweitertesModul As Boolean
         Public Property MobilerScanner As Boolean
         Public Property TestAndy As Boolean
+        ' The screens bind their pop-up menus to these.
+        Private _booClosePopupMenue_Open As Boolean
         Public Property ClosePopupMenue_Open As Boolean
+            Get
+                Return _booClosePopupMenue_Open
+            End Get
+            Set(value As Boolean)
+                SetProperty(_booClosePopupMenue_Open, value)
+            End Set
+        End Property
+
+        Private _booKassaPopupMenue_Open As Boolean
         Public Property KassaPopupMenue_Open As Boolean
+            Get
+                Return _booKassaPopupMenue_Open
+            End Get
+            Set(value As Boolean)
+                SetProperty(_booKassaPopupMenue_Open, value)
+            End Set
+        End Property
+
+        Private _booSettingsPopupMenue_Open As Boolean
         Public Property SettingsPopupMenue_Open As Boolean
+            Get
+                Return _booSettingsPopupMenue_Open
+            End Get
+            Set(value As Boolean)
+                SetProperty(_booSettingsPopupMenue_Open, value)
+            End Set
+        End Property
+
+        Private _booParkenPopupMenu As Boolean
         Public Property ParkenPopupMenu As Boolean
+            Get
+                Return _booParkenPopupMenu
+            End Get
+            Set(value As Boolean)
+                SetProperty(_booParkenPopupMenu, value)
+            End Set
+        End Property
         Public Property String_Max_Length As Integer = 50
 
         Public Property Belegbearbeitung_erlaubt As Boolean
