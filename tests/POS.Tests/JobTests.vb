@@ -177,4 +177,22 @@ Public Class JobTests
         Assert.Equal("Frühstück", Neu.Text)
     End Sub
 
+    <Fact>
+    Public Sub Kartenzahlung_UeberDenHost()
+        Dim k As New Kassa("UPDATE DiverseEinstellungen SET POSKartenzahlungen = 1;")
+        k.Eingabe(FunktionsType.ProduktEingeben, "300")
+        k.Aufruf("AbschlussAnzeigen", POSClientBase.ArtAbschluss.StandardAbschluss)
+        Dim Terminal = k.POS.ZahlungsmittelAuswahl.First(Function(b) b.HeaderText = New Zahlungsmittel(ZahlungsmittelType.PaymentTerminal).Bezeichnung)
+        k.Aufruf("ZahlungsmittelAuswaehlen", Terminal)
+        k.Aufruf("FunktionAusfuehren", k.POS.GetFunktionsButton(FunktionsType.BonAbschlussFertigstellen))
+        Assert.Equal(4.5D, CDec(k.Erwarte(EventDataType.ButtonBankomatZahlungStarten)))
+        Threading.Thread.Sleep(500)
+        Assert.Null(k.Erwarte(EventDataType.BelegAbschliessen, 0))
+        ' The host reports the terminal's approval: the card payment is booked and the receipt closed.
+        k.Aufruf("BankomatZahlungErgebnis", 4.5D, False)
+        Dim Daten = CType(k.Erwarte(EventDataType.BelegAbschliessen), BelegAbschlussDaten)
+        Assert.Equal(4.5D, Daten.Beleg.Zahlungsdaten.First(Function(z) z.ZahlungsmittelType = ZahlungsmittelType.PaymentTerminal).Betrag)
+        Assert.Equal(0D, Daten.Beleg.OffenerBetrag)
+    End Sub
+
 End Class

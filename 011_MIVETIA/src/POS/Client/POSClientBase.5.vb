@@ -950,21 +950,23 @@ Namespace POS.Client
             If Button Is Nothing OrElse Not _objZahlungsmittelAuswahlDictionary.TryGetValue(Button, Zahlungsmittel) Then Exit Sub
             SelectedZahlungsmittelButton = Button
             SetAktuellesZahlungsmittel(Zahlungsmittel)
-            If Zahlungsmittel.Type = ZahlungsmittelType.PaymentTerminal Then
-                BankomatTerminal.StartTimer()
-                OnSendEventData(EventDataType.ButtonBankomatZahlungStarten, Beleg.OffenerBetrag)
-                Exit Sub
-            End If
             If EingabeText <> String.Empty Then EingabeZahlungUebernehmen()
         End Sub
 
         ''' <summary>
-        ''' Pays the typed amount (the open amount when nothing is typed) with the current means.
+        ''' Pays the typed amount (the open amount when nothing is typed) with the current means; a
+        ''' card payment starts the terminal and is booked when the host reports its answer.
         ''' </summary>
         Public Sub EingabeZahlungUebernehmen()
             If AktuellesZahlungsmittel Is Nothing Then Exit Sub
             Dim Betrag As Decimal
             If Not Decimal.TryParse(EingabeText, Betrag) Then Betrag = Beleg.OffenerBetrag
+            If AktuellesZahlungsmittel.Type = ZahlungsmittelType.PaymentTerminal Then
+                EingabeText = String.Empty
+                BankomatTerminal.StartTimer()
+                OnSendEventData(EventDataType.ButtonBankomatZahlungStarten, Betrag)
+                Exit Sub
+            End If
             Dim Bisher = Beleg.Zahlungsdaten.Where(Function(z) z.ZahlungsmittelType = AktuellesZahlungsmittel.Type).Sum(Function(z) z.Betrag)
             Beleg.AddZahlung(Bisher + Betrag, AktuellesZahlungsmittel.Bezeichnung, AktuellesZahlungsmittel.Type)
             EingabeText = String.Empty
@@ -1015,7 +1017,8 @@ Namespace POS.Client
         ''' A key of the terminal window (BankomatTerminal.OKButton or CancelButton) for the host.
         ''' </summary>
         Public Sub ButtonBankomatTerminal(Button As Integer)
-            BankomatTerminal.Aktiv = Button <> BankomatTerminal.CancelButton OrElse BankomatTerminal.Aktiv
+            ' Cancelling leaves the receipt open instead of waiting for the terminal.
+            If Button = BankomatTerminal.CancelButton Then BankomatTerminal.BonAbschlussFertigstellen = False
             OnSendEventData(EventDataType.ButtonBankomatTerminal, Button)
         End Sub
 
