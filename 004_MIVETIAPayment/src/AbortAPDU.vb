@@ -1,5 +1,3 @@
-Imports System.Collections.Generic
-
 ''' <summary>
 ''' The ECR's abort (06 B0). PTAbortAPDU is the terminal's 06 1E, a different thing.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' What GetData hands out in Data, told by its DataFlag. The items come in the order the events
 ''' delivered them; a job's Result (or Timeout) is its last item, after its receipts.

@@ -1,5 +1,3 @@
-Imports System.Collections.Generic
-
 ''' <summary>
 ''' Refund (06 31): the authorisation's amount and fixed bytes, behind the password.
 ''' </summary>
