@@ -74,4 +74,21 @@ Public Class KassaTests
         Assert.Equal(2, objViewer.PageCount)
     End Sub
 
+    <Fact>
+    Public Sub TischeBleibenAufDerGeblaettertenSeiteBisZumBereichswechsel()
+        Dim objPark = _objClient.ParkFunktion
+        objPark.AktuellerTischBereich = New TischBereich(5, "Saal", 1, 1, Nothing)
+        ' Two tables a page (130 x 80 buttons in landscape): 5 tables give 3 pages.
+        objPark.TischeViewer.SetActualSize(2 * 130 + 10, 80 + 10)
+        objPark.TischeViewer.NextPage()
+        Assert.Equal(2, objPark.TischeViewer.PageNumber)
+        Assert.Equal({3, 4}, objPark.TischeViewer.TischeCurrentPage.Select(Function(t) t.Nummer).ToArray())
+
+        objPark.AktuellerTischBereich = New TischBereich(3, "Garten", 2, 11, Nothing)
+        Assert.Equal(1, objPark.TischeViewer.PageNumber)
+        Assert.Equal({11, 12}, objPark.TischeViewer.TischeCurrentPage.Select(Function(t) t.Nummer).ToArray())
+        ' The moving screen pages the same area (one table a page while it has no size).
+        Assert.Equal(3, objPark.UmparkenTischeViewer.PageCount)
+    End Sub
+
 End Class

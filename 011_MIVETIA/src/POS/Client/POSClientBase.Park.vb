@@ -91,10 +91,13 @@ Namespace POS.Client
                     Return _objAktuellerTischBereich
                 End Get
                 Set(value As ITischBereich)
-                    If SetProperty(_objAktuellerTischBereich, value) AndAlso value IsNot Nothing Then
-                        For Each t In value.Tische
-                            t.GeparkterBon = _objGeparkteBons.FirstOrDefault(Function(b) b.TischBereichID = value.ID AndAlso b.TischNummer = t.Nummer)
-                        Next
+                    If SetProperty(_objAktuellerTischBereich, value) Then
+                        If value IsNot Nothing Then
+                            For Each t In value.Tische
+                                t.GeparkterBon = _objGeparkteBons.FirstOrDefault(Function(b) b.TischBereichID = value.ID AndAlso b.TischNummer = t.Nummer)
+                            Next
+                        End If
+                        TischeViewerInitialisieren()
                     End If
                 End Set
             End Property
@@ -158,21 +161,26 @@ Namespace POS.Client
                     Return _booPositionenAufnehmen
                 End Get
                 Set(value As Boolean)
-                    SetProperty(_booPositionenAufnehmen, value)
+                    If SetProperty(_booPositionenAufnehmen, value) Then TischeViewerInitialisieren()
                 End Set
             End Property
 
             ''' <summary>
-            ''' The screens' pagers are made when a screen first asks for them.
+            ''' The screens' pagers are made when a screen first asks for them and start again at page 1
+            ''' when the area or PositionenAufnehmen changes (moving offers every table of the area).
             ''' </summary>
             Public ReadOnly Property TischeViewer As TischeViewer
                 Get
                     If _objTischeViewer Is Nothing Then _objTischeViewer = New TischeViewer(Me)
-                    Dim Viewer = CType(_objTischeViewer, TischeViewer)
-                    If AktuellerTischBereich IsNot Nothing Then Viewer.Initialize(AktuellerTischBereich.Tische, PositionenAufnehmen)
-                    Return Viewer
+                    Return CType(_objTischeViewer, TischeViewer)
                 End Get
             End Property
+
+            Private Sub TischeViewerInitialisieren()
+                If AktuellerTischBereich Is Nothing Then Exit Sub
+                TischeViewer.Initialize(AktuellerTischBereich.Tische, PositionenAufnehmen)
+                UmparkenTischeViewer.Initialize(AktuellerTischBereich.Tische, False)
+            End Sub
 
             Public ReadOnly Property UmparkenTischeViewer As TischeViewer
                 Get
