@@ -607,7 +607,8 @@ Namespace POS.Client
                 Return _objBeleg
             End Get
             Protected Set(value As IPOSBeleg)
-                SetProperty(_objBeleg, value)
+                Dim Alt = _objBeleg
+                If SetProperty(_objBeleg, value) Then AbschlussAnzeigeVerbinden(Alt, value)
             End Set
         End Property
 
@@ -811,6 +812,15 @@ Namespace POS.Client
             Set(value As IKontoAuswahlItem)
                 SetProperty(_objSelectedKonto, value)
             End Set
+        End Property
+
+        ''' <summary>
+        ''' The revenue accounts offered by the account dialog: the data access hands them to the user-defined keys.
+        ''' </summary>
+        Public ReadOnly Property Konten As IEnumerable(Of IKontoAuswahlItem)
+            Get
+                Return BenutzerFunktionsButtons.OfType(Of FunktionsButton).Select(Function(b) b.Konten).FirstOrDefault(Function(k) k IsNot Nothing)
+            End Get
         End Property
 
         Public Sub KontoGewaehlt(ID As Long)

@@ -1,0 +1,2 @@
+Public Class POSBonKopfUserControl
+End Class

@@ -1,0 +1,2 @@
+Public Class POSBonSummeUserControl
+End Class

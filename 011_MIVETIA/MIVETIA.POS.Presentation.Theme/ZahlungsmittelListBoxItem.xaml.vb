@@ -1,0 +1,2 @@
+Public Class ZahlungsmittelListBoxItem
+End Class

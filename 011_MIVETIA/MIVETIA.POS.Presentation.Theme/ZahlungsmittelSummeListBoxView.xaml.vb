@@ -1,0 +1,2 @@
+Public Class ZahlungsmittelSummeListBoxView
+End Class
