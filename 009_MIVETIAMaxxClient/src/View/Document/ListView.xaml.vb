@@ -15,6 +15,18 @@ Namespace View.Document
 
         Private _listViewModel As ListViewModel = Nothing
 
+        Public Sub New()
+            InitializeComponent()
+            ' Columns come from the grid setting, further pages from the paging; a double click opens the properties.
+            DataGrid.SetBinding(MaxxDataGrid.GridSettingsProperty, New System.Windows.Data.Binding("ClientSettings.GridSetting"))
+            DataGrid.SetBinding(MaxxDataGrid.AutoPagingProperty, New System.Windows.Data.Binding("AutoPaging"))
+            DataGrid.AllowDrop = True
+            DataGrid.CanUserEditRows = False
+            Dim doubleClick As New System.Windows.Input.MouseBinding With {.Gesture = New System.Windows.Input.MouseGesture(System.Windows.Input.MouseAction.LeftDoubleClick)}
+            System.Windows.Data.BindingOperations.SetBinding(doubleClick, System.Windows.Input.InputBinding.CommandProperty, New System.Windows.Data.Binding("MouseDoubleClickCommand"))
+            DataGrid.InputBindings.Add(doubleClick)
+        End Sub
+
         Private Sub DocumentListView_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
             If e.NewValue IsNot Nothing Then

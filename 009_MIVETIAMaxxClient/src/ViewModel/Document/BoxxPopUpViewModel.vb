@@ -19,6 +19,21 @@ Namespace ViewModel.Document
 
         Public Property CloseCommand As New Command(AddressOf CloseDelegate)
 
+        ''' <summary>
+        ''' The pop-up's list shows this view model; its close button is the close command.
+        ''' </summary>
+        Public ReadOnly Property BoxxSearchMainViewModel As BoxxPopUpViewModel
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public ReadOnly Property CmdMainBeenden As Command
+            Get
+                Return CloseCommand
+            End Get
+        End Property
+
         Public Property ShowKontaktstammdatenCommand As New Command(Async Sub()
                                                                         Try
                                                                             ' The lambda reads the command's own Parameter. It

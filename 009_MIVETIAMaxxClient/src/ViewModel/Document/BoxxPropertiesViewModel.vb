@@ -17,6 +17,15 @@ Namespace ViewModel.Document
         Public Property SaveCommand As New Command(AddressOf SaveDelegate)
 
         ''' <summary>
+        ''' The head of the Boxx properties shows this view model (the current document and its save).
+        ''' </summary>
+        Public ReadOnly Property BoxxHeadViewModel As BoxxPropertiesViewModel
+            Get
+                Return Me
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Async Sub: no caller awaits this, so a failed save must be caught here. An unhandled one
         ''' would escape to the dispatcher.
         ''' </summary>

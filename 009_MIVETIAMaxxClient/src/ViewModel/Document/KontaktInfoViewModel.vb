@@ -21,6 +21,12 @@ Namespace ViewModel.Document
             End Get
         End Property
 
+        ''' <summary>
+        ''' The contact info shows no live Boxx job, so its job bar and job buttons stay hidden.
+        ''' </summary>
+        Public ReadOnly Property LiveBoxx As Boolean = False
+        Public ReadOnly Property IsJobOpen As Boolean = False
+
         Public Property CloseCommand As New Command(Sub()
                                                         Close(False)
                                                     End Sub)

@@ -211,6 +211,21 @@ Namespace ViewModel.Document
             End Get
         End Property
 
+        ''' <summary>
+        ''' The list page and the search pane of the list screen show parts of this view model.
+        ''' </summary>
+        Public ReadOnly Property ListPageViewModel As ListMainViewModel
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public ReadOnly Property FilterageViewModel As ListMainViewModel
+            Get
+                Return Me
+            End Get
+        End Property
+
         Public Property OptionenCommand As Command = New Command(AddressOf OptionenDelegate)
 
         Public Property FilterSettingCommand As New Command(AddressOf FilterSettingDelegate)

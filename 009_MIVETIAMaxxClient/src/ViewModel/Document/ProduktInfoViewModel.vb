@@ -17,6 +17,16 @@ Public Class ProduktInfoViewModel
         _ProduktInfo = ProduktInfo
     End Sub
 
+    ''' <summary>
+    ''' The product as text: title, short text and sales prices, one a line.
+    ''' </summary>
+    Public ReadOnly Property ProduktCollection As String
+        Get
+            Return String.Join(Environment.NewLine, _ProduktInfo.Title, _ProduktInfo.Kurztext,
+                               String.Format("VK netto: {0:N2}", _ProduktInfo.VKNetto), String.Format("VK brutto: {0:N2}", _ProduktInfo.VKBrutto))
+        End Get
+    End Property
+
     Public Property CloseCommand As Command = New Command(AddressOf Me.Close)
 
 End Class

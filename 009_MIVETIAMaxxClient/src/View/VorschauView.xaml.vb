@@ -1,4 +1,4 @@
-Namespace View.Document
+Namespace View
     ''' <summary>
     ''' The list's preview pane (VorschauViewModel).
     ''' </summary>
