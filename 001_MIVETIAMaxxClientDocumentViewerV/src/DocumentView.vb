@@ -1,9 +1,3 @@
-Imports System.Windows
-Imports System.Windows.Controls
-Imports System.Windows.Data
-Imports System.Windows.Markup
-Imports MIVETIA.MaxxClient.DocumentViewer.ViewModel
-
 Namespace Global.MIVETIA.MaxxClient.DocumentViewer
     ''' <summary>
     ''' Shows the Content of the DocumentViewManager that is its DataContext, with one template per

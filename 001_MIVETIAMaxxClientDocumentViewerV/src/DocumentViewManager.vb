@@ -1,7 +1,3 @@
-Imports System.IO
-Imports MIVETIA.MaxxClient.Document
-Imports MIVETIA.MaxxClient.DocumentViewer.ViewModel
-
 Namespace Global.MIVETIA.MaxxClient.DocumentViewer
     ''' <summary>
     ''' The viewer a file type is shown in. Types without a viewer of their own are converted to

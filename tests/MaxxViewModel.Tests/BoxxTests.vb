@@ -1,6 +1,3 @@
-Imports MIVETIA.MaxxClient.Boxx
-Imports MIVETIA.MaxxClient.Document
-
 ''' <summary>
 ''' The inbox (008 MaxxBoxx): the signed-in user's documents in the chosen states, with read states
 ''' kept by the Web API.

@@ -1,6 +1,3 @@
-Imports System.ComponentModel.DataAnnotations
-Imports MIVETIA.MaxxClient.Taxonomy
-
 ''' <summary>
 ''' The settings view models (008) against the Web API stand-in.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports MIVETIA.MaxxClient.Document
-
 ''' <summary>
 ''' The document list (008 DocumentListViewModel) over the SharePoint and Web API stand-ins.
 ''' </summary>

@@ -1,6 +1,3 @@
-Imports MIVETIA.MaxxClient.Document
-Imports MIVETIA.MaxxClient.Management
-
 ' One site store and the shared caches of 007: the tests run one after another.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -1,6 +1,3 @@
-Imports System.Diagnostics
-Imports MIVETIA.MaxxClient.Email
-
 ''' <summary>
 ''' Reading Outlook's mail folders (008 OutlookHelper, EmailItem) through the Outlook stand-in, over
 ''' .msg files in a folder of the test's own.

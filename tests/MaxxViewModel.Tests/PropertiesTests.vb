@@ -1,5 +1,3 @@
-Imports MIVETIA.MaxxClient.Email.OutlookDataObject
-
 ''' <summary>
 ''' Adding documents through the properties view model (008 DocumentPropertiesViewModel), as the
 ''' list creates it.

@@ -1,6 +1,3 @@
-Imports System.Windows.Threading
-Imports MIVETIA.MaxxClient.Management
-
 ''' <summary>
 ''' What the host (Fakt32 through 010's DocumentListDataService) hands the document list: its
 ''' settings, user settings and address book, here held in memory.

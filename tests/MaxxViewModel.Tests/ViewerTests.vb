@@ -1,6 +1,3 @@
-Imports MIVETIA.MaxxClient.DocumentViewer
-Imports MIVETIA.MaxxClient.DocumentViewer.ViewModel
-
 ''' <summary>
 ''' The preview (001 DocumentViewManager) of the documents of a list.
 ''' </summary>
@@ -25,7 +22,7 @@ Public Class ViewerTests
 
             Assert.Equal("Notiz.TXT", DirectCast(Await ShowAsync(viewer, list, "Notiz.TXT"), TextViewModel).Text)
             Assert.Equal("%PDF-1.4 Plan", Text.Encoding.ASCII.GetString(DirectCast(Await ShowAsync(viewer, list, "Plan.pdf"), PdfViewModel).PdfDocument.Content))
-            Dim mail = DirectCast(Await ShowAsync(viewer, list, "Anfrage.msg"), EmailViewModel)
+            Dim mail = DirectCast(Await ShowAsync(viewer, list, "Anfrage.msg"), DocumentViewer.ViewModel.EmailViewModel)
             Assert.Contains("Bitte liefern.", IO.File.ReadAllText(DirectCast(mail.SingleMailItem.Content, WebViewModel).HtmlFile))
             Dim failure = DirectCast(Await ShowAsync(viewer, list, "Brief.docx"), ExceptionViewModel)
             Assert.True(failure.InformationIsVisible)

@@ -1,7 +1,3 @@
-Imports MIVETIA.MaxxClient.Document
-Imports MIVETIA.MaxxClient.Document.Query
-Imports MIVETIA.MaxxClient.ViewModel
-
 Namespace Boxx
     ''' <summary>
     ''' The inbox of the document list: its setting (stored in the user settings as JSON), the box

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Namespace Email
     ''' <summary>
     ''' The Windows shell and OLE declarations that OutlookDataObject reads dropped Outlook items

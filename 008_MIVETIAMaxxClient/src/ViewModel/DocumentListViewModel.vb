@@ -1,16 +1,3 @@
-Imports System.Collections.ObjectModel
-Imports System.Diagnostics
-Imports System.IO
-Imports MIVETIA.MaxxClient.Boxx
-Imports MIVETIA.MaxxClient.DataContracts
-Imports MIVETIA.MaxxClient.Document
-Imports MIVETIA.MaxxClient.Document.Query
-Imports MIVETIA.MaxxClient.Email.OutlookDataObject
-Imports MIVETIA.MaxxClient.List
-Imports MIVETIA.MaxxClient.List.Kontakt
-Imports MIVETIA.MaxxClient.List.Produkt
-Imports QueryType = MIVETIA.MaxxClient.Document.Query.DocumentQueryDefinition.QueryType
-
 <Assembly: Runtime.CompilerServices.InternalsVisibleTo("MaxxViewModel.Tests")>
 
 Namespace ViewModel

@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 Namespace ViewModel
     ''' <summary>
     ''' Raised by <see cref="ViewModelBase.Close"/> once no Closing handler has cancelled.
