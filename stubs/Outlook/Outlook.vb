@@ -4,8 +4,6 @@
 ' is a mail folder and each .msg file in it a mail item, read with the served MsgReader; the
 ' folders at the top are the mailboxes. Deleting moves the file to the first mailbox's
 ' "Gelöschte Elemente" folder. There is no Outlook window, so ActiveExplorer returns Nothing.
-Imports System.IO
-Imports Storage = MsgReader.Outlook.Storage
 
 Namespace Microsoft.Office.Interop.Outlook
     Public Enum OlDefaultFolders

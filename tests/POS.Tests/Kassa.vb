@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The test till as the host sets it up: a fresh MariaDB database from the shipped schema and
 ''' Daten.sql, Settings32 pointed at it, the touch control created and initialised; every

@@ -1,4 +1,3 @@
-Imports System.Threading.Tasks
 Imports MIVETIA.POS.Touch
 
 Namespace POS.Client

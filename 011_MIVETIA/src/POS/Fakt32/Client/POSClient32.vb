@@ -1,6 +1,5 @@
 Imports System.Reflection
 Imports System.Runtime.InteropServices
-Imports System.Threading.Tasks
 Imports MIVETIA.POS.Client
 Imports MIVETIA.POS.Fakt32.Data
 Imports MIVETIA.POS.Touch
