@@ -1,18 +1,6 @@
 ' The endpoints of the Maxx Web API stand-in. SharePoint data is read and written through 007's own list classes
 ' (signed in on the token path) or straight in the shared site store; the service's own data (sync log, read
 ' states, chosen user groups) lies beside the site's file in the same store folder.
-Imports System.IO
-Imports System.Text
-Imports MaxxStubs.SharePoint
-Imports MIVETIA.MaxxClient
-Imports MIVETIA.MaxxClient.DataContracts
-Imports MIVETIA.MaxxClient.Document
-Imports MIVETIA.MaxxClient.List
-Imports MIVETIA.MaxxClient.List.Beleg
-Imports MIVETIA.MaxxClient.List.Kontakt
-Imports MIVETIA.MaxxClient.List.Produkt
-Imports MIVETIA.MaxxClient.Taxonomy
-Imports Newtonsoft.Json
 
 Public Class ServiceData
     Public Property SyncLog As New List(Of SyncLogItem)

@@ -2,10 +2,6 @@
 ' loopback with plain http (prefix MAXX_WEBAPI_PREFIX, default http://127.0.0.1:44353/). Replies are PascalCase JSON,
 ' Byte() as base64, booleans bare; a failure answers 400 with the header MaxxServerExceptionType and the message as
 ' plain text. The licence server's part (License, Connection, licensed users, user check, viewer key) always refuses.
-Imports System.IO
-Imports System.Net
-Imports System.Text
-Imports Newtonsoft.Json
 
 Public Class ServiceException
     Inherits Exception

@@ -1,9 +1,6 @@
 ' Stand-in for the SharePoint client object model (Microsoft.SharePoint.Client, not the product): only the members the
 ' MaxxClient code calls. As in the real library, loads and changes are queued and run on ExecuteQuery, here against the
 ' site store (SiteStore.vb). Sign-in is not rebuilt: a request needs credentials or a bearer header, any token is taken.
-Imports System.IO
-Imports System.Linq.Expressions
-Imports MaxxStubs.SharePoint
 
 Namespace Global.Microsoft.SharePoint.Client
 

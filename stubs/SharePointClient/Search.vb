@@ -1,9 +1,6 @@
 ' Stand-in for SharePoint search (Microsoft.SharePoint.Client.Search.Query, not the product): a KQL subset over the
 ' files of the site store's document libraries - free text (file text and name), IsContainer, ParentLink, Filename,
 ' FileExtension, Created, LastModifiedTime, CreatedBy, ModifiedBy, owstaxIdTaxKeyword and the maxx... columns.
-Imports System.Globalization
-Imports System.Text.RegularExpressions
-Imports MaxxStubs.SharePoint
 
 Namespace Global.Microsoft.SharePoint.Client.Search.Query
 

@@ -1,14 +1,6 @@
 ' Stand-in for a SharePoint Online site (not the product): lists, fields, items, files, folders, users, groups and
 ' keyword terms of one site, kept in one JSON file per site under MAXX_SHAREPOINT_STORE (default <temp>/maxx-sharepoint).
 ' The CSOM replacement (this assembly) and the Web API replacement (stubs/MaxxWebApi) read and write the same files.
-Imports System.Globalization
-Imports System.IO
-Imports System.Text.RegularExpressions
-Imports System.Xml.Linq
-Imports Microsoft.SharePoint.Client
-Imports Microsoft.SharePoint.Client.Taxonomy
-Imports Newtonsoft.Json
-Imports Newtonsoft.Json.Linq
 
 Namespace Global.MaxxStubs.SharePoint
 

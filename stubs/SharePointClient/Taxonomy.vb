@@ -1,6 +1,5 @@
 ' Stand-in for the SharePoint taxonomy client (Microsoft.SharePoint.Client.Taxonomy, not the product): the site's
 ' keyword term set in the site store, and keyword values of list items.
-Imports MaxxStubs.SharePoint
 
 Namespace Global.Microsoft.SharePoint.Client.Taxonomy
 

@@ -1,7 +1,3 @@
-Imports System.ComponentModel.DataAnnotations
-Imports MIVETIA.MaxxClient.List.Kontakt
-Imports MIVETIA.MaxxClient.List.Produkt
-
 ''' <summary>The error conventions between client and Web API, and the mended faults on the jobs' paths.</summary>
 Public Class FaultTests
 

@@ -1,10 +1,3 @@
-Imports System.Text
-Imports MIVETIA.MaxxClient.Document.Query
-Imports MIVETIA.MaxxClient.List.Beleg
-Imports MIVETIA.MaxxClient.List.Kontakt
-Imports MIVETIA.MaxxClient.List.Produkt
-Imports SP = Microsoft.SharePoint.Client
-
 ''' <summary>One test a job, through 007's own classes against the SharePoint and Web API stand-ins.</summary>
 Public Class JobTests
 

@@ -1,5 +1,3 @@
-Imports System.Text
-
 ''' <summary>
 ''' Sites for the tests: each test gets a new site on the SharePoint stand-in, set up through the Web API stand-in
 ''' (started here in the test process unless MAXX_WEBAPI_URL names a running one).

@@ -1,7 +1,3 @@
-Imports System.Runtime.Serialization
-Imports Newtonsoft.Json
-Imports MIVETIA.MaxxClient.Document.Query
-
 Namespace Boxx
     ''' <summary>
     ''' What the MaxxBoxx (the user's document inbox) shows and does: the assignees and states it filters on, whether
