@@ -20,8 +20,10 @@ Namespace ViewModel.Document
         Public Property CloseCommand As New Command(AddressOf CloseDelegate)
 
         ''' <summary>
-        ''' The pop-up's list shows this view model; its close button is the close command.
+        ''' The pop-up's list shows this view model; its close button is the close command, labelled Label.
         ''' </summary>
+        Public ReadOnly Property Label As String = "Schließen"
+
         Public ReadOnly Property BoxxSearchMainViewModel As BoxxPopUpViewModel
             Get
                 Return Me
