@@ -1,6 +1,3 @@
-Imports System.Runtime.InteropServices
-Imports MIVETIA.POS.Fakt32.Client
-
 ''' <summary>
 ''' The host's way into the touch register: creates the Fakt32 client and shows the first screen,
 ''' the desktop one (0) or the tablet/smartphone one (1, 2). The screens are WPF; where WPF is

@@ -1,9 +1,3 @@
-Imports System.Threading.Tasks
-Imports System.Windows.Threading
-Imports MIVETIA.Caching.Client
-Imports MIVETIA.POS.Fakt32.Client
-Imports MIVETIA.POS.Touch
-
 Namespace POS.Client
 
     ''' <summary>

@@ -1,5 +1,3 @@
-Imports MIVETIA.POS.Touch
-
 Namespace POS.Client
     Partial Public MustInherit Class POSClientBase
 

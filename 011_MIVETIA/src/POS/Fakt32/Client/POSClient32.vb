@@ -1,9 +1,3 @@
-Imports System.Reflection
-Imports System.Runtime.InteropServices
-Imports MIVETIA.POS.Client
-Imports MIVETIA.POS.Fakt32.Data
-Imports MIVETIA.POS.Touch
-
 Namespace POS.Fakt32.Client
 
     ''' <summary>
