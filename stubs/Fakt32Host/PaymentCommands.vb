@@ -74,13 +74,7 @@ Partial Public Module HostCommands
         Dim own = args.TakeWhile(Function(a) a <> "+").ToArray()
         start(own)
         If poll Then PollPayment()
-        Dim rest = args.Skip(own.Length + 1).ToArray()
-        If rest.Length = 0 Then Return
-        Try
-            GetType(HostCommands).GetMethod(rest(0), BindingFlags.Public Or BindingFlags.Static Or BindingFlags.IgnoreCase).Invoke(Nothing, {rest.Skip(1).ToArray()})
-        Catch ex As TargetInvocationException
-            Throw ex.InnerException
-        End Try
+        PosWeiter(args)
     End Sub
 
     ''' <summary>Polls GetData as the host does until the job's result or timeout (200 s at most).</summary>
