@@ -1,5 +1,5 @@
 ' Stand-in for ComponentOne C1.WPF.4: drag-and-drop manager over standard WPF drag and drop. A
-' registered drop target accepts drops and raises DragDrop with the dropped data.
+' registered drop target accepts drops and raises DragDrop.
 
 Public Class C1DragDropManager
 
@@ -13,19 +13,11 @@ Public Class C1DragDropManager
     End Sub
 
     Private Sub OnDrop(sender As Object, e As DragEventArgs)
-        RaiseEvent DragDrop(Me, New DragDropEventArgs(sender, e.Data))
+        RaiseEvent DragDrop(Me, New DragDropEventArgs())
     End Sub
 End Class
 
 ''' <summary>Something was dropped on a registered target.</summary>
 Public Class DragDropEventArgs
     Inherits EventArgs
-
-    Public Sub New(dropTarget As Object, data As IDataObject)
-        Me.DropTarget = dropTarget
-        Me.Data = data
-    End Sub
-
-    Public ReadOnly Property DropTarget As Object
-    Public ReadOnly Property Data As IDataObject
 End Class
