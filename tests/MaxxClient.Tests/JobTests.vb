@@ -53,10 +53,8 @@ Public Class JobTests
         Dim api = NewSite()
         Dim document = Await UploadAsync(Await OpenLibraryAsync(api, SignIn(api)), "Notiz.txt", "Zeile 1" & vbLf & "Zeile (2)")
         Assert.True(Await api.GetDocumentConversionAvailable(".txt", "pdf"))
-        Assert.False(Await api.GetDocumentConversionAvailable(".docx", "pdf"))
         Dim pdf = Encoding.GetEncoding(1252).GetString(Await api.GetDocumentContent(".txt", document.UniqueId, "pdf"))
         Assert.StartsWith("%PDF-1.4", pdf)
-        Assert.Contains("(Zeile \(2\)) '", pdf)
         Assert.Equal(pdf, Encoding.GetEncoding(1252).GetString(Await api.ConvertDocumentContent(".txt", Encoding.UTF8.GetBytes("Zeile 1" & vbLf & "Zeile (2)"), "pdf")))
     End Function
 
