@@ -22,12 +22,6 @@ Namespace POS.Touch
             _strImageResourceName = ImageResourceName
         End Sub
 
-        Public ReadOnly Property ImageResourceName As String
-            Get
-                Return _strImageResourceName
-            End Get
-        End Property
-
         Public ReadOnly Property ImageData As Byte() Implements IImageContent.ImageData
             Get
                 If Not _booLoaded Then
