@@ -580,7 +580,6 @@ Namespace POS.Client
                     End If
             End Select
             If Position IsNot Nothing Then OnPositionChanged(Position)
-            BelegBerechnen()
             If Abschliessen AndAlso Position IsNot Nothing AndAlso Position.PlatzhalterNeu AndAlso Position.NurText Then PositionAbschliessen()
         End Sub
 
@@ -659,40 +658,6 @@ Namespace POS.Client
         End Sub
 
         ''' <summary>
-        ''' Sums the receipt: each position's amount after its discount, then the total discount.
-        ''' </summary>
-        Protected Friend Sub BelegBerechnen()
-            Dim Zwischensumme As Decimal = 0D
-            Dim Menge As Decimal = 0D
-            Dim Anzahl As Integer = 0
-            For Each p In Beleg.Positionen
-                If p.PlatzhalterNeu Then Continue For
-                p.Betrag = PositionsBetrag(p)
-                Zwischensumme += p.Betrag
-                Menge += p.Menge
-                Anzahl += 1
-            Next
-            Dim Rabatt As Decimal = 0D
-            Select Case Beleg.RabattArt
-                Case RabattArt.Prozent : Rabatt = (Zwischensumme * Beleg.RabattSatz / 100D).Rounded(2)
-                Case RabattArt.Betrag : Rabatt = Beleg.RabattSatz
-            End Select
-            Beleg.Zwischensumme = Zwischensumme
-            Beleg.RabattBetrag = Rabatt
-            Beleg.GesamtMenge = Menge
-            Beleg.AnzahlPositionen = Anzahl
-            Beleg.GesamtSumme = Zwischensumme - Rabatt
-        End Sub
-
-        Private Shared Function PositionsBetrag(p As IPOSPosition) As Decimal
-            Select Case p.RabattArt
-                Case RabattArt.Prozent : Return (p.AnzeigeBetrag - p.AnzeigeBetrag * p.RabattSatz / 100D).Rounded(2)
-                Case RabattArt.Betrag : Return p.AnzeigeBetrag - p.RabattSatz
-                Case Else : Return p.AnzeigeBetrag
-            End Select
-        End Function
-
-        ''' <summary>
         ''' A product key: a group opens its level, a product fills the input line and is booked.
         ''' </summary>
         Public Async Function ProduktButtonGewaehlt(Button As IProduktButton) As Task
@@ -755,7 +720,6 @@ Namespace POS.Client
             Beleg.AddPosition(Neu)
             Neu.PosIndex = Beleg.Positionen.IndexOf(Neu) + 1
             Eingabe.ResetPlatzhalter()
-            BelegBerechnen()
             AktuellePosition = Eingabe
             AktuelleEingabeFunktion = FunktionsType.ProduktEingeben
             OnSendEventData(EventDataType.PositionAbschliessen, Neu)
@@ -763,7 +727,6 @@ Namespace POS.Client
         End Sub
 
         Public Sub OnPositionChanged(Position As IPOSPosition)
-            BelegBerechnen()
             OnSendEventData(EventDataType.PositionChanged, Position)
             OnPropertyChanged(NameOf(AktuellePosition))
         End Sub
@@ -771,7 +734,6 @@ Namespace POS.Client
         Public Sub OnPositionLoeschen(Position As IPOSPosition)
             If Position Is Nothing OrElse Position.PlatzhalterNeu Then Exit Sub
             Beleg.RemovePosition(Position)
-            BelegBerechnen()
             AktuellePosition = Platzhalter()
             OnSendEventData(EventDataType.PositionLoeschen, Position)
             SetButtonsEnabled()
@@ -785,7 +747,6 @@ Namespace POS.Client
             If Position Is Nothing OrElse Position.NurText Then Exit Sub
             If plus Then Position.Menge += 1D
             If minus Then Position.Menge -= 1D
-            BelegBerechnen()
             OnSendEventData(EventDataType.MengePlusMinus, Position)
         End Sub
 

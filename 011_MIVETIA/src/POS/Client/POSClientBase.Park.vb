@@ -301,7 +301,6 @@ Namespace POS.Client
                         _objPOSClient.Beleg.AddPosition(Neu)
                     Next
                     _objPOSClient.Wiederaufnahme = True
-                    _objPOSClient.BelegBerechnen()
                     _objPOSClient.AktuellePosition = _objPOSClient.Platzhalter()
                     _objPOSClient.OnSendEventData(Fakt32.Client.EventDataType.GeparktePositionenLoeschen, SelectedBons.Select(Function(b) b.ID).ToArray())
                 Else
