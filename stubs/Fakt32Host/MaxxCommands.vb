@@ -45,7 +45,7 @@ Partial Public Module HostCommands
     ''' <summary>
     ''' MaxxEinrichten &lt;siteUrl&gt; [licence]: what the settings dialog (WPF) stores, for the stand-in's own
     ''' database: the MAXX tables from the schema that ships with 010, the site's library set up on the Web API,
-    ''' maxx switched on with the site and the licence.
+    ''' maxx switched on with the site and the licence given (none without it).
     ''' </summary>
     Public Sub MaxxEinrichten(args As String())
         Dim host = MaxxDatabaseSettings()
@@ -71,7 +71,7 @@ Partial Public Module HostCommands
         Dim databaseGuid = MIVETIA.MaxxClient.Data.DataAccess32.GetDatabaseGuid()
         Call New MIVETIA.MaxxClient.WebApiClient(settings, MIVETIA.MaxxClient.DataContracts.ProgramKey.Maxx, databaseGuid).
             SiteSetupAsync(New MIVETIA.MaxxClient.DataContracts.SiteSetup With {.DocumentLibraryName = settings.DocumentLibraryName}).GetAwaiter().GetResult()
-        MIVETIA.MaxxClient.Data.DataAccess32.StoreMaxxSettings(settings, If(args.Length > 1, args(1), "ABCDEF-GHIJKL-MNOPQR"), False, databaseGuid)
+        MIVETIA.MaxxClient.Data.DataAccess32.StoreMaxxSettings(settings, If(args.Length > 1, args(1), String.Empty), False, databaseGuid)
         Console.WriteLine($"maxx eingerichtet: {settings.SharePointURL}")
     End Sub
 

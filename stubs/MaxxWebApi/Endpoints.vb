@@ -46,11 +46,11 @@ Public Module Endpoints
         Return list.LiveItems.Where(Function(i) columnValues.Any(Function(c) c.Item2.HasValue AndAlso Equals(SiteStore.GetValue(site, list, i, c.Item1), c.Item2.Value))).Select(Function(i) i.Id).ToList()
     End Function
 
-    ''' <summary>Whether any file of the library refers to one of the ids through the lookup column.</summary>
+    ''' <summary>Whether any file of the library refers to one of the ids through the lookup column (a file without the link refers to nothing).</summary>
     Private Function DocumentsRefer(site As SiteData, libraryName As String, column As String, ids As List(Of Integer)) As Boolean
         Dim library = site.GetList(libraryName)
         Return library.LiveItems.Any(Function(i) Not i.IsFolder AndAlso
-            TryCast(SiteStore.GetValue(site, library, i, column), Microsoft.SharePoint.Client.FieldLookupValue())?.Any(Function(v) ids.Contains(v.LookupId)))
+            If(TryCast(SiteStore.GetValue(site, library, i, column), Microsoft.SharePoint.Client.FieldLookupValue())?.Any(Function(v) ids.Contains(v.LookupId)), False))
     End Function
 
     Public Async Function AnswerAsync(r As Request) As Task(Of Object)
@@ -72,6 +72,14 @@ Public Module Endpoints
             Case "Management/SiteSetup"
                 Dim setup = r.Read(Of SiteSetup)()
                 Await ProvisionAsync(r, setup.DocumentLibraryName)
+                If setup.RootFolderNames IsNot Nothing AndAlso setup.RootFolderNames.Any() Then
+                    Dim library = Await DocumentLibrary.CreateDocumentLibraryAsync(New DocumentLibraryDefinition(Await SignInAsync(r), setup.DocumentLibraryName))
+                    For Each name In setup.RootFolderNames
+                        Dim folder = library.CreateFolder()
+                        folder.Name = name
+                        Await folder.ExecuteUpdateAsync()
+                    Next
+                End If
                 Return New SiteSetupResult With {.DocumentLibraryName = setup.DocumentLibraryName}
             Case "Management/CheckSiteUpgrade"
                 Dim upgrade = r.Read(Of SiteUpgrade)()

@@ -22,6 +22,9 @@ Public Class WebApiClient32Tests
             Return url
         End Function)
 
+    ''' <summary>The host's stored licence: the tests' own string, which nothing on these paths validates.</summary>
+    Private Const TestLicence As String = "licence of the test"
+
     Private ReadOnly _database As New MaxxDatabase()
     Private ReadOnly _settings As ConfigurationSettings
     Private ReadOnly _site As WebApiClient
@@ -35,7 +38,7 @@ Public Class WebApiClient32Tests
             .TenantName = "contoso", .ApplicationID = Guid.NewGuid().ToString(), .RediretURL = "https://localhost/", .DocumentLibraryName = "Dokumente"}
         _site = New WebApiClient(_settings, ProgramKey.Fakt, Guid.NewGuid())
         _site.SiteSetupAsync(New SiteSetup With {.DocumentLibraryName = "Dokumente"}).GetAwaiter().GetResult()
-        DataAccess32.StoreMaxxSettings(_settings, "ABCDEF-GHIJKL-MNOPQR", False, Guid.NewGuid())
+        DataAccess32.StoreMaxxSettings(_settings, TestLicence, False, Guid.NewGuid())
         _host.Initialize(MaxxDatabase.Settings())
     End Sub
 
@@ -117,9 +120,23 @@ Public Class WebApiClient32Tests
     End Sub
 
     <Fact>
+    Public Sub ContactDocumentsCheckPassesOverAProductDocument()
+        _host.UpdateKontaktItem(Adresse(1, "Muster GmbH"))
+        _host.UpdateProduktItem(New ProduktInfo32_DTO With {.ID = 10, .VollstaendigeProduktnummer = "A-100", .Kurztext = "Druckerpapier A4"})
+        Dim client = ClientContext.CreateClientContextAsync(_settings.SharePointURL, "anna@contoso.test", "secret").GetAwaiter().GetResult()
+        Dim produkte = ProduktLibrary.CreateProduktLibraryAsync(client).GetAwaiter().GetResult()
+        Eventually(Function() Kontakt(1) IsNot Nothing AndAlso produkte.GetListItemAsync(Nothing, 10).GetAwaiter().GetResult() IsNot Nothing)
+        UploadReferringTo(Nothing, 10)
+
+        Assert.False(_host.GetKontaktDocumentsExists(1))
+        UploadReferringTo(1, Nothing)
+        Assert.True(_host.GetKontaktDocumentsExists(1))
+    End Sub
+
+    <Fact>
     Public Sub MaxxSwitchedOffSendsNothing()
         _settings.MaxxIsActivated = False
-        DataAccess32.StoreMaxxSettings(_settings, "ABCDEF-GHIJKL-MNOPQR", False, Guid.NewGuid())
+        DataAccess32.StoreMaxxSettings(_settings, TestLicence, False, Guid.NewGuid())
 
         _host.UpdateKontaktItem(Adresse(1, "Muster GmbH"))
         _host.UpdateProduktItem(New ProduktInfo32_DTO With {.ID = 10, .Kurztext = "Druckerpapier A4"})
@@ -136,6 +153,6 @@ Public Class WebApiClient32Tests
         _host.RemoveMaxxConnection()
 
         Assert.True(DataAccess32.GetMaxxSettings().MaxxIsActivated)
-        Assert.Equal("ABCDEF-GHIJKL-MNOPQR", DataAccess32.GetLicense())
+        Assert.Equal(TestLicence, DataAccess32.GetLicense())
     End Sub
 End Class
