@@ -22,10 +22,12 @@ Namespace ViewModel.Document
         End Property
 
         ''' <summary>
-        ''' The contact info shows no live Boxx job, so its job bar and job buttons stay hidden.
+        ''' The contact info starts with no live Boxx job, so its job bar and job buttons stay hidden.
+        ''' Settable, as the view binds them (IsJobOpen and Ansprechpartner two-way).
         ''' </summary>
-        Public ReadOnly Property LiveBoxx As Boolean = False
-        Public ReadOnly Property IsJobOpen As Boolean = False
+        Public Property LiveBoxx As Boolean = False
+        Public Property IsJobOpen As Boolean = False
+        Public Property Ansprechpartner As Object
 
         Public Property CloseCommand As New Command(Sub()
                                                         Close(False)
