@@ -66,6 +66,9 @@ Public Class QueryViewModel
             If Me.DocumentListViewModel.DocumentLibrary IsNot Nothing Then
                 AddHandler Me.DocumentListViewModel.DocumentLibrary.DocumentQuery.PropertyChanged, AddressOf DocumentQuery_PropertyChanged
             End If
+            ' The search fields take the query first, then the filter setting (FilterUserControl's order).
+            OnPropertyChanged(NameOf(DocumentQuery))
+            OnPropertyChanged(NameOf(FilterSetting))
         End If
     End Sub
 
@@ -92,6 +95,22 @@ Public Class QueryViewModel
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' The search fields' Source and FilterSettings: the filter setting is handed on only once the
+    ''' query exists, as FilterUserControl builds its fields from Source as it is then.
+    ''' </summary>
+    Public ReadOnly Property DocumentQuery As Object
+        Get
+            Return Me.DocumentListViewModel.DocumentLibrary?.DocumentQuery
+        End Get
+    End Property
+
+    Public ReadOnly Property FilterSetting As Filter.FilterSetting
+        Get
+            Return If(Me.DocumentQuery Is Nothing, Nothing, Me.ClientSettings?.FilterSetting)
+        End Get
+    End Property
 
     Public Delegate Function GetKontaktInfo() As KontaktInfo
     Public Property GetKontaktInfoDelegate As GetKontaktInfo = Nothing
