@@ -19,6 +19,8 @@ End Class
 
 Public Class SiteSetup
     Public Property DocumentLibraryName As String
+    ''' <summary>The library's new root folders (the settings wizard's), created with it.</summary>
+    Public Property RootFolderNames As IEnumerable(Of String)
 End Class
 
 Public Class SiteSetupResult

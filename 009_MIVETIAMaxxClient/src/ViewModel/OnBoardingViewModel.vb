@@ -3,8 +3,9 @@ Imports MIVETIA.MaxxClient.Management
 
 Namespace ViewModel
 ''' <summary>
-''' The settings wizard: step 0 connects the SharePoint site with the licence key, step 1 chooses the
-''' document library and its root folders; completing stores the settings and the licence through
+''' The settings wizard: step 0 connects the SharePoint site with the licence key (validated by
+''' LicenseEditing), step 1 chooses the document library and its new root folders (RootFolderCollection);
+''' completing sets up the library with those folders and stores the settings and the licence through
 ''' the data service.
 ''' </summary>
 Public Class OnBoardingViewModel
@@ -36,15 +37,11 @@ Public Class OnBoardingViewModel
             Me.IsBusy = True
             Await Me.DataService.ReadSettingsAsync()
             Me.WebApiClient.SetCurrentSettings(Me.Settings)
-            Dim key = If(Me.DataService.LicenseKey, String.Empty).Split("-"c)
-            If key.Length = 3 Then
-                Me.LicenseKey1 = key(0)
-                Me.LicenseKey2 = key(1)
-                Me.LicenseKey3 = key(2)
-            End If
-            For Each folder In Me.DataService.DefaultRootFolder
-                Me.RootFolders.Add(New RootFolderName With {.Name = folder})
-            Next
+            Dim key As New LicenseEditing(Me.DataService.LicenseKey)
+            Me.LicenseKey1 = key.Part1
+            Me.LicenseKey2 = key.Part2
+            Me.LicenseKey3 = key.Part3
+            Me.RootFolders.Initialize(Me.DataService.DefaultRootFolder, {})
             AddHandler Me.Settings.PropertyChanged, Sub(s, e) Me.HasChanges = True
             Me.HasChanges = False
             OnPropertyChanged(NameOf(Settings))
@@ -121,29 +118,32 @@ Public Class OnBoardingViewModel
     End Property
 
     ''' <summary>
-    ''' The three parts of six characters, joined by dashes.
+    ''' The key as LicenseEditing gives it: the three parts of six characters (18 characters).
     ''' </summary>
     Public ReadOnly Property LicenseKey As String
         Get
-            Return String.Join("-", Me.LicenseKey1, Me.LicenseKey2, Me.LicenseKey3)
+            Return Me.License.GetLicenseKey()
         End Get
     End Property
 
+    Private Function License() As LicenseEditing
+        Return New LicenseEditing(Nothing) With {.Part1 = Me.LicenseKey1, .Part2 = Me.LicenseKey2, .Part3 = Me.LicenseKey3}
+    End Function
+
     Public ReadOnly Property DocumentLibraryNames As New ObservableCollection(Of String)
-    Public ReadOnly Property RootFolders As New ObservableCollection(Of RootFolderName)
+    Public ReadOnly Property RootFolders As New RootFolderCollection()
 
     Public Sub StepBack()
         If Me.StepIndex > 0 Then Me.StepIndex -= 1
     End Sub
 
     ''' <summary>
-    ''' Step 0 to 1: the site is checked and registered with the licence key, then its libraries are read.
+    ''' Step 0 to 1: the licence key is validated (LicenseEditing's message), the site is checked and
+    ''' registered with it, then its libraries and the chosen library's root folders are read.
     ''' </summary>
     Public Async Function StepForwardAsync() As Task
         If Me.StepIndex <> 0 Then Return
-        If {Me.LicenseKey1, Me.LicenseKey2, Me.LicenseKey3}.Any(Function(k) k Is Nothing OrElse k.Trim().Length <> 6) Then
-            Throw New MIVETIAException("Bitte geben Sie den Lizenzschlüssel vollständig ein (3 x 6 Zeichen).")
-        End If
+        Me.License.ValidateObject()
         If String.IsNullOrWhiteSpace(Me.Settings.SharePointURL) Then Throw New MIVETIAException("Bitte geben Sie die SharePoint-Adresse ein.")
         Try
             Me.IsBusy = True
@@ -156,6 +156,9 @@ Public Class OnBoardingViewModel
             For Each name In Await Me.WebApiClient.GetDocumentLibraryNamesAsync()
                 Me.DocumentLibraryNames.Add(name)
             Next
+            If Me.DocumentLibraryNames.Contains(Me.Settings.DocumentLibraryName) Then
+                Me.RootFolders.Initialize(Me.DataService.DefaultRootFolder, Await Me.WebApiClient.GetDocumentLibraryRootFolderNamesAsync())
+            End If
             Me.StepIndex = 1
         Finally
             Me.IsBusy = False
@@ -163,12 +166,15 @@ Public Class OnBoardingViewModel
     End Function
 
     ''' <summary>
-    ''' Switches maxx on and stores the settings with the licence key; only after the site was
-    ''' registered with that key (step 1).
+    ''' Validates the root folders, sets up the library with the new ones, switches maxx on and stores
+    ''' the settings with the licence key; only after the site was registered with that key (step 1).
     ''' </summary>
     Public Async Function CompleteOnBoardingAsync() As Task
         If Me.StepIndex <> 1 Then Throw New MIVETIAException("Bitte stellen Sie zuerst die Verbindung zu SharePoint her (Weiter).")
         If String.IsNullOrWhiteSpace(Me.Settings.DocumentLibraryName) Then Throw New MIVETIAException("Bitte wählen Sie eine Bibliothek.")
+        Me.RootFolders.ValidateObject()
+        Me.WebApiClient.SetCurrentSettings(Me.Settings)
+        Await Me.WebApiClient.SiteSetupAsync(New DataContracts.SiteSetup With {.DocumentLibraryName = Me.Settings.DocumentLibraryName, .RootFolderNames = Me.RootFolders.GetRootFolderItems().ToList()})
         Me.Settings.MaxxIsActivated = True
         Await Me.DataService.SaveSettingsCompleteAsync(Me.LicenseKey)
         Me.HasChanges = False
@@ -188,13 +194,6 @@ Public Class OnBoardingViewModel
         Me.HasChanges = False
         OnPropertyChanged(NameOf(IsConnected))
     End Sub
-End Class
-
-''' <summary>
-''' One editable root folder name of the wizard's folder list.
-''' </summary>
-Public Class RootFolderName
-    Public Property Name As String
 End Class
 
 ''' <summary>
