@@ -37,11 +37,20 @@ Public Class Kassa
         Client.SetValue("Verkaeufer", POS.VerkaeuferCollection.First(Function(v) v.ID = 2))
     End Sub
 
-    Public Shared Sub Ausfuehren(Db As String, Sql As String)
+    ''' <summary>
+    ''' Runs the SQL; its values come as @1, @2, ...
+    ''' </summary>
+    Public Shared Sub Ausfuehren(Db As String, Sql As String, ParamArray Werte As Object())
         Using Verbindung As New SqlOnMariaDb.MariaDbConnection("127.0.0.1", Db, "mivetia", "mivetia", 5)
             Verbindung.Open()
             Using Befehl = Verbindung.CreateCommand()
                 Befehl.CommandText = Sql
+                For i = 0 To Werte.Length - 1
+                    Dim Parameter = Befehl.CreateParameter()
+                    Parameter.ParameterName = "@" & (i + 1)
+                    Parameter.Value = Werte(i)
+                    Befehl.Parameters.Add(Parameter)
+                Next
                 Befehl.ExecuteNonQuery()
             End Using
         End Using

@@ -89,14 +89,7 @@ Namespace POS.Client
                     Return _objAktuellerTischBereich
                 End Get
                 Set(value As ITischBereich)
-                    If SetProperty(_objAktuellerTischBereich, value) Then
-                        If value IsNot Nothing Then
-                            For Each t In value.Tische
-                                t.GeparkterBon = _objGeparkteBons.FirstOrDefault(Function(b) b.TischBereichID = value.ID AndAlso b.TischNummer = t.Nummer)
-                            Next
-                        End If
-                        TischeViewerInitialisieren()
-                    End If
+                    If SetProperty(_objAktuellerTischBereich, value) Then TischeViewerInitialisieren()
                 End Set
             End Property
 
@@ -232,8 +225,14 @@ Namespace POS.Client
                 End Get
             End Property
 
+            ''' <summary>
+            ''' Each table shows the bon parked on it; an empty table gets a new bon to park on.
+            ''' </summary>
             Private Sub BonsLaden()
                 _objGeparkteBons = _objPOSClient.LoadGeparkteBons().ToList()
+                Dim Bereiche As New Touch.TischBereiche
+                Bereiche.AddRange(TischBereiche)
+                Bereiche.AnzeigeTischeAktualisieren(_objGeparkteBons, True)
                 OnPropertyChanged(NameOf(GeparkteBons))
             End Sub
 
@@ -246,11 +245,11 @@ Namespace POS.Client
                 SelectedBons.Clear()
                 VorhandenePositionen.Clear()
                 AktuellerBon = Nothing
-                BonsLaden()
                 TischBereiche.Clear()
                 For Each b In _objPOSClient.LoadTischBereiche()
                     TischBereiche.Add(b)
                 Next
+                BonsLaden()
                 _objAktuellerTischBereich = Nothing
                 AktuellerTischBereich = TischBereiche.FirstOrDefault()
                 FensterAnzeigen = True
@@ -277,13 +276,11 @@ Namespace POS.Client
 
             ''' <summary>
             ''' Parks the receipt on the chosen bon (the host writes it), or takes the chosen
-            ''' positions up into the receipt (the host deletes them from the park).
+            ''' positions up into the receipt (the host deletes them from the park). Splitten (the
+            ''' split overlay, the tablet's settling) takes the marked quantities: the host gets
+            ''' those positions and keeps the rest of the bons.
             ''' </summary>
-            Public Sub ParkenFertigstellen(OK As Boolean)
-                If Not OK Then
-                    ParkenAbbrechen()
-                    Exit Sub
-                End If
+            Public Sub ParkenFertigstellen(Splitten As Boolean)
                 If PositionenAufnehmen Then
                     Dim Positionen = VorhandenePositionen.Where(Function(p) p.Uebernehmen).ToList()
                     If Positionen.Count = 0 Then Exit Sub
@@ -302,7 +299,7 @@ Namespace POS.Client
                     Next
                     _objPOSClient.Wiederaufnahme = True
                     _objPOSClient.AktuellePosition = _objPOSClient.Platzhalter()
-                    _objPOSClient.OnSendEventData(Fakt32.Client.EventDataType.GeparktePositionenLoeschen, SelectedBons.Select(Function(b) b.ID).ToArray())
+                    _objPOSClient.OnSendEventData(Fakt32.Client.EventDataType.GeparktePositionenLoeschen, If(Splitten, CObj(Positionen.ToArray()), SelectedBons.Select(Function(b) b.ID).ToArray()))
                 Else
                     If _objPOSClient.Beleg.AnzahlPositionen = 0 Then Exit Sub
                     If AktuellerBon Is Nothing Then AktuellerBon = GeparkterBon.CreateNeuenFreiDefinierbarenBon(_objPOSClient.Kunde?.Name)
@@ -336,10 +333,12 @@ Namespace POS.Client
             End Sub
 
             ''' <summary>
-            ''' Moves the current bon to the chosen table; the host rewrites it.
+            ''' Moves the current bon to the chosen table (the host rewrites it); Erfolgreich tells
+            ''' the screen whether it was sent.
             ''' </summary>
-            Public Sub UmparkenFertigstellen(OK As Boolean)
-                If OK AndAlso AktuellerBon IsNot Nothing AndAlso UmparkenSelectedBon IsNot Nothing Then
+            Public Sub UmparkenFertigstellen(ByRef Erfolgreich As Boolean)
+                Erfolgreich = AktuellerBon IsNot Nothing AndAlso UmparkenSelectedBon IsNot Nothing
+                If Erfolgreich Then
                     _objPOSClient.OnSendEventData(Fakt32.Client.EventDataType.PositionenParken, New ParkDaten With {.Bon = AktuellerBon, .UmparkenNach = UmparkenSelectedBon, .Verkaeufer = _objPOSClient.Verkaeufer})
                 End If
                 UmparkenAnzeigen = False

@@ -34,7 +34,7 @@ Namespace POS.Fakt32.Client
 
         ''' <summary>
         ''' Calls the method at MethodPath with the parameters; a Task is awaited and its result
-        ''' returned.
+        ''' returned. ByRef parameters come back in Parameters.
         ''' </summary>
         Public Function MethodInvoke32(MethodPath As String, ParametersCount As Short, ByRef Parameters() As Object) As Object Implements IPOSClient32.MethodInvoke32
             Dim Ziel As Object = Nothing
@@ -93,6 +93,7 @@ Namespace POS.Fakt32.Client
         End Function
 
         Private Shared Function Umwandeln(Wert As Object, Typ As Type) As Object
+            If Typ.IsByRef Then Typ = Typ.GetElementType()
             If Wert Is Nothing OrElse Typ.IsInstanceOfType(Wert) Then Return Wert
             Dim Ziel = If(Nullable.GetUnderlyingType(Typ), Typ)
             If Ziel.IsEnum Then Return If(TypeOf Wert Is String, [Enum].Parse(Ziel, CStr(Wert), True), [Enum].ToObject(Ziel, Convert.ToInt32(Wert)))
