@@ -46,10 +46,11 @@ Namespace POS.Client
             IsBusy = True
             Try
                 Dim Daten = Await _objPOSClient.DataServiceClient.KundenSucheStarten(_objFilter)
-                If Daten.KundenStammCountInfo > MaxTreffer Then
-                    Throw New MIVETIAException($"Zu viele Treffer ({Daten.KundenStammCountInfo}). Bitte die Suche einschränken.")
+                Dim Liste = If(Daten.KundeSuchergebnis, Enumerable.Empty(Of IKundeSuchergebnis)()).ToList()
+                If Liste.Count > MaxTreffer Then
+                    Throw New MIVETIAException($"Zu viele Treffer ({Liste.Count}). Bitte die Suche einschränken.")
                 End If
-                Treffer = If(Daten.KundeSuchergebnis, Enumerable.Empty(Of IKundeSuchergebnis)()).ToList()
+                Treffer = Liste
                 If _objKunden IsNot Nothing Then KundenAktualisieren()
                 OnPropertyChanged(NameOf(Kunden))
             Finally

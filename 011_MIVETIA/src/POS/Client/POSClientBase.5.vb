@@ -1047,10 +1047,11 @@ Namespace POS.Client
         End Sub
 
         ''' <summary>
-        ''' Closes the receipt: the host writes and prints it (BelegAbschliessen); the till stays
-        ''' on the closed receipt until the next sale.
+        ''' Closes the receipt: the host writes and prints it (BelegAbschliessen, after the voucher
+        ''' sold, AusgabeWertgutschein); the till stays on the closed receipt until the next sale.
         ''' </summary>
         Public Sub BelegAbschliessen(Art As ArtAbschluss, Nullbeleg As Boolean)
+            If Art = ArtAbschluss.WertgutscheinAbschluss Then OnAusgabeWertgutschein(OptionContext.Speichern)
             If Nullbeleg Then
                 NeuerBarverkauf()
                 Beleg.BelegInfo = "Nullbeleg"
@@ -1138,7 +1139,16 @@ Namespace POS.Client
                     Dim Kassastand = Await GetKassastand()
                     Tagesabschluss.SollKassastand = Kassastand
                     Tagesabschluss.AddTagesabschlussItem("Kassastand (Soll)", Kassastand)
+                    Tagesabschluss.KassabuchAktiv = EinstellungenKassa.KassabuchVerwenden
+                    Tagesabschluss.ButtonBedienbar = Not TagAbgeschlossen
                     Tagesabschluss.Anzeigen = True
+                Case ArtTagesabschluss.IstKassastand
+                    ' The count was taken on its own screen: the journal shows both and the closing comes back.
+                    Tagesabschluss.AddTagesabschlussItem("Kassastand (Soll)", Tagesabschluss.SollKassastand)
+                    Tagesabschluss.AddTagesabschlussItem("Kassastand (Ist)", Tagesabschluss.IstKassastand)
+                    Tagesabschluss.Anzeigen = True
+                Case ArtTagesabschluss.DruckOptionen
+                    OnSendEventData(EventDataType.Tagesabschluss, Tagesabschluss.EinstellungenTagesabschluss)
                 Case ArtTagesabschluss.Durchfuehren
                     If GetTagBereitsAbgeschlossen(Tagesdatum) Then
                         CacheContainer.UIFunctions.ShowMessageBoxError("Dieser Tag wurde bereits abgeschlossen.")
@@ -1147,6 +1157,7 @@ Namespace POS.Client
                     OnSendEventData(EventDataType.Tagesabschluss, New TagesabschlussDaten With {.Tagesdatum = Tagesdatum,
                         .SollKassastand = Tagesabschluss.SollKassastand, .IstKassastand = Tagesabschluss.IstKassastand, .Verkaeufer = Verkaeufer})
                     TagAbgeschlossen = True
+                    Tagesabschluss.ButtonBedienbar = False
                 Case ArtTagesabschluss.JournalDrucken
                     OnSendEventData(EventDataType.Tagesabschluss, Tagesabschluss.JournalKassastand.ToList())
                 Case ArtTagesabschluss.Schliessen
@@ -1165,13 +1176,16 @@ Namespace POS.Client
             End Select
         End Sub
 
-        Public Sub OnBarEinlageEntnahme(Context As OptionContext)
+        ''' <summary>
+        ''' False when the movement was refused (the day is closed): the dialog stays open.
+        ''' </summary>
+        Public Function OnBarEinlageEntnahme(Context As OptionContext) As Boolean
             Select Case Context
                 Case OptionContext.Anzeigen : BarEinlageEntnahme.Anzeigen = True
                 Case OptionContext.Speichern, OptionContext.SpeichernDrucken
                     If TagAbgeschlossen Then
                         CacheContainer.UIFunctions.ShowMessageBoxError("Dieser Tag wurde bereits abgeschlossen.")
-                        Exit Sub
+                        Return False
                     End If
                     OnSendEventData(If(BarEinlageEntnahme.Bon_Wiederholung, EventDataType.BarEinlageEntnahmeWiederholen, EventDataType.BarEinlageEntnahme),
                                   New BarbewegungDaten With {.ArtBetrag = BarEinlageEntnahme.ArtBetrag, .Betrag = BarEinlageEntnahme.Betrag,
@@ -1179,7 +1193,8 @@ Namespace POS.Client
                     BarEinlageEntnahme.Anzeigen = False
                 Case Else : BarEinlageEntnahme.Anzeigen = False
             End Select
-        End Sub
+            Return True
+        End Function
 
         Public Sub OnAusgabeWertgutschein(Context As OptionContext)
             Select Case Context
@@ -1189,6 +1204,11 @@ Namespace POS.Client
                                   New BarbewegungDaten With {.Betrag = AusgabeWertgutschein.Betrag, .Anzahl = AusgabeWertgutschein.Anzahl,
                                   .Drucken = (Context = OptionContext.SpeichernDrucken), .Tagesdatum = Tagesdatum})
                     AusgabeWertgutschein.Anzeigen = False
+                Case OptionContext.AbschlussAnzeigen
+                    ' The voucher is paid on its own closing: the empty receipt's total is its amount.
+                    AusgabeWertgutschein.Anzeigen = False
+                    Beleg.GesamtSumme = AusgabeWertgutschein.Betrag
+                    AbschlussAnzeigen(ArtAbschluss.WertgutscheinAbschluss)
                 Case Else : AusgabeWertgutschein.Anzeigen = False
             End Select
         End Sub

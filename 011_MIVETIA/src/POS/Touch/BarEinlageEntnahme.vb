@@ -223,9 +223,7 @@ Public Class BarEinlageEntnahme
             End If
 
             ' The OptionContext passed in decides between saving only and saving with printing.
-            _objPOSClient.OnBarEinlageEntnahme(OptionContext)
-
-            Return True
+            Return _objPOSClient.OnBarEinlageEntnahme(OptionContext)
 
         Catch ex As Exception
             Throw
