@@ -35,6 +35,13 @@ Public Class FehlerTests
         k.Eingabe(FunktionsType.ProduktEingeben, "100")
         k.Bezahlen("5")
         KeinAbschluss(k, "bereits abgeschlossen")
+
+        ' Cash in/out is refused too: the dialog stays open.
+        Dim Bar = k.POS.BarEinlageEntnahme
+        Bar.ArtBetrag = ArtBetrag.Bareinlage
+        Bar.Betrag = 10D
+        Bar.Text = "Einlage"
+        Assert.False(CBool(k.Aufruf("BarEinlageEntnahme.BarEinlageEntnahmeSpeichern")))
     End Sub
 
     <Fact>

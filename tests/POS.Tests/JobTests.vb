@@ -40,9 +40,9 @@ Public Class JobTests
         Dim k As New Kassa()
         k.Eingabe(FunktionsType.ProduktEingeben, "200")
         k.Aufruf("ParkFunktion.ParkenAktivieren", False)
-        Dim Tisch = k.POS.ParkFunktion.AktuellerTischBereich.Tische(1)
-        k.Aufruf("ParkFunktion.GeparkterBonGewaehlt", GeparkterBon.CreateNeuenTischBon(1, Tisch.Nummer, "Tisch 2", 0))
-        k.Aufruf("ParkFunktion.ParkenFertigstellen", True)
+        ' As the park window: the empty table's key hands its new bon, "Parken" finishes.
+        k.Aufruf("ParkFunktion.GeparkterBonGewaehlt", k.POS.ParkFunktion.AktuellerTischBereich.Tische(1).GeparkterBon)
+        k.Aufruf("ParkFunktion.ParkenFertigstellen", False)
         Dim Park = CType(k.Erwarte(EventDataType.PositionenParken), ParkDaten)
         Assert.Equal(2, Park.Bon.TischNummer)
         Assert.Equal("Tee", Park.Beleg.Positionen(0).Text)
@@ -54,11 +54,30 @@ Public Class JobTests
         k.Aufruf("ParkFunktion.ParkenAktivieren", True)
         Dim Bon = k.POS.ParkFunktion.AktuellerTischBereich.Tische(1).GeparkterBon
         k.Aufruf("ParkFunktion.GeparkterBonGewaehlt", Bon)
-        k.Aufruf("ParkFunktion.ParkenFertigstellen", True)
+        ' "Aufnehmen" takes the whole bon.
+        k.Aufruf("ParkFunktion.ChangeAuswahlAlle", True)
+        k.Aufruf("ParkFunktion.ParkenFertigstellen", False)
         Dim Beleg = CType(k.Client.GetValue("Beleg"), IPOSBeleg)
         Assert.Equal(2.8D, Beleg.GesamtSumme)
         Assert.True(Beleg.Positionen(0).GeparktePosition)
         Assert.Equal(New Long() {5}, CType(k.Erwarte(EventDataType.GeparktePositionenLoeschen), Long()))
+    End Sub
+
+    <Fact>
+    Public Sub Umparken_AufFreienTisch()
+        Dim k As New Kassa()
+        Kassa.Ausfuehren(Kassa.Datenbank, "INSERT INTO POSGeparkteBons (ID, AnzahlPositionen, BenutzerID, TischBereichID, TischNummer) VALUES (@1, @2, @3, @4, @5)", 5, 1, 2, 1, 2)
+        k.Aufruf("ParkFunktion.ParkenAktivieren", True)
+        Dim Tische = k.POS.ParkFunktion.AktuellerTischBereich.Tische
+        k.Aufruf("ParkFunktion.GeparkterBonGewaehlt", Tische(1).GeparkterBon)
+        ' The moving window: the free table 3 chosen, then Speichern, which closes when the move was sent.
+        k.Client.SetValue("ParkFunktion.UmparkenSelectedBon", Tische(2).GeparkterBon)
+        Dim Parameter As Object() = {False}
+        k.Client.MethodInvoke32("ParkFunktion.UmparkenFertigstellen", 1, Parameter)
+        Assert.True(CBool(Parameter(0)))
+        Dim Park = CType(k.Erwarte(EventDataType.PositionenParken), ParkDaten)
+        Assert.Equal(5L, Park.Bon.ID)
+        Assert.Equal(3, Park.UmparkenNach.TischNummer)
     End Sub
 
     <Fact>
@@ -72,8 +91,11 @@ Public Class JobTests
             Threading.Thread.Sleep(50)
         Loop
         Assert.Equal(130D, Tagesabschluss.SollKassastand)
+        ' The screen's count field and button are enabled: the count typed, the button pressed.
+        Assert.True(Tagesabschluss.IstKassastandEnabled)
+        Assert.True(Tagesabschluss.ButtonBedienbar)
         Tagesabschluss.IstKassastand = 130D
-        k.Aufruf("OnTagesabschluss", POSClientBase.ArtTagesabschluss.Durchfuehren)
+        Assert.True(CBool(k.Aufruf("Tagesabschluss.TagesabschlussDurchfuehren")))
         Dim Daten = CType(k.Erwarte(EventDataType.Tagesabschluss), TagesabschlussDaten)
         Assert.Equal(130D, Daten.IstKassastand)
         Assert.True(CBool(k.Client.GetValue("TagAbgeschlossen")))
@@ -93,8 +115,27 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Kundensuche_UndAuswahl()
+    Public Sub Wertgutschein_BezahltUndAnDenHost()
         Dim k As New Kassa()
+        k.POS.AusgabeWertgutschein.Anzahl = 2
+        k.POS.AusgabeWertgutschein.Wert = 10D
+        ' The voucher screen's Speichern opens its closing; it is paid in cash.
+        k.Aufruf("OnAusgabeWertgutschein", OptionContext.AbschlussAnzeigen)
+        k.Client.SetValue("EingabeText", "20")
+        k.Aufruf("ZahlungsmittelAuswaehlen", k.POS.ZahlungsmittelAuswahl.First())
+        k.Aufruf("FunktionAusfuehren", k.POS.GetFunktionsButton(FunktionsType.BonAbschlussFertigstellen))
+        Dim Gutschein = CType(k.Erwarte(EventDataType.AusgabeWertgutschein), BarbewegungDaten)
+        Assert.Equal(2, Gutschein.Anzahl)
+        Assert.Equal(20D, Gutschein.Betrag)
+        Dim Daten = CType(k.Erwarte(EventDataType.BelegAbschliessen), BelegAbschlussDaten)
+        Assert.Equal(POSClientBase.ArtAbschluss.WertgutscheinAbschluss, Daten.Art)
+        Assert.Equal(20D, Daten.Beleg.Zahlungsdaten.First(Function(z) z.ZahlungsmittelType = ZahlungsmittelType.Bargeld).Betrag)
+    End Sub
+
+    <Fact>
+    Public Sub Kundensuche_UndAuswahl()
+        ' More than 100 customers in the data; the search finds one.
+        Dim k As New Kassa("INSERT INTO Adressen (Name1) SELECT CONCAT('Kunde ', seq) FROM seq_1_to_120;")
         Dim Suche = CType(k.Aufruf("CreateKundeSuchenClient"), KundeSuchenClient)
         Suche.FilterKundenSuche.Name = "Hub"
         Suche.KundenSucheStarten().Wait()
