@@ -112,6 +112,18 @@ Public Class TABLETEingabeWertViewModel
         End Set
     End Property
 
+    Public ReadOnly Property MengeVisibility() As Visibility
+        Get
+            Return If(Me.Client.AktuelleEingabeFunktion_Readonly = FunktionsType.MengeEingeben, Windows.Visibility.Visible, Windows.Visibility.Collapsed)
+        End Get
+    End Property
+
+    Public ReadOnly Property PreisVisibility() As Visibility
+        Get
+            Return If(Me.Client.AktuelleEingabeFunktion_Readonly = FunktionsType.PreisEingeben, Windows.Visibility.Visible, Windows.Visibility.Collapsed)
+        End Get
+    End Property
+
     Public ReadOnly Property PositionsRabattVisibility() As Visibility
         Get
             Select Case Me.Client.AktuelleEingabeFunktion_Readonly

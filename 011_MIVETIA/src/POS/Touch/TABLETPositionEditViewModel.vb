@@ -21,6 +21,8 @@ Public Class TABLETPositionEditViewModel
         If Me.Client.AktuellePosition.PlatzhalterNeu Then
             Me.Client.AktuellePosition.Preis = 0
         End If
+        ' The account choice starts at the line's own account (none when the till offers no accounts).
+        Me.Client.SelectedKonto = Me.Client.Konten?.FirstOrDefault(Function(k) k.ID = Me.Client.AktuellePosition.KontoID)
     End Sub
 
     Public Property FertigCommand() As Command = New Command(AddressOf Fertig)
@@ -45,7 +47,7 @@ Public Class TABLETPositionEditViewModel
             End If
             ' The account is applied after EndEdit. KontoGewaehlt is called only when the selected
             ' account differs from the item's.
-            If Me.Client.AktuellePosition.KontoID <> Me.Client.SelectedKonto.ID Then
+            If Me.Client.SelectedKonto IsNot Nothing AndAlso Me.Client.AktuellePosition.KontoID <> Me.Client.SelectedKonto.ID Then
                 Me.Client.AktuellePosition.KontoID = Me.Client.SelectedKonto.ID
                 Me.Client.KontoGewaehlt(Me.Client.AktuellePosition.KontoID)
             End If
