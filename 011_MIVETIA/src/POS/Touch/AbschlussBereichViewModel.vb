@@ -386,6 +386,27 @@ Namespace POS.Touch
             End Set
         End Property
 
+        ''' <summary>
+        ''' X-Bon: the interim report, the day journal with the current target cash printed without
+        ''' closing the day (the Z-Bon is the day closing, TagesabschlussCommand).
+        ''' </summary>
+        Public Property XBonCommand As New Command(AddressOf XBonDrucken)
+
+        ''' <summary>
+        ''' The settings popup's hidden entries close it.
+        ''' </summary>
+        Public Property ClosePopupCommand As New Command(AddressOf ClosePopup)
+
+        Private Async Sub XBonDrucken()
+            Me.Client.Tagesabschluss.JournalKassastand.Clear()
+            Me.Client.Tagesabschluss.AddTagesabschlussItem("Kassastand (Soll)", Await Me.Client.GetKassastand())
+            Me.Client.Tagesabschluss.TagesjournalDrucken()
+        End Sub
+
+        Private Sub ClosePopup()
+            Me.Client.SettingsPopupMenue_Open = False
+        End Sub
+
         Private _WechselgeldCommand As FunktionsCommand
 
         Public Property WechselgeldCommand() As FunktionsCommand
