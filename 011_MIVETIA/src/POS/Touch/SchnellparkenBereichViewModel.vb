@@ -19,6 +19,11 @@ Public Class SchnellparkenBereichViewModel
 	End Sub
 
     Public Property SchnellparkButtonCommand As New Command(Of IVerkaeufer)(AddressOf SchnellparkenCommandAction)
+	''' <summary>
+	''' "Ohne Bon kassieren": the quick closing, the whole amount in cash and closed at once, without
+	''' the closing screen; an empty receipt is not closed.
+	''' </summary>
+	Public Property OhneBonKassierenCommand As New Command(AddressOf OhneBonKassieren)
 	Protected _objSchnellparkenVerkaeuferCollection As New ObservableCollection(Of IVerkaeufer)
 	''' <summary>
 	''' The view gets a read-only wrapper over the same collection.
@@ -29,6 +34,10 @@ Public Class SchnellparkenBereichViewModel
 			Return _objSchnellparkenVerkaeuferCollectionReadOnly
 		End Get
 	End Property
+
+	Private Sub OhneBonKassieren()
+		If Client.Beleg.Positionen.Count > 0 Then Client.AbschlussAnzeigen(MIVETIA.POS.Client.POSClientBase.ArtAbschluss.SchnellAbschluss)
+	End Sub
 
 	Private Async Sub SchnellparkenCommandAction(Verkaeufer As IVerkaeufer)
 
