@@ -144,6 +144,10 @@ Public Class EingabeBereichViewModel
         End Set
     End Property
 
+    ''' <summary>
+    ''' The input line's close button: hides the keyboards (FunktionsType.EingabeAbbrechen).
+    ''' </summary>
+    Public Property EingabeAbbrechenCommand As FunktionsCommand
 
     ''' <summary>
     ''' The list is created with the field and the property is read-only, so
@@ -177,6 +181,7 @@ Public Class EingabeBereichViewModel
         PositionsRabattBetragCommand = CreateFunktionsCommand(FunktionsType.PositionsRabattBetrag)
         PositionsRabattProzentCommand = CreateFunktionsCommand(FunktionsType.PositionsRabattProzent)
         EingabeBestaetigenCommand = CreateFunktionsCommand(FunktionsType.EingabeBestaetigen)
+        EingabeAbbrechenCommand = CreateFunktionsCommand(FunktionsType.EingabeAbbrechen)
 
         'Vordefinierte Funktionsbuttons erzeugen
         Dim tmpfunktionsbuttons = (From b As IFunktionsButton In Client.BenutzerFunktionsButtons Where b.Flag = 0)
