@@ -56,6 +56,19 @@ Namespace POS.Client
         Public ReadOnly Property WarengruppenAuswahl As IWarengruppenAuswahl
 
         ''' <summary>
+        ''' The product group a group key shows, chosen in the dialog's group tree: the key keeps its ID.
+        ''' </summary>
+        Public Property Warengruppe As IWarengruppenAuswahlItem
+            Get
+                Return WarengruppenAuswahl.GetItem(NavigationsButton.DatensatzID)
+            End Get
+            Set(value As IWarengruppenAuswahlItem)
+                If value IsNot Nothing Then NavigationsButton.DatensatzID = value.ID
+                OnPropertyChanged(NameOf(Warengruppe))
+            End Set
+        End Property
+
+        ''' <summary>
         ''' Stores the key (and where it shows); a new key joins the navigation bar.
         ''' </summary>
         Public Async Function Speichern() As Task
