@@ -41,6 +41,15 @@ Namespace POS.Client
         End Property
 
         ''' <summary>
+        ''' The column heads above the receipt's lines in the completed closing.
+        ''' </summary>
+        Public ReadOnly Property SpaltenHeaderMitte As String
+            Get
+                Return "Menge Bezeichnung / Betrag"
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The receipt being closed; its number is the parked bon's while a bon is split, red while an amount is open.
         ''' </summary>
         Public ReadOnly Property AbschlussVorZurueck As BonSummeViewModel
