@@ -12,6 +12,8 @@ Public Class BonStornoNotizViewModel
         Me.Titel = "STORNO-Grund"
         ' The keyboard is bound to the till client, not the receipt client.
         Me.KeyboardBereich = New POS.Touch.KeyboardDialogViewModel(CurrentClient.POSClient)
+        ' The keyboard's confirm is the dialog's OK.
+        AddHandler Me.KeyboardBereich.EingabeTextUebernehmen, Sub() OKBestaetigen()
     End Sub
 
 
