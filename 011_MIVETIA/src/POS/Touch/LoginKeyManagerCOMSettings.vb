@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.ComponentModel
 
 Namespace POS.Touch

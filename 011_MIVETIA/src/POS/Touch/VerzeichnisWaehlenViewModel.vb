@@ -1,4 +1,3 @@
-Imports MIVETIA.Caching.Client.CacheContainer
 Imports System.IO
 
 Namespace POS.Touch

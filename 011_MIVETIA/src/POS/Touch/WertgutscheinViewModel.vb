@@ -1,4 +1,3 @@
-Imports MIVETIA.Caching.Client.CacheContainer
 Namespace POS.Touch
 Public Class WertgutscheinViewModel
     Inherits POSViewModelBase
