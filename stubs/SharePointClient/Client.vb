@@ -281,7 +281,7 @@ Namespace Global.Microsoft.SharePoint.Client
         Public Function AddItem(parameters As ListItemCreationInformation) As ListItem
             Dim item As New ListItem(Context, Me)
             item.Creator = Function(site, list)
-                               Dim dir = If(String.IsNullOrEmpty(parameters.FolderUrl), list.Url, parameters.FolderUrl.TrimEnd("/"c))
+                               Dim dir = list.Url
                                Dim isFolder = parameters.UnderlyingObjectType = FileSystemObjectType.Folder
                                If isFolder AndAlso list.FindFile($"{dir}/{parameters.LeafName}") IsNot Nothing Then
                                    Throw New ServerException($"A file or folder with the name {dir}/{parameters.LeafName} already exists.", "Microsoft.SharePoint.SPException")
@@ -295,7 +295,6 @@ Namespace Global.Microsoft.SharePoint.Client
     Public Class ListItemCreationInformation
         Public Property UnderlyingObjectType As FileSystemObjectType
         Public Property LeafName As String
-        Public Property FolderUrl As String
     End Class
 
     Public Class CamlQuery
@@ -589,7 +588,6 @@ Namespace Global.Microsoft.SharePoint.Client
         Friend Key As String
         Public ReadOnly Property Id As Guid
         Public ReadOnly Property InternalName As String
-        Public ReadOnly Property TypeAsString As String
 
         Protected Friend Sub New(context As ClientContext)
             MyBase.New(context)
@@ -606,7 +604,6 @@ Namespace Global.Microsoft.SharePoint.Client
             If data Is Nothing Then Throw New ServerException($"Column '{Key}' does not exist. It may have been deleted by another user.", "System.ArgumentException")
             _Id = data.Id
             _InternalName = data.InternalName
-            _TypeAsString = data.TypeName
             Dim choice = TryCast(Me, FieldMultiChoice)
             If choice IsNot Nothing Then choice.Choices = data.Choices.ToArray()
         End Sub

@@ -19,7 +19,6 @@ Namespace Global.Microsoft.SharePoint.Client.Search.Query
     Public Class ResultTable
         Public Property ResultRows As IEnumerable(Of IDictionary(Of String, Object))
         Public Property TotalRows As Integer
-        Public Property RowCount As Integer
     End Class
 
     Public Class ResultTableCollection
@@ -50,7 +49,7 @@ Namespace Global.Microsoft.SharePoint.Client.Search.Query
                                   Next
                               Next
                               Dim page = hits.Skip(start).Take(limit).Cast(Of IDictionary(Of String, Object)).ToList()
-                              result.Value = New ResultTableCollection From {New ResultTable With {.ResultRows = page, .TotalRows = hits.Count, .RowCount = page.Count}}
+                              result.Value = New ResultTableCollection From {New ResultTable With {.ResultRows = page, .TotalRows = hits.Count}}
                           End Sub)
             Return result
         End Function

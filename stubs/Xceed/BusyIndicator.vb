@@ -6,7 +6,6 @@ Public Class BusyIndicator
     Inherits ContentControl
 
     Public Shared ReadOnly IsBusyProperty As DependencyProperty = DependencyProperty.Register("IsBusy", GetType(Boolean), GetType(BusyIndicator), New PropertyMetadata(False))
-    Public Shared ReadOnly BusyContentProperty As DependencyProperty = DependencyProperty.Register("BusyContent", GetType(Object), GetType(BusyIndicator), New PropertyMetadata("Bitte warten ..."))
 
     Shared Sub New()
         Dim template As New ControlTemplate(GetType(BusyIndicator))
@@ -18,7 +17,7 @@ Public Class BusyIndicator
         Dim text As New FrameworkElementFactory(GetType(ContentPresenter))
         text.SetValue(FrameworkElement.HorizontalAlignmentProperty, HorizontalAlignment.Center)
         text.SetValue(FrameworkElement.VerticalAlignmentProperty, VerticalAlignment.Center)
-        text.SetBinding(ContentPresenter.ContentProperty, New Data.Binding("BusyContent") With {.RelativeSource = Data.RelativeSource.TemplatedParent})
+        text.SetValue(ContentPresenter.ContentProperty, "Bitte warten ...")
         note.AppendChild(text)
         grid.AppendChild(note)
         template.VisualTree = grid
@@ -31,15 +30,6 @@ Public Class BusyIndicator
         End Get
         Set(value As Boolean)
             SetValue(IsBusyProperty, value)
-        End Set
-    End Property
-
-    Public Property BusyContent As Object
-        Get
-            Return GetValue(BusyContentProperty)
-        End Get
-        Set(value As Object)
-            SetValue(BusyContentProperty, value)
         End Set
     End Property
 End Class
