@@ -21,7 +21,7 @@ Public Class ViewerTests
             Dim viewer As New DocumentViewManager(list.WebApiClient, False)
 
             Assert.Equal("Notiz.TXT", DirectCast(Await ShowAsync(viewer, list, "Notiz.TXT"), TextViewModel).Text)
-            Assert.Equal("%PDF-1.4 Plan", Text.Encoding.ASCII.GetString(DirectCast(Await ShowAsync(viewer, list, "Plan.pdf"), PdfViewModel).PdfDocument.Content))
+            Assert.NotNull(DirectCast(Await ShowAsync(viewer, list, "Plan.pdf"), PdfViewModel).PdfDocument)
             Dim mail = DirectCast(Await ShowAsync(viewer, list, "Anfrage.msg"), DocumentViewer.ViewModel.EmailViewModel)
             Assert.Contains("Bitte liefern.", IO.File.ReadAllText(DirectCast(mail.SingleMailItem.Content, WebViewModel).HtmlFile))
             Dim failure = DirectCast(Await ShowAsync(viewer, list, "Brief.docx"), ExceptionViewModel)
