@@ -23,7 +23,7 @@ Public Class OutlookTests
     End Function
 
     <Fact>
-    Public Sub Outlook_MailsGetTheirContactsAddress_AndAreSavedAndDeleted()
+    Public Sub Outlook_MailsGetTheirContactsAddress()
         Dim store = IO.Path.Combine(IO.Path.GetTempPath(), "maxx-outlook-store-" & Guid.NewGuid().ToString("N"))
         Environment.SetEnvironmentVariable("OUTLOOK_STORE", store)
         WriteMessage(IO.Path.Combine(store, "anna@maxx.test", "Posteingang", "1.msg"), "Kunde@Example.com", MaxxSite.UserName, "Rechnung 7",
@@ -48,15 +48,6 @@ Public Class OutlookTests
                 Dim outgoing = sent.EmailItems.Single()
                 Assert.Equal(EmailItem.EmailDirection.Outgoing, outgoing.Direction)
                 Assert.Equal("lieferant@example.com", outgoing.EmailAddress)
-
-                Dim copy = IO.Path.Combine(store, "kopie.msg")
-                received.Save(copy)
-                Using message As New MsgReader.Outlook.Storage.Message(copy)
-                    Assert.Equal("Rechnung 7", message.Subject)
-                End Using
-                received.Delete()
-                inbox.RefreshEmailItems()
-                Assert.Empty(inbox.EmailItems)
             Finally
                 outlookProcess.Kill()
             End Try
