@@ -30,7 +30,7 @@ Public Class FehlerTests
 
     <Fact>
     Public Sub AbgeschlossenerTag_NimmtKeineBelegeMehr()
-        Dim k As New Kassa($"INSERT INTO BewegungenKassa (BelegkreisID, Datum, Kennzeichen) VALUES (1, {CInt(Date.Today.ToOADate)}, 9);")
+        Dim k As New Kassa("INSERT INTO BewegungenKassa (BelegkreisID, Datum, Kennzeichen) VALUES (1, @heute, 9);")
         Assert.True(CBool(k.Client.GetValue("TagAbgeschlossen")))
         k.Eingabe(FunktionsType.ProduktEingeben, "100")
         k.Bezahlen("5")

@@ -63,8 +63,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub Tagesabschluss_SollKassastandUndAbschluss()
-        Dim heute = CInt(Date.Today.ToOADate)
-        Dim k As New Kassa($"INSERT INTO BewegungenKassa (BelegkreisID, Datum, Kennzeichen, Betrag) VALUES (1, {heute}, 5, 50), (1, {heute}, 4, 20);")
+        Dim k As New Kassa("INSERT INTO BewegungenKassa (BelegkreisID, Datum, Kennzeichen, Betrag) VALUES (1, @heute, 5, 50), (1, @heute, 4, 20);")
         k.Aufruf("OnTagesabschluss", POSClientBase.ArtTagesabschluss.Anzeigen)
         Dim Tagesabschluss = k.POS.Tagesabschluss
         Dim Ende = Date.Now.AddSeconds(5)
@@ -145,7 +144,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub BelegListe_Wiederholen()
-        Dim k As New Kassa($"INSERT INTO Formulare (ID, AdressenID, BelegkreisID, Brutto, Jahr, Nummer, Datum) VALUES (7, 10, 1, 12.5, {Date.Today.Year}, 42, {CInt(Date.Today.ToOADate)});")
+        Dim k As New Kassa("INSERT INTO Formulare (ID, AdressenID, BelegkreisID, Brutto, Jahr, Nummer, Datum) VALUES (7, 10, 1, 12.5, @jahr, 42, @heute);")
         Dim Liste = CType(k.Aufruf("CreatePOSBelegInfoClient", False), POSBelegInfoClient)
         Dim Beleg = Assert.Single(Liste.Belege)
         Assert.Equal(12.5D, Beleg.GesamtSumme)

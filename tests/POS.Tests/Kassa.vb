@@ -24,7 +24,7 @@ Public Class Kassa
         SyncLock Sperre
             Ausfuehren("mysql", $"DROP DATABASE IF EXISTS {Datenbank}; CREATE DATABASE {Datenbank} CHARACTER SET utf8mb4")
             Ausfuehren(Datenbank, File.ReadAllText(Pfad("Schema.sql")))
-            Ausfuehren(Datenbank, $"SET @heute = {CInt(Date.Today.ToOADate)};" & File.ReadAllText(Pfad("Daten.sql")) & ZusatzSql)
+            Ausfuehren(Datenbank, File.ReadAllText(Pfad("Daten.sql")) & ZusatzSql)
         End SyncLock
         MIVETIA.Caching.Client.CacheContainer.UIFunctions = Meldungen
         Dim Settings As New Settings32 With {.FaktVersionKontrollID = 1}
@@ -37,11 +37,20 @@ Public Class Kassa
         Client.SetValue("Verkaeufer", POS.VerkaeuferCollection.First(Function(v) v.ID = 2))
     End Sub
 
+    ''' <summary>
+    ''' Runs SQL; @heute (today as an OLE Automation day number) and @jahr (this year) are parameters.
+    ''' </summary>
     Public Shared Sub Ausfuehren(Db As String, Sql As String)
         Using Verbindung As New SqlOnMariaDb.MariaDbConnection("127.0.0.1", Db, "mivetia", "mivetia", 5)
             Verbindung.Open()
             Using Befehl = Verbindung.CreateCommand()
                 Befehl.CommandText = Sql
+                For Each Wert In {New KeyValuePair(Of String, Integer)("@heute", CInt(Date.Today.ToOADate)), New KeyValuePair(Of String, Integer)("@jahr", Date.Today.Year)}
+                    Dim Parameter = Befehl.CreateParameter()
+                    Parameter.ParameterName = Wert.Key
+                    Parameter.Value = Wert.Value
+                    Befehl.Parameters.Add(Parameter)
+                Next
                 Befehl.ExecuteNonQuery()
             End Using
         End Using
