@@ -111,9 +111,12 @@ Partial Public Module HostCommands
                 Print("receipt {0}, amount {1}, trace {2}, card {3}", info.PTReceiptID, info.Amount, info.TraceNumber, info.CardName)
             Case 101
                 Print("receipts {0} - {1}", result.ReceiptNrStart, result.ReceiptNrEnd)
-                For Each total In result.Payments
-                    Print("{0}: {1}, amount {2}", total.CardName, total.NumPayments, total.TotalAmount)
-                Next
+                ' A refused end of day has no totals.
+                If result.Payments IsNot Nothing Then
+                    For Each total In result.Payments
+                        Print("{0}: {1}, amount {2}", total.CardName, total.NumPayments, total.TotalAmount)
+                    Next
+                End If
             Case 102
                 Print("amount {0}", result.Amount)
         End Select
