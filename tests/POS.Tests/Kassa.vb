@@ -24,7 +24,7 @@ Public Class Kassa
         SyncLock Sperre
             Ausfuehren("mysql", $"DROP DATABASE IF EXISTS {Datenbank}; CREATE DATABASE {Datenbank} CHARACTER SET utf8mb4")
             Ausfuehren(Datenbank, File.ReadAllText(Pfad("Schema.sql")))
-            Ausfuehren(Datenbank, $"SET @heute = {CInt(Date.Today.ToOADate)};" & File.ReadAllText(Pfad("Daten.sql")) & ZusatzSql)
+            Ausfuehren(Datenbank, File.ReadAllText(Pfad("Daten.sql")) & ZusatzSql)
         End SyncLock
         MIVETIA.Caching.Client.CacheContainer.UIFunctions = Meldungen
         Dim Settings As New Settings32 With {.FaktVersionKontrollID = 1}
@@ -38,17 +38,20 @@ Public Class Kassa
     End Sub
 
     ''' <summary>
-    ''' Runs the SQL; its values come as @1, @2, ...
+    ''' Runs SQL; @heute (today as an OLE Automation day number), @jahr (this year) and the values
+    ''' given as @1, @2, ... are parameters.
     ''' </summary>
     Public Shared Sub Ausfuehren(Db As String, Sql As String, ParamArray Werte As Object())
         Using Verbindung As New SqlOnMariaDb.MariaDbConnection("127.0.0.1", Db, "mivetia", "mivetia", 5)
             Verbindung.Open()
             Using Befehl = Verbindung.CreateCommand()
                 Befehl.CommandText = Sql
-                For i = 0 To Werte.Length - 1
+                Dim Parameterliste = {New KeyValuePair(Of String, Object)("@heute", CInt(Date.Today.ToOADate)), New KeyValuePair(Of String, Object)("@jahr", Date.Today.Year)}.
+                    Concat(Werte.Select(Function(w, i) New KeyValuePair(Of String, Object)("@" & (i + 1), w)))
+                For Each Wert In Parameterliste
                     Dim Parameter = Befehl.CreateParameter()
-                    Parameter.ParameterName = "@" & (i + 1)
-                    Parameter.Value = Werte(i)
+                    Parameter.ParameterName = Wert.Key
+                    Parameter.Value = Wert.Value
                     Befehl.Parameters.Add(Parameter)
                 Next
                 Befehl.ExecuteNonQuery()
