@@ -1144,6 +1144,7 @@ Namespace POS.Client
                     Tagesabschluss.Anzeigen = True
                 Case ArtTagesabschluss.IstKassastand
                     ' The count was taken on its own screen: the journal shows both and the closing comes back.
+                    Tagesabschluss.JournalKassastand.Clear()
                     Tagesabschluss.AddTagesabschlussItem("Kassastand (Soll)", Tagesabschluss.SollKassastand)
                     Tagesabschluss.AddTagesabschlussItem("Kassastand (Ist)", Tagesabschluss.IstKassastand)
                     Tagesabschluss.Anzeigen = True
