@@ -67,9 +67,10 @@ Public Class ImageViewModel
     ''' </summary>
     Private Sub InitializeImageData()
         Using stream As New MemoryStream(ImageContent)
-            Dim bmp As New Bitmap(stream)
-            _originalHeight = bmp.Height
-            _originalWidth = bmp.Width
+            Using bmp As New Bitmap(stream)
+                _originalHeight = bmp.Height
+                _originalWidth = bmp.Width
+            End Using
         End Using
     End Sub
 
