@@ -159,9 +159,10 @@ Public Class Mobile
 
             httpReq.ContentLength = bytes.Length
             ' Get the request stream.
-            Dim dataStream As Stream = httpReq.GetRequestStream()
-            ' Write the data to the request stream.
-            dataStream.Write(bytes, 0, bytes.Length)
+            Using dataStream As Stream = httpReq.GetRequestStream()
+                ' Write the data to the request stream.
+                dataStream.Write(bytes, 0, bytes.Length)
+            End Using
 
         End If
 
