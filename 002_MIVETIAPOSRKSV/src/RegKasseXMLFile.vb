@@ -169,7 +169,7 @@ Public Class RegKasseXMLFile
         ' kundeninfo and anmerkung stay Nothing and are therefore left out of the XML.
         Dim retVal As New registrierung_kasse
 
-        retVal.satznr = "2" 'fortlaufende Nummer des Satzes als positive Ganzzahl
+        retVal.satznr = "1" 'fortlaufende Nummer des Satzes als positive Ganzzahl
         retVal.kassenidentifikationsnummer = Kassenidentifikationsnummer
         retVal.benutzerschluessel = AESKey
 
