@@ -156,9 +156,16 @@ Public Class ApplicationProtocol
         Me.CloseConnection()
         RemoveHandler Me.SerialConnection.APDUDataReceived, AddressOf APDUDataReceived
         RemoveHandler Me.SerialConnection.SendSuccessful, AddressOf SendSuccessfulEventHandler
+        RemoveHandler Me.SerialConnection.SendTimeout, AddressOf SerialConnectionSendTimeout
+        If Not Me._objTransactionTimeout Is Nothing Then
+            Me._objTransactionTimeout.Stop()
+            RemoveHandler Me._objTransactionTimeout.Elapsed, AddressOf TransactionTimeoutElapsed
+            Me._objTransactionTimeout.Dispose()
+            Me._objTransactionTimeout = Nothing
+        End If
     End Sub
 
-    Private Sub SerialConnectionSendTimeout()
+    Private Sub SerialConnectionSendTimeout(sender As Object, e As EventArgs)
         RaiseEvent SendTimeout(Me, EventArgs.Empty)
     End Sub
 
