@@ -65,15 +65,15 @@ Public Class AuthorizationTransaction
         If e.APDUBlock.APDUType = APDUType.StatusInformation Then
             _booStatusInformationExists = True
             Dim objStatusinfo As StatusInformationAPDU = e.APDUBlock
-            ' A missing field stops copying at that point. The block is still acknowledged below,
-            ' so a partial status never stalls the exchange.
+            ' A missing optional field keeps its default and the remaining fields are still copied.
+            ' The block is still acknowledged below, so a partial status never stalls the exchange.
             Try
-                _objResultData.ReceiptNr = objStatusinfo.ReceiptNr.Value
-                _objResultData.Amount = objStatusinfo.Amount.Value
+                If objStatusinfo.ReceiptNr.HasValue Then _objResultData.ReceiptNr = objStatusinfo.ReceiptNr.Value
+                If objStatusinfo.Amount.HasValue Then _objResultData.Amount = objStatusinfo.Amount.Value
                 _objResultData.TerminalID = objStatusinfo.TerminalID
                 _objResultData.CardName = objStatusinfo.CardName
                 _objResultData.CardNumber = objStatusinfo.PAN
-                _objResultData.CardID = objStatusinfo.CardType.Value
+                If objStatusinfo.CardType.HasValue Then _objResultData.CardID = objStatusinfo.CardType.Value
                 _objResultData.ECRReceiptNr = _data.ECRReceiptID
                 _objResultData.GenNr = objStatusinfo.GenNr
                 _objResultData.SignatureRequired = objStatusinfo.SignatureRequired
