@@ -75,10 +75,11 @@ Public Class CompletionAPDU
                     Data.RemoveAt(0)
                     _strTerminalID = MIVETIA.Payment.BCD.BCDToString(Data.GetRange(0, 4), "")
                     Data.RemoveRange(0, 4)
-                ' The values of tags 73, 12 and 170 are two, three and three bytes long, and they
-                ' are skipped.
+                ' The values of tags 73, 12 and 170 are two, three and three bytes long. Tag 73 is
+                ' the BCD currency code; the other two are skipped.
                 Case 73
                     Data.RemoveAt(0)
+                    _ushortCurrencyCode = CUShort(MIVETIA.Payment.BCD.BCDToString(Data.GetRange(0, 2), ""))
                     Data.RemoveRange(0, 2)
                 Case 12
                     Data.RemoveAt(0)
