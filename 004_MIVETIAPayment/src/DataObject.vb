@@ -26,6 +26,8 @@ Public Class DataObject
         _intTagNumberNextByte = ConstrInfo.TagNumberNextByte
         _byteTagByte = ConstrInfo.TagByte
         _intLength = ConstrInfo.Length
+        _objClassType = ConstrInfo.ClassType
+        _objDataObjectType = ConstrInfo.DataObjectType
     End Sub
 #End Region
 
@@ -232,7 +234,7 @@ Public Class DataObject
         While objBytes.Count > 0
             Dim byteNext As Byte = objBytes(0)
             objBytes.RemoveAt(0)
-            intTagNumber <<= 8
+            intTagNumber <<= 7
             intTagNumber = intTagNumber Or byteNext
         End While
 
