@@ -22,6 +22,8 @@ Public Class EndOfDayTransaction
     Private _strPassword As String
     Private _objResultData As EndOfDayTransactionResultData
     Private _objTimerStatusAbfrage As System.Timers.Timer
+    Private _boolStatusAbfrageAktiv As Boolean
+    Private ReadOnly _objTimerLock As New Object
     Public Sub New(AppProtocol As ApplicationProtocol, Password As String)
         MyBase.New(Payment.TransactionType.EndOfDayTransaction, AppProtocol)
         _strPassword = Password
@@ -106,7 +108,10 @@ Public Class EndOfDayTransaction
                     Me.UpdateRequired = True
                     ' The timer exists here because IsUpdating is set only together with creating
                     ' it.
-                    If Not _objTimerStatusAbfrage.Enabled Then _objTimerStatusAbfrage.Enabled = True
+                    SyncLock _objTimerLock
+                        _boolStatusAbfrageAktiv = True
+                        If Not _objTimerStatusAbfrage.Enabled Then _objTimerStatusAbfrage.Enabled = True
+                    End SyncLock
                 End If
             End If
         End If
@@ -123,11 +128,15 @@ Public Class EndOfDayTransaction
         _objTimerStatusAbfrage.Interval = 10000
         _objTimerStatusAbfrage.AutoReset = True
         AddHandler _objTimerStatusAbfrage.Elapsed, AddressOf TimerStatusAbfrageElapsed
+        _boolStatusAbfrageAktiv = True
         _objTimerStatusAbfrage.Enabled = True
     End Sub
 
     Private Sub StatusAbfrageBeenden()
-        If _objTimerStatusAbfrage IsNot Nothing Then _objTimerStatusAbfrage.Stop()
+        SyncLock _objTimerLock
+            _boolStatusAbfrageAktiv = False
+            If _objTimerStatusAbfrage IsNot Nothing Then _objTimerStatusAbfrage.Stop()
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -140,7 +149,9 @@ Public Class EndOfDayTransaction
         If _objTimerStatusAbfrage.Interval = 10000 Then
             _objTimerStatusAbfrage.Interval = 2000
         End If
-        _objTimerStatusAbfrage.Enabled = True
+        SyncLock _objTimerLock
+            If _boolStatusAbfrageAktiv Then _objTimerStatusAbfrage.Enabled = True
+        End SyncLock
     End Sub
 
     Private Sub StatusAbfrageSenden()
@@ -171,6 +182,7 @@ Public Class EndOfDayTransaction
                 Complete(_objResultData)
             End If
         ElseIf e.APDUBlock.APDUType = APDUType.PTAbortAPDU Then
+            StatusAbfrageBeenden()
             _objResultData.CodeNumber = TransactionStatusCode.Abort
             _objResultData.Message = "Tagesabschluss abgebrochen."
             Complete(_objResultData)
@@ -182,6 +194,7 @@ Public Class EndOfDayTransaction
     ''' </summary>
     Protected Overrides Sub OnError(Status As TransactionStatus)
         MyBase.OnError(Status)
+        StatusAbfrageBeenden()
         _objResultData.CodeNumber = Status.CodeNumber
         _objResultData.Message = Status.Message
         Complete(_objResultData)
