@@ -26,12 +26,13 @@ Public Class LogOnTransaction
         AddHandler AppProtocol.ConnectFailed, AddressOf AppProtocol_ConnectFailed
     End Sub
 
-    Private Sub AppProtocol_ConnectFailed(sender As Object, e As ConnectFailedEventArgs)
+    Private Sub AppProtocol_ConnectFailed(sender As Object, e As EventArgs)
         _objResultData.CodeNumber = TransactionStatusCode.Failed
-        _objResultData.Message = e.Exception.Message
+        _objResultData.Message = CType(e, ConnectFailedEventArgs).Exception.Message
         Complete(_objResultData)
         ' Start checks this flag and skips sending the registration.
         _booConnectFailed = True
+        RemoveHandler _objAppProtocol.ConnectFailed, AddressOf AppProtocol_ConnectFailed
     End Sub
 
     Public Overrides Sub Start()
@@ -63,6 +64,7 @@ Public Class LogOnTransaction
         If e.APDUBlock.APDUType = APDUType.CompletionResponse Then
             _objResultData.CodeNumber = TransactionStatusCode.Success
             _objResultData.Message = "Log On successful"
+            RemoveHandler _objAppProtocol.ConnectFailed, AddressOf AppProtocol_ConnectFailed
             Complete(_objResultData)
         End If
     End Sub
@@ -71,6 +73,7 @@ Public Class LogOnTransaction
         MyBase.OnError(Status)
         _objResultData.CodeNumber = Status.CodeNumber
         _objResultData.Message = Status.Message
+        RemoveHandler _objAppProtocol.ConnectFailed, AddressOf AppProtocol_ConnectFailed
         Complete(_objResultData)
     End Sub
 
