@@ -89,9 +89,9 @@ Public Class PaymentTerminal
 
         ' (Physik) - Verbindung muß: Connection in den Settings != Nothing / (Software)
         ' (Verbindungen / Eingeloggt?)
-        If _objConnectionSettings IsNot Nothing Then
-            ' The protocol is opened only once settings exist, which is after a LogOn or after
-            ' ConSettings is set.
+        If _objConnectionSettings IsNot Nothing AndAlso _objApplicationProtocol IsNot Nothing Then
+            ' The protocol is opened only once settings exist and the first LogOn has created
+            ' the protocol object.
             Connect()
         End If
 
@@ -115,7 +115,7 @@ Public Class PaymentTerminal
     Public Sub AbortAction(ByVal DirtyAbort As Boolean) Implements IPaymentTerminal.AbortAction
         ' With DirtyAbort False the transaction stays registered, so its TransactionCompleted
         ' event still runs the normal cleanup.
-        _objCurrTransaction.Abort()
+        If _objCurrTransaction IsNot Nothing Then _objCurrTransaction.Abort()
 
         If DirtyAbort = True Then
             ' A dirty abort detaches the transaction right away, so any later completion from
