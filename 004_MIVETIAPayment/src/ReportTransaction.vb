@@ -52,9 +52,11 @@ Public Class ReportTransaction
         If (Not _boolToAbort) Then
             If (e.APDUBlock.APDUType = APDUType.StatusInformation) Then
                 Dim objAPDU As StatusInformationAPDU = e.APDUBlock
-                ' Amount has no guard. Without it, .Value throws and the acknowledgement below
-                ' is not reached.
-                _objResultData.Amount = objAPDU.Amount.Value
+                ' Amount is optional. It is only read when present, so the acknowledgement below
+                ' is always reached.
+                If (objAPDU.Amount IsNot Nothing) Then
+                    _objResultData.Amount = objAPDU.Amount.Value
+                End If
 
                 Dim objResponse As New APDUResponse(128, 0)
                 _objAppProtocol.SendResponse(objResponse)
