@@ -245,7 +245,9 @@ Public Class STPBlock
         Dim bytes As New List(Of Byte)
 
         '+1 byte for end sequence
-        bytes.AddRange(Me.APDUData)
+        If Me.APDUData IsNot Nothing Then
+            bytes.AddRange(Me.APDUData)
+        End If
         bytes.Add(3)
 
         Dim int As Integer = MIVETIA.Payment.CRC16.CRC16Kermit(bytes)
