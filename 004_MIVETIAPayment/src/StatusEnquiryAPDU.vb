@@ -23,7 +23,7 @@ Public Class StatusEnquiryAPDU
 
         ' Any password that is not exactly six characters becomes "000000". Six digits pack into
         ' three BCD bytes, e.g. "123456" gives 12 34 56.
-        If (_strPassword = "" Or Not _strPassword.Length = 6) Then
+        If (_strPassword = "" OrElse Not _strPassword.Length = 6) Then
             _strPassword = "000000"
         End If
         Dim Password As List(Of Byte) = BCD.StringToBCD(_strPassword)
