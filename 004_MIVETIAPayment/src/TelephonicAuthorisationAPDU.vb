@@ -36,7 +36,7 @@ Public Class TelephonicAuthorisationAPDU
         '-- Value indicating the password.
         GetBytes.Add(13)
 
-        If (_strPassword = "" Or Not _strPassword.Length = 6) Then
+        If (_strPassword = "" OrElse Not _strPassword.Length = 6) Then
             _strPassword = "000000"
         End If
         Dim Password As List(Of Byte) = BCD.StringToBCD(_strPassword)
