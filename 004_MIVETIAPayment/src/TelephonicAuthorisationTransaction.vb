@@ -256,12 +256,12 @@ Public Class TelephonicAuthorisationTransaction
                 ' set keep their values, and the reply below is still sent.
                 Try
 
-                    _objResultData.ReceiptNr = StatusInformationAPDU.ReceiptNr.Value
-                    _objResultData.Amount = StatusInformationAPDU.Amount.Value
+                    If (StatusInformationAPDU.ReceiptNr.HasValue) Then _objResultData.ReceiptNr = StatusInformationAPDU.ReceiptNr.Value
+                    If (StatusInformationAPDU.Amount.HasValue) Then _objResultData.Amount = StatusInformationAPDU.Amount.Value
                     _objResultData.TerminalID = StatusInformationAPDU.TerminalID
                     _objResultData.CardName = StatusInformationAPDU.CardName
                     _objResultData.CardNumber = StatusInformationAPDU.PAN
-                    _objResultData.CardID = StatusInformationAPDU.CardType.Value
+                    If (StatusInformationAPDU.CardType.HasValue) Then _objResultData.CardID = StatusInformationAPDU.CardType.Value
                     _objResultData.ECRReceiptNr = _data.ECRReceiptID
                     _objResultData.GenNr = StatusInformationAPDU.GenNr
                     _objResultData.SignatureRequired = StatusInformationAPDU.SignatureRequired
