@@ -91,7 +91,12 @@ Public Class ChangeTrackingNode
         ' skipped and never added to _objTrackedObjects.
         If Rekursiv OrElse GetType(IEnumerable).IsAssignableFrom(value.GetType) Then
             AddHandler value.HasChangesChanged, AddressOf Child_HasChangesChanged
-            value.ChangeTracking.BeginTracking(JobId, Rekursiv)
+            Try
+                value.ChangeTracking.BeginTracking(JobId, Rekursiv)
+            Catch
+                RemoveHandler value.HasChangesChanged, AddressOf Child_HasChangesChanged
+                Throw
+            End Try
 
             'Behalten der Zeiger für EndTracking
             _objTrackedObjects.Add(value)
@@ -185,6 +190,7 @@ Public Class ChangeTrackingNode
             End Select
         End SyncLock
 
+        Try
         'Verwaltet werden nur eigene und gescopte Property-Werte, die üblichen CollectionChanged-Events der Collection selbst
         'aber nicht die der beinhalteten Elements
         If Rekursiv Then
@@ -220,6 +226,16 @@ Public Class ChangeTrackingNode
         For Each iElement In _objAdditionalListItems
             trackChild(iElement, JobId, Rekursiv)
         Next
+        Catch
+            ' Already started children are ended again and the node returns to Stopped.
+            _enuTrackingStatus = TrackingStatus.Stopping
+            untrackAllChildren(JobId, False)
+            If _objExtraListNotify IsNot Nothing Then
+                RemoveHandler _objExtraListNotify.CollectionChanged, AddressOf Me.extraList_CollectionChanged
+            End If
+            _enuTrackingStatus = TrackingStatus.Stopped
+            Throw
+        End Try
 
         ' Set outside the lock. Until here, calls with another JobId see Starting and throw.
         _enuTrackingStatus = TrackingStatus.Started
