@@ -250,6 +250,7 @@ Public MustInherit Class DataObjectBase
     Public Shared Sub MapDataObjectBaseProperties(ObjectDestination As DataObjectBase, ObjectSource As DataObjectBase)
         ' The flag stays set while the metadata is copied.
         ObjectDestination.MapDataObjectBasePropertiesInProgress = True
+        Try
 
         ' ID goes first because the LastModified setters check ID > 0. A destination that already
         ' has a different non-zero ID throws.
@@ -264,7 +265,9 @@ Public MustInherit Class DataObjectBase
         ' The field is written directly because Guid is read-only.
         ObjectDestination._guid = ObjectSource.Guid
 
-        ObjectDestination.MapDataObjectBasePropertiesInProgress = False
+        Finally
+            ObjectDestination.MapDataObjectBasePropertiesInProgress = False
+        End Try
     End Sub
 
 End Class
