@@ -18,11 +18,11 @@ Public Interface IDataObjectBase
     <ColumnDisplay(901, "Erstellt von", HorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, HeaderHorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, IsEditable:=False),
     PrintDefaultColumn(18, False)>
     ReadOnly Property CreatedByName As String
-    <ColumnDisplay(901, "Änderungsdatum", DateFormat:="dd.MM.yyyy, HH:mm:ss", IsEditable:=False),
+    <ColumnDisplay(902, "Änderungsdatum", DateFormat:="dd.MM.yyyy, HH:mm:ss", IsEditable:=False),
     PrintDefaultColumn(32, False)>
     Property LastModifiedDate As Date
     Property LastModifiedBy As Integer
-    <ColumnDisplay(902, "Geändert von", HorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, HeaderHorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, IsEditable:=False),
+    <ColumnDisplay(903, "Geändert von", HorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, HeaderHorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, IsEditable:=False),
     PrintDefaultColumn(21, False)>
     ReadOnly Property LastModifiedByName As String
     ReadOnly Property Guid As System.Guid
