@@ -104,11 +104,14 @@ Public MustInherit Class ObjectBase
         ' setting.
         Dim booDisablePropertyChanges As Boolean = HandlePropertyChanges
         HandlePropertyChanges = False
-        If Not IsUndoPointAvailableAfterUndoOperationCalled(UndoPoint) Then Throw New ArgumentException("Das Zurücksetzen auf den angegebenen UndoPoint ist nicht möglich")
-        Dim objUndoPoint As IUndoableObject.IUndoPoint = UndoPointManager.undoToPoint(UndoPoint)
-        RaiseEvent UndoOperationCalled(Me, New UndoOperationEventArgs(UndoOperationEventArgs.UndoOperationAction.UndoToPoint, objUndoPoint))
-        OnPropertyChanged("UndoPoints")
-        HandlePropertyChanges = booDisablePropertyChanges
+        Try
+            If Not IsUndoPointAvailableAfterUndoOperationCalled(UndoPoint) Then Throw New ArgumentException("Das Zurücksetzen auf den angegebenen UndoPoint ist nicht möglich")
+            Dim objUndoPoint As IUndoableObject.IUndoPoint = UndoPointManager.undoToPoint(UndoPoint)
+            RaiseEvent UndoOperationCalled(Me, New UndoOperationEventArgs(UndoOperationEventArgs.UndoOperationAction.UndoToPoint, objUndoPoint))
+            OnPropertyChanged("UndoPoints")
+        Finally
+            HandlePropertyChanges = booDisablePropertyChanges
+        End Try
     End Sub
 
     Public Sub ClearUndoToPoint(UndoPoint As IUndoableObject.IUndoPoint) Implements IUndoableObject.ClearUndoToPoint
@@ -235,14 +238,17 @@ Public MustInherit Class ObjectBase
         If Not DisableEdit Then
             Dim booDisablePropertyChanges As Boolean = HandlePropertyChanges
             HandlePropertyChanges = False
-            Dim objUndoPoint As IUndoableObject.IUndoPoint = Me.UndoPointManager.getPreviousPoint
-            ' A listener can veto the rollback. The exception is then thrown before any value is
-            ' restored.
-            If Not IsUndoPointAvailableAfterUndoOperationCalled(objUndoPoint) Then Throw New ArgumentException("Das Zurücksetzen auf den angegebenen UndoPoint ist nicht möglich")
-            UndoPointManager().undoToPoint(objUndoPoint)
-            RaiseEvent UndoOperationCalled(Me, New UndoOperationEventArgs(UndoOperationEventArgs.UndoOperationAction.UndoToPoint, objUndoPoint))
-            OnPropertyChanged("UndoPoints")
-            HandlePropertyChanges = booDisablePropertyChanges
+            Try
+                Dim objUndoPoint As IUndoableObject.IUndoPoint = Me.UndoPointManager.getPreviousPoint
+                ' A listener can veto the rollback. The exception is then thrown before any value is
+                ' restored.
+                If Not IsUndoPointAvailableAfterUndoOperationCalled(objUndoPoint) Then Throw New ArgumentException("Das Zurücksetzen auf den angegebenen UndoPoint ist nicht möglich")
+                UndoPointManager().undoToPoint(objUndoPoint)
+                RaiseEvent UndoOperationCalled(Me, New UndoOperationEventArgs(UndoOperationEventArgs.UndoOperationAction.UndoToPoint, objUndoPoint))
+                OnPropertyChanged("UndoPoints")
+            Finally
+                HandlePropertyChanges = booDisablePropertyChanges
+            End Try
 
             ' If the edit started tracking, it ends it and discards the changes. If tracking was
             ' already running and the object was clean before BeginEdit, ApplyChanges returns it
@@ -429,7 +435,7 @@ Public MustInherit Class ObjectBase
                         If Visited.Contains(objEnumerable) Then Continue For
 
                         For Each iitem In objEnumerable
-                            If GetType(ObjectBase).IsAssignableFrom(iitem.GetType) Then
+                            If iitem IsNot Nothing AndAlso GetType(ObjectBase).IsAssignableFrom(iitem.GetType) Then
                                 Dim objObjectBase As ObjectBase = CType(iitem, ObjectBase)
 
                                 If Not Visited.Contains(objObjectBase) Then
