@@ -54,16 +54,17 @@ Public MustInherit Class ObjectCollectionBase(Of T As IObjectBase)
     ''' Returns an (readonly) enumerator
     ''' </summary>
     Public Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of T) Implements IObjectCollectionBase(Of T).GetEnumerator
-        ' Returns Nothing, not an empty enumerator, while ElementSource is unset, so a For Each
-        ' over this collection fails in that state.
-        Return If(Me.ElementSource Is Nothing, Nothing, ElementSource.GetEnumerator())
+        ' Returns an empty enumerator while ElementSource is unset, so a For Each
+        ' over this collection yields no items in that state.
+        If Me.ElementSource Is Nothing Then Return New System.Collections.Generic.List(Of T)().GetEnumerator()
+        Return ElementSource.GetEnumerator()
     End Function
 
     ''' <summary>
     ''' "Neue" Enumerator-Funktion; diese Funktion ersetzt GetEnumerator
     ''' </summary>
     Private Function System_IEnumerable_GetEnumerator() As System.Collections.IEnumerator Implements IEnumerable.GetEnumerator
-        Return If(Me.ElementSource Is Nothing, Nothing, ElementSource.GetEnumerator())
+        Return Me.GetEnumerator()
     End Function
 
 
