@@ -637,9 +637,17 @@ Public NotInheritable Class ObjectList(Of T As IObjectBase)
         End If
 
         'Alle Punkte entfernen, die vor _clsPoint stehen
+        Dim _objPopped As UndoPoint
         Do While Me._objUndoStack.Count > 0
-            ' Pops down to and including the given point; points below it stay.
-            If Object.ReferenceEquals(Me._objUndoStack.Pop, _clsPoint) Then
+            ' Pops down to and including the given point; points below it stay. The events of
+            ' each popped point are carried over in their original order into the point below.
+            _objPopped = Me._objUndoStack.Pop
+            If Me._objUndoStack.Count > 0 Then
+                For Each _cE As NotifyCollectionChangedEventArgs In _objPopped.History.Reverse()
+                    Me._objUndoStack.Peek.History.Push(_cE)
+                Next
+            End If
+            If Object.ReferenceEquals(_objPopped, _clsPoint) Then
                 Exit Do
             End If
         Loop
@@ -821,9 +829,12 @@ Public NotInheritable Class ObjectList(Of T As IObjectBase)
                         LaufendeNummerNeuZuweisen(e.OldStartingIndex, 0, False)
                     End If
                 Case NotifyCollectionChangedAction.Replace
-                    ' A replace keeps the index, so no numbers change.
+                    ' A replace keeps the index; the inserted item needs its number.
                     Me.AddToDeletedItems(e.OldItems)
                     Me.AddToAddedItems(e.NewItems)
+                    If Me.AutoManagePositionNumber Then
+                        LaufendeNummerNeuZuweisen(e.NewStartingIndex, 0, False)
+                    End If
                 Case NotifyCollectionChangedAction.Move
                     If Me.AutoManagePositionNumber Then
                         LaufendeNummerNeuZuweisen(e.NewStartingIndex, e.OldStartingIndex, True)
