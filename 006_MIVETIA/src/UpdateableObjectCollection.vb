@@ -28,12 +28,15 @@ Public MustInherit Class UpdateableObjectCollection(Of T As IObjectBase)
     End Sub
 
     Private _objTimestampGuid As Guid = Guid.Empty
+    Private _blnTimestampHandlersAttached As Boolean
     Public ReadOnly Property Timestamp As ITimestamp Implements IUpdateableObject.Timestamp
         Get
-            ' The sync handlers exist only after the first read of Timestamp while this field was
-            ' Nothing.
+            ' The sync handlers exist only after the first read of Timestamp.
             If _objTimestamp Is Nothing Then
                 _objTimestamp = New Timestamp(Me)
+            End If
+            If Not _blnTimestampHandlersAttached Then
+                _blnTimestampHandlersAttached = True
                 AddHandler TimestampGuidChanged, Sub()
                                                      If Not _objTimestamp.TimestampGuid.Equals(TimestampGuid) Then
                                                          _objTimestamp.TimestampGuid = TimestampGuid
