@@ -16,6 +16,7 @@ Public MustInherit Class UpdateableObjectCollectionBase(Of T As IObjectBase)
     <DataMember>
     Friend _objTimestamp As ITimestamp = Nothing
     Private _objTimestampGuid As Guid = Guid.Empty
+    Private _blnTimestampHandlersAttached As Boolean = False
 
     Public MustOverride ReadOnly Property ObjectGuid As Guid Implements IUpdateableObject.ObjectGuid
     Public MustOverride ReadOnly Property CurrentVersion As Integer Implements IUpdateableObject.CurrentVersion
@@ -23,9 +24,12 @@ Public MustInherit Class UpdateableObjectCollectionBase(Of T As IObjectBase)
     Public ReadOnly Property Timestamp As ITimestamp Implements IUpdateableObject.Timestamp
         Get
             ' The sync handlers are attached only here. TimestampGuid and the Timestamp are linked
-            ' only once Timestamp has been read while this field was Nothing.
+            ' once Timestamp has first been read on this instance.
             If _objTimestamp Is Nothing Then
                 _objTimestamp = New Timestamp(Me)
+            End If
+            If Not _blnTimestampHandlersAttached Then
+                _blnTimestampHandlersAttached = True
                 AddHandler TimestampGuidChanged, Sub()
                                                      If Not _objTimestamp.TimestampGuid.Equals(TimestampGuid) Then
                                                          _objTimestamp.TimestampGuid = TimestampGuid
