@@ -296,7 +296,7 @@ Public Class ClientContext
     Await Me.Context.ExecuteQueryAsync()
     Me._url = Me.Context.Web.Url
     Me._serverUrl = System.Text.RegularExpressions.Regex.Replace(Me.Context.Web.Url,
-                    System.Text.RegularExpressions.Regex.Escape(Me.Context.Web.ServerRelativeUrl),
+                    System.Text.RegularExpressions.Regex.Escape(Me.Context.Web.ServerRelativeUrl) & "$",
                                                                  String.Empty,
                     System.Text.RegularExpressions.RegexOptions.IgnoreCase)
   End Function
