@@ -537,7 +537,7 @@ Public Class DocumentItem
 	Public Sub AddBeleg(belegListItem As CustomListItem)
 		If (From k In BelegReferenceValues
 				Where k.InternalId = belegListItem.Id).Count = 0 Then
-			BelegReferenceValues.Add(DocumentLibrary.LibraryDefinition.GetFieldDefinitionKontakt, belegListItem)
+			BelegReferenceValues.Add(DocumentLibrary.LibraryDefinition.GetFieldDefinitionByTitle("Beleg"), belegListItem)
 		End If
 	End Sub
 
