@@ -22,7 +22,7 @@ Partial Public Class DocumentLibrary
         Await Me.ListDefinition.Client.Context.ExecuteQueryAsync
 
         ' The field value is expected to be a FieldLookupValue array.
-        Dim kontakte As List(Of FieldLookupValue) = TryCast(item.Item(kontaktFieldDefinition.Name), FieldLookupValue()).ToList
+        Dim kontakte As List(Of FieldLookupValue) = If(TryCast(item.Item(kontaktFieldDefinition.Name), FieldLookupValue()), New FieldLookupValue() {}).ToList
 
         ' SingleOrDefault throws if the same contact is referenced twice.
         Dim fromKontaktFLV As FieldLookupValue = kontakte.Where(Function(v) v.LookupId = replaceFromKontaktItem.Id).SingleOrDefault
