@@ -46,7 +46,7 @@ Namespace Document.Query
 		''' <param name="includeCustomFields">Whether or not to include all of the defined custom fields for this list</param>
 		Protected Overrides Function GetViewFieldNames(includeCustomFields As Boolean) As IEnumerable(Of String)
 			' FolderChildCount is added so each returned folder carries its child count.
-			Return New List(Of String)(MyBase.GetViewFieldNames(True)) From {"FolderChildCount"}
+			Return New List(Of String)(MyBase.GetViewFieldNames(includeCustomFields)) From {"FolderChildCount"}
 		End Function
 
 		''' <summary>Performs the list query and returns all child folder items</summary>
