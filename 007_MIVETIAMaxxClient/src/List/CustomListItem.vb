@@ -76,7 +76,7 @@ Namespace List
             ' RefId stays Nothing when reference ids are off or the stored text does not parse as
             ' an integer.
             If listDefinition.UseReferenceId AndAlso
-                Integer.TryParse(SPListItem(ListDefinitionBase.FieldDefinitionReferenceId.Name).ToString, referenceId) Then
+                Integer.TryParse(System.Convert.ToString(SPListItem(ListDefinitionBase.FieldDefinitionReferenceId.Name)), referenceId) Then
                 Me.RefId = referenceId
             End If
         End Sub
