@@ -100,7 +100,7 @@ Friend NotInheritable Class FieldXmlSchemaFactory
                 Return "<Default>0</Default>"
             Case FieldType.Choice
                 If Not String.IsNullOrEmpty(field.DefaultChoiceElement) Then
-                    Return String.Format("<Default>{0}</Default>", field.DefaultChoiceElement)
+                    Return String.Format("<Default>{0}</Default>", System.Security.SecurityElement.Escape(field.DefaultChoiceElement))
                 Else
                     Return String.Empty
                 End If
@@ -119,7 +119,7 @@ Friend NotInheritable Class FieldXmlSchemaFactory
                 Dim choicesBuilder As New StringBuilder(100)
                 choicesBuilder.Append("<CHOICES>")
                 For Each choice In field.ChoiceElements
-                    choicesBuilder.Append(String.Format("<CHOICE>{0}</CHOICE>", choice))
+                    choicesBuilder.Append(String.Format("<CHOICE>{0}</CHOICE>", System.Security.SecurityElement.Escape(Convert.ToString(choice))))
                 Next
                 choicesBuilder.Append("</CHOICES>")
                 Return choicesBuilder.ToString
