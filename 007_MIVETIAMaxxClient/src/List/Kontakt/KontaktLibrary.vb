@@ -70,11 +70,11 @@ Public Class KontaktLibrary
                 item.SetValue("worxxKontaktId", kontaktInfo.WorxxKontaktId.Value)
                 updated = True
             End If
-            If kontaktInfo.FaktAdressenId.HasValue Then
-                If kontaktInfo.FaktAdressenId.Value <> item.GetValue(Of Integer)("faktAdressenId") Then
-                    item.SetValue("faktAdressenId", kontaktInfo.FaktAdressenId.Value)
-                    updated = True
-                End If
+        End If
+        If kontaktInfo.FaktAdressenId.HasValue Then
+            If kontaktInfo.FaktAdressenId.Value <> item.GetValue(Of Integer)("faktAdressenId") Then
+                item.SetValue("faktAdressenId", kontaktInfo.FaktAdressenId.Value)
+                updated = True
             End If
         End If
 
