@@ -20,7 +20,12 @@ Namespace Global.MIVETIA
 			' The Long length is cast to Integer, so a file over Integer.MaxValue bytes throws
 			' OverflowException here.
 			Dim buffer = New Byte(CType(fileStream.Length, Integer) - 1) {}
-			Await fileStream.ReadAsync(buffer, 0, CType(fileStream.Length, Integer))
+			Dim offset As Integer = 0
+			While offset < buffer.Length
+				Dim bytesRead As Integer = Await fileStream.ReadAsync(buffer, offset, buffer.Length - offset)
+				If bytesRead = 0 Then Exit While
+				offset += bytesRead
+			End While
 			Return buffer
 		Finally
 			If fileStream IsNot Nothing Then
