@@ -24,6 +24,7 @@ Namespace Taxonomy
 #Region "Initialization"
     Private _Client As ClientContext = Nothing
     Private _ItemsList As List(Of Term) = New List(Of Term)
+    Private ReadOnly _AddedItemsList As New List(Of Term)
     ''' <summary>
     ''' Wraps _ItemsList, so changes to that list show through Items.
     ''' </summary>
@@ -188,6 +189,8 @@ Namespace Taxonomy
       Dim term = TermStore.KeywordsTermSet.CreateTerm(name, DefaultLanguage, Guid.NewGuid())
       ' Creation is sent with the next UpdateItemsAsync.
       Client.Context.Load(term)
+      ' The term joins Items once UpdateItemsAsync has created and loaded it.
+      _AddedItemsList.Add(term)
     End Sub
 
     Public Sub UpdateItem(id As Guid, name As String)
@@ -207,6 +210,8 @@ Namespace Taxonomy
     ''' </summary>
     Public Async Function UpdateItemsAsync() As Task
       Await Client.Context.ExecuteQueryAsync()
+      ItemsList.AddRange(_AddedItemsList)
+      _AddedItemsList.Clear()
     End Function
   End Class
 End Namespace
