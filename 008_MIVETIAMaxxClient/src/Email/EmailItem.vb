@@ -46,7 +46,7 @@ Namespace Email
             For Each recipient As Microsoft.Office.Interop.Outlook.Recipient In mailItem.Recipients
                 recipients.Add(recipient.Name)
                 If recipientEmailAdress Is Nothing Then
-                    Dim pa = recipient.PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x39FE001E")
+                    Dim pa = GetPropertyOrNothing(recipient.PropertyAccessor, "http://schemas.microsoft.com/mapi/proptag/0x39FE001E")
                     If pa IsNot Nothing Then
                         recipientEmailAdress = pa.ToString.ToLower()
                     End If
@@ -61,7 +61,7 @@ Namespace Email
 
             ' An empty value for this property marks the mail as outgoing, and any other value
             ' marks it as incoming.
-            If String.IsNullOrEmpty(Convert.ToString(mailItem.PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x007D001E"))) Then
+            If String.IsNullOrEmpty(Convert.ToString(GetPropertyOrNothing(mailItem.PropertyAccessor, "http://schemas.microsoft.com/mapi/proptag/0x007D001E"))) Then
                 _Direction = EmailDirection.Outgoing
                 ' An outgoing mail gets an address only when it has exactly one recipient.
                 If mailItem.Recipients.Count = 1 Then
@@ -98,7 +98,7 @@ Namespace Email
             For Each attachement As Attachment In mailItem.Attachments
                 ' OLE attachments and those whose property equals 4 are skipped. HasAttachments
                 ' counts only the attachments that are kept.
-                If attachement.Type = OlAttachmentType.olOLE OrElse Convert.ToInt32(attachement.PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x37140003")) = 4 Then
+                If attachement.Type = OlAttachmentType.olOLE OrElse Convert.ToInt32(GetPropertyOrNothing(attachement.PropertyAccessor, "http://schemas.microsoft.com/mapi/proptag/0x37140003")) = 4 Then
                     Continue For
                 End If
                 AttachmentItemsCollection.Add(New AttachmentItem(attachement))
@@ -111,6 +111,14 @@ Namespace Email
             _GroupHeader = GetGroupHeader()
 
         End Sub
+
+        Private Shared Function GetPropertyOrNothing(accessor As PropertyAccessor, schemaName As String) As Object
+            Try
+                Return accessor.GetProperty(schemaName)
+            Catch ex As System.Runtime.InteropServices.COMException
+                Return Nothing
+            End Try
+        End Function
 
         Private Function GetGroupHeader() As String
             GetGroupHeader = Nothing
