@@ -15,6 +15,10 @@ Namespace Email
             ' Prevent creating instances of this class.
         End Sub
 
+        <DllImport("ole32.dll")>
+        Private Shared Sub ReleaseStgMedium(ByRef pmedium As STGMEDIUM)
+        End Sub
+
         Public Shared Function IsOutlookDataObject(data As System.Windows.IDataObject) As Boolean
             If IsOutlookMessageDataObject(data) Then Return True
 
@@ -193,8 +197,12 @@ Namespace Email
                     ' HGLOBAL data is converted by WPF's own non-public members through
                     ' reflection. This depends on those private names existing in the loaded
                     ' framework.
-                    Dim innerData As System.Windows.IDataObject = CType(data.[GetType]().GetField("_innerData", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(data), System.Windows.IDataObject)
-                    Return CType(innerData.GetType().GetMethod("GetDataFromHGLOBLAL", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(innerData, New Object() {DataFormats.GetDataFormat(ifdo.cfFormat And &HFFFF).Name, medium.unionmember}), MemoryStream)
+                    Try
+                        Dim innerData As System.Windows.IDataObject = CType(data.[GetType]().GetField("_innerData", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(data), System.Windows.IDataObject)
+                        Return CType(innerData.GetType().GetMethod("GetDataFromHGLOBLAL", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(innerData, New Object() {DataFormats.GetDataFormat(ifdo.cfFormat And &HFFFF).Name, medium.unionmember}), MemoryStream)
+                    Finally
+                        ReleaseStgMedium(medium)
+                    End Try
 
                 Case TYMED.TYMED_ISTORAGE
                     Dim iStorage As NativeMethods.IStorage = Nothing
