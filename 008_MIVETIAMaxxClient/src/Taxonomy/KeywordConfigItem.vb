@@ -87,10 +87,10 @@ Public Class KeywordConfigItem
             Dim item As KeywordConfigItem = context.ObjectInstance
             Dim testName As String = value
 
-            ' Every other item in the collection needs a non-Nothing Name here.
+            ' Other items in the collection may still have a Name of Nothing here.
             Dim newCount As Integer = KeywordConfigItemValidationContext.KeywordItemCollection.Where(
                 Function(e) e IsNot item AndAlso
-                    e.Name.Equals(testName, StringComparison.OrdinalIgnoreCase)).Count
+                    String.Equals(e.Name, testName, StringComparison.OrdinalIgnoreCase)).Count
 
             If newCount > 0 Then
                 Return New ValidationResult(String.Format("Es ist bereits eine Kategorie '{0}' vorhanden.", value))
