@@ -62,7 +62,8 @@ Namespace ViewModel
 
             ''' <summary>
             ''' An attachment shows its name and its e-mail's info, a whole e-mail only the e-mail
-            ''' info (DocumentName stays Nothing), and a plain file only its file name.
+            ''' info (DocumentName stays Nothing), and a plain file or a dropped e-mail item only
+            ''' its file name.
             ''' </summary>
             Friend Sub New(fileInformation As FileAddInformation, infoMessage As String)
                 If fileInformation.AttachementItem IsNot Nothing Then
@@ -72,7 +73,7 @@ Namespace ViewModel
                     If fileInformation.EmailItem IsNot Nothing Then
                         _EmailInfotext = GetEmailInfotext(fileInformation.EmailItem)
                     Else
-                        _DocumentName = System.IO.Path.GetFileName(fileInformation.Path)
+                        _DocumentName = fileInformation.FileInfo
                     End If
                 End If
                 _InfoMessage = infoMessage
@@ -664,9 +665,9 @@ Namespace ViewModel
                     If Me.FilesToAdd.Count = 0 Then
                         Exit Do
                     End If
-                    Me.BusyText = GetBusyTextUpload()
                     Try
                         Await CreateNewDocumentAsync(template, True)
+                        Me.BusyText = GetBusyTextUpload()
                     Catch ex As Exception
                         result.Infos.Add(New SaveResultInfoItem(Me.CurrentSourceFile, ex.Message))
                         ' Skips saving the item that failed to load. createDocument stays True, so
