@@ -194,11 +194,11 @@ Namespace ViewModel
 								   Me.SetProperty(_outlook, New OutlookHelper(), NameOf(Outlook))
 								   AddHandler Me.Outlook.PropertyChanged, AddressOf Me.Outlook_PropertyChangedEventHandler
 
+								   Me.IsBusy = False
+
 								   ' The refresh fills bound ObservableCollections, so it must run
 								   ' on the dispatcher thread, not on this worker.
 								   Me.CurrentDispatcher.Invoke(AddressOf Me.RefreshEmailCollection)
-
-								   Me.IsBusy = False
 							   End Sub)
 
 			Catch ex As Exception
