@@ -451,6 +451,7 @@ Public Class MaxxComboBox
         ' handles the key.
         AddHandler Me.PreviewKeyDown, AddressOf MIVETIAComboBox_KeyUp
         AddHandler Me.Unloaded, AddressOf maxxComboBox_Unloaded
+        AddHandler Me.Loaded, AddressOf maxxComboBox_Loaded
         _deleteButton = Nothing
         _textBox = Nothing
     End Sub
@@ -543,6 +544,24 @@ Public Class MaxxComboBox
         If Not _textBox Is Nothing Then
             RemoveHandler _textBox.TextBoxKeyDown, AddressOf TextBoxKeyDown
             RemoveHandler _textBox.GotKeyboardFocus, AddressOf GotKeyboardFocusTextBox
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reattaches the template part handlers after a reload; each is removed first so it is
+    ''' attached only once.
+    ''' </summary>
+    Private Sub maxxComboBox_Loaded(sender As Object, e As RoutedEventArgs)
+        If Not _deleteButton Is Nothing Then
+            RemoveHandler _deleteButton.Click, AddressOf ButtonClick
+            AddHandler _deleteButton.Click, AddressOf ButtonClick
+        End If
+
+        If Not _textBox Is Nothing Then
+            RemoveHandler _textBox.TextBoxKeyDown, AddressOf TextBoxKeyDown
+            AddHandler _textBox.TextBoxKeyDown, AddressOf TextBoxKeyDown
+            RemoveHandler _textBox.GotKeyboardFocus, AddressOf GotKeyboardFocusTextBox
+            AddHandler _textBox.GotKeyboardFocus, AddressOf GotKeyboardFocusTextBox
         End If
     End Sub
 
