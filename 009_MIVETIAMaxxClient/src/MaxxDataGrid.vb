@@ -174,6 +174,9 @@ Public Class MaxxDataGrid
 
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not disposedValue Then
+            If disposing AndAlso GridSettings IsNot Nothing Then
+                RemoveHandler GridSettings.RefreshGridSettingEvent, AddressOf RefreshGridSetting
+            End If
             disposedValue = True
         End If
     End Sub
