@@ -21,7 +21,7 @@ Public Class MaxxDropDownListBox
         Dim objListBoxItem As New MaxxDropDownListBoxItem()
         AddHandler objListBoxItem.KeyDown, Sub(sender As Object, e As KeyEventArgs)
                                                If e.Key = Key.Enter Or e.Key = Key.Escape Then
-                                                   If _dropDown.IsDropDownOpen = True Then
+                                                   If _dropDown IsNot Nothing AndAlso _dropDown.IsDropDownOpen = True Then
                                                        _dropDown.IsDropDownOpen = False
                                                        _dropDown.Focus()
                                                    End If
