@@ -119,6 +119,8 @@ Public Class MaxxTreeView
                 If item Is Nothing AndAlso p IsNot Nothing Then
                     p.IsSelected = False
                 End If
+            Else
+                p = Nothing
             End If
         Next
         Return p
