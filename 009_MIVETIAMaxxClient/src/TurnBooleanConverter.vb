@@ -20,6 +20,6 @@ Public Class TurnBooleanConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        Return value
+        Return Convert(value, targetType, parameter, culture)
     End Function
 End Class
