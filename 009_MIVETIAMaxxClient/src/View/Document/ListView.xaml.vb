@@ -29,10 +29,17 @@ Namespace View.Document
 
         Private Sub DocumentListView_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
+            If _listViewModel IsNot Nothing Then
+                RemoveHandler _listViewModel.BeforeAktualisierenEvent, AddressOf ScrollInto
+            End If
+
             If e.NewValue IsNot Nothing Then
                 _listViewModel = DirectCast(e.NewValue, ListViewModel)
                 ' Paired with the RemoveHandler calls in Unloaded.
                 AddHandler _listViewModel.BeforeAktualisierenEvent, AddressOf ScrollInto
+                RemoveHandler Me.DataGrid.SelectionChanged, AddressOf DataGrid_SelectionChanged
+                RemoveHandler Me.DataGrid.LoadedRowPresenter, AddressOf DataGrid_LoadedRowPresenter
+                RemoveHandler Me.DataGrid.UnloadedRowPresenter, AddressOf DataGrid_UnloadedRowPresenter
                 AddHandler Me.DataGrid.SelectionChanged, AddressOf DataGrid_SelectionChanged
                 AddHandler Me.DataGrid.LoadedRowPresenter, AddressOf DataGrid_LoadedRowPresenter
                 AddHandler Me.DataGrid.UnloadedRowPresenter, AddressOf DataGrid_UnloadedRowPresenter
