@@ -66,7 +66,19 @@ Namespace ViewModel.Document
 
         Public Property StoreViewSettingsDelegate As StoreViewSettings
 
+        Private _initCompleteDelegate As InitComplete
+
+        Private _initDone As Boolean
+
         Public Property InitCompleteDelegate As InitComplete
+            Get
+                Return _initCompleteDelegate
+            End Get
+            Set(value As InitComplete)
+                _initCompleteDelegate = value
+                If _initDone Then value?.Invoke()
+            End Set
+        End Property
 
         Public Property DetachAtachDelegate As DetachAtach
 
@@ -82,8 +94,8 @@ Namespace ViewModel.Document
 
             If Me.DocumentListViewModel.InitializeCompleted Then
                 ' If initialization has already completed, this runs inside the constructor. No
-                ' caller can have assigned InitCompleteDelegate yet, so that callback is not
-                ' raised.
+                ' caller can have assigned InitCompleteDelegate yet, so that callback is
+                ' raised when InitCompleteDelegate is assigned.
                 Init()
             Else
                 ' The handler stays attached until disposal, so each later InitializeCompleted
@@ -104,6 +116,8 @@ Namespace ViewModel.Document
                 BoxxPropertiesViewModel = New BoxxPropertiesViewModel(_listViewModel)
                 OnPropertyChanged("BoxxPropertiesViewModel")
             End If
+
+            _initDone = True
         End Sub
 
         Private Sub RefreshListeDelegate()
