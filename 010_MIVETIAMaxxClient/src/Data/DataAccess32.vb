@@ -14,8 +14,6 @@ Namespace Data
 		''' </summary>
 		Public Const ProgrammKey As DataContracts.ProgramKey = DataContracts.ProgramKey.Fakt
 
-		Private Shared _synlockObjetMaxxWindowSettings As New Object()
-		Private Shared _synlockObjectMaxxBoxxUserSettings As New Object()
 		Private Shared _synlockObject As New Object()
 
 		Private Sub New()
@@ -71,9 +69,9 @@ Namespace Data
 		''' Speichert die Maxx Fenstereinstellungen die gelten, wenn Maxx als eigenständiges Fenster angezeigt wird.
 		''' </summary>
 		Public Shared Sub StoreMaxxWindowSettings(key As String, windowSettings As WindowSettings32_DTO)
-			' Each store method has its own lock object. The lock therefore serialises only
-			' concurrent stores of the same kind within this process.
-			SyncLock _synlockObjetMaxxWindowSettings
+			' The stores of MAXX_Benutzereinstellungen share one lock object. The lock serialises
+			' only concurrent stores within this process.
+			SyncLock _synlockObject
 				Dim dataTable As DataTable
 				Dim insertDataRow As Boolean
 
@@ -133,7 +131,7 @@ Namespace Data
 		''' Speichert die Einstellungen des angemeldeten Benutzers die die Suchspalten und Suchwerte der MaxxBoxx betreffen.
 		''' </summary>
 		Public Shared Sub StoreMaxxBoxxUserSettings(key As String, userSettings As String)
-			SyncLock _synlockObjectMaxxBoxxUserSettings
+			SyncLock _synlockObject
 				Dim dataTable As DataTable
 				Dim insertDataRow As Boolean
 
