@@ -195,7 +195,7 @@ Public Class DatabaseConnection32
                                 objParam.ParameterName = "@" & intParamNum.ToString
                                 objParam.SourceColumn = objDataColumn.ColumnName
                                 objParam.DbType = GetDatentyp(objDataColumn.DataType)
-                                If objParam.DbType = DbType.DateTime And Settings32.UseSQLServer = False Then
+                                If objParam.DbType = DbType.DateTime And Settings32.UseSQLServer = False AndAlso Not objDataRow.IsNull(objDataColumn.ColumnName) Then
                                     Dim dtmTemp As Date = objDataRow.Item(objDataColumn.ColumnName)
                                     ' Jet gets whole seconds only. For example, 10:15:30.250 is
                                     ' sent as 10:15:30.
