@@ -106,6 +106,8 @@ Public Class DocumentListClientSettings
 
 		If Me.ShowMaxxAsWindow = True Then
 			SetProperty(_detachAtachCommandtext, "Fenster andocken", NameOf(Me.DetachAtachCommandtext))
+		Else
+			SetProperty(_detachAtachCommandtext, "Fenster abdocken", NameOf(Me.DetachAtachCommandtext))
 		End If
 	End Sub
 
