@@ -7,10 +7,11 @@ Public Class C1NumericBox
 
     End Sub
     ''' <summary>
-    ''' Looks up the template part named "Text" only while none is cached. SelectAll does nothing
+    ''' Looks up the template part named "Text" each time the template is applied. SelectAll does nothing
     ''' until it is found.
     ''' </summary>
     Public Overrides Sub OnApplyTemplate()
+        _objTextBox = Nothing
         If _objTextBox Is Nothing Then
             _objTextBox = Me.GetTemplateChild("Text")
         End If
