@@ -94,7 +94,12 @@ Public Class ChangeTrackingNode
         ' still reported.
         If Rekursiv OrElse GetType(System.Collections.IEnumerable).IsAssignableFrom(value.GetType()) Then
             AddHandler value.HasChangesChanged, AddressOf Child_HasChangesChanged
-            value.ChangeTracking.BeginTracking(JobId, Rekursiv)
+            Try
+                value.ChangeTracking.BeginTracking(JobId, Rekursiv)
+            Catch
+                RemoveHandler value.HasChangesChanged, AddressOf Child_HasChangesChanged
+                Throw
+            End Try
             _objTrackedObjects.Add(value)
         End If
     End Sub
@@ -163,6 +168,7 @@ Public Class ChangeTrackingNode
             End Select
         End SyncLock
 
+        Try
         'verarbeitung
         If Rekursiv Then
             For Each eigensch In Me.getPublInstPropsOfICT
@@ -189,6 +195,14 @@ Public Class ChangeTrackingNode
         For Each element In _objAdditionalListItems
             trackChild(element, JobId, Rekursiv)
         Next
+        Catch
+            ' Undo the partial start so the node returns to Stopped.
+            _enuTrackingStatus = TrackingStatus.Stopping
+            untrackAllChildren(JobId, False)
+            If Me._objExtraListNotify IsNot Nothing Then RemoveHandler Me._objExtraListNotify.CollectionChanged, AddressOf extraList_CollectionChanged
+            _enuTrackingStatus = TrackingStatus.Stopped
+            Throw
+        End Try
 
         _enuTrackingStatus = TrackingStatus.Started
     End Sub
