@@ -44,17 +44,19 @@ Public Class CollectionViewSource(Of TElement As IObjectBase,
 
     Public Overrides ReadOnly Property CurrentItem As TElement
         Get
-            If CurrentItemBedienbar Is Nothing Then
+            Dim objBedienbar As ElementBedienbar(Of TElement) = Nothing
+            If Me.View IsNot Nothing Then objBedienbar = TryCast(Me.View.CurrentItem, ElementBedienbar(Of TElement))
+            If objBedienbar Is Nothing Then
                 Return Nothing
             Else
-                Return CurrentItemBedienbar.Element
+                Return objBedienbar.Element
             End If
         End Get
     End Property
 
     Public ReadOnly Property CurrentItemBedienbar As TElementBedienbar
         Get
-            If Me.View IsNot Nothing AndAlso Me.View.CurrentItem IsNot Nothing Then
+            If Me.View IsNot Nothing AndAlso TypeOf Me.View.CurrentItem Is TElementBedienbar Then
                 Return CType(Me.View.CurrentItem, TElementBedienbar)
             End If
             Return Nothing
@@ -182,7 +184,7 @@ Public Class CollectionViewSource(Of T)
         End Get
         Set(value As Object)
             MyBase.Source = value
-            Me.View.Refresh()
+            If Me.View IsNot Nothing Then Me.View.Refresh()
         End Set
     End Property
 
