@@ -25,6 +25,7 @@ Public Class EnumBooleanConverter : Implements IValueConverter
         Dim enumValue As String = TryCast(parameter, String)
         If enumValue Is Nothing Then Return DependencyProperty.UnsetValue
         ' Values without a named member, such as combined flags, give UnsetValue before parsing.
+        If value Is Nothing Then Return False
         If Not [Enum].IsDefined(value.[GetType](), value) Then Return DependencyProperty.UnsetValue
 
         ' Parsing ignores case, so "open" matches Open. A name missing from the enum throws
