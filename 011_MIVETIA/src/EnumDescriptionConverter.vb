@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Public Class EnumDescriptionConverter : Implements IValueConverter
     Private Function GetEnumDescription(enumObj As [Enum]) As String
         Dim fieldInfo = enumObj.[GetType]().GetField(enumObj.ToString())
+        If fieldInfo Is Nothing Then Return enumObj.ToString()
         Dim attribArray = fieldInfo.GetCustomAttributes(False)
         Dim attrib = (From a As DescriptionAttribute In attribArray.OfType(Of DescriptionAttribute)() Select a).SingleOrDefault()
 
@@ -18,9 +19,9 @@ Public Class EnumDescriptionConverter : Implements IValueConverter
 
 
     Private Function IValueConverter_Convert(value As Object, targetType As System.Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
-        ' An empty string shows as empty text, which covers sources not yet set to an enum. Any
+        ' A null value or an empty string shows as empty text, which covers sources not yet set to an enum. Any
         ' other value must be an enum.
-        If TypeOf (value) Is String AndAlso String.IsNullOrEmpty(CStr(value)) Then Return String.Empty
+        If value Is Nothing OrElse (TypeOf (value) Is String AndAlso String.IsNullOrEmpty(CStr(value))) Then Return String.Empty
 
         Dim myEnum = DirectCast(value, [Enum])
         Dim description = GetEnumDescription(myEnum)
