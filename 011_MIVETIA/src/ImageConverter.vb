@@ -10,7 +10,10 @@ Public Class ImageConverter
             Dim bitmap As New BitmapImage()
             Dim bytes() As Byte = DirectCast(value, Byte())
             Using stream As New System.IO.MemoryStream(bytes)
+                bitmap.BeginInit()
+                bitmap.CacheOption = BitmapCacheOption.OnLoad
                 bitmap.StreamSource = stream
+                bitmap.EndInit()
             End Using
 
             Return bitmap
