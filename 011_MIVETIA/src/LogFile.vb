@@ -8,9 +8,12 @@ Public NotInheritable Class LogFile
     ''' </summary>
     Private Const _strFilePath As String = "C:\DalvoVel\POSLog.txt"
 
+    Private Shared ReadOnly _objLock As New Object()
+
     Public Shared Sub Write(Message As String, Optional Details As Boolean = False)
         ' Opened in append mode and closed on every call, so each line is on disk when Write
         ' returns.
+        SyncLock _objLock
         Using writer As New StreamWriter(_strFilePath, True)
             Dim strLine As String
             If Details Then
@@ -22,14 +25,17 @@ Public NotInheritable Class LogFile
             End If
             writer.WriteLine(strLine)
         End Using
+        End SyncLock
     End Sub
 
     Public Shared Sub WriteCallstack()
+        SyncLock _objLock
         Using writer As New StreamWriter(_strFilePath, True)
             ' True adds file and line numbers when debug symbols are available.
             Dim objStackTrace As New StackTrace(True)
             writer.WriteLine(objStackTrace.ToString())
         End Using
+        End SyncLock
     End Sub
 
 End Class
