@@ -122,7 +122,9 @@ Public Class Directories
                 _objDirectories = GetDirectories()
             End If
         Catch ex As Exception
-            GetLogicalDrives()
+            RaiseEvent ExceptionIsThrown(Me, EventArgs.Empty)
+            _objDirectories = GetLogicalDrives()
+            OnPropertyChanged("Directories")
         End Try
     End Sub
 
