@@ -18,6 +18,7 @@ Namespace POS.Client
         ''' bound views.
         ''' </summary>
         Private _objBelegeReadonly As New ObjectModel.ReadOnlyObservableCollection(Of IPOSBelegInfo)(_objBelege)
+        Private _intRefreshVersion As Integer = 0
         Private Property Lieferscheine As Boolean
 
         Public Sub New(ByVal POSClient As POSClientBase, Lieferscheine As Boolean)
@@ -160,7 +161,9 @@ Namespace POS.Client
                 End If
 
                 IsBusy = True
+                Dim intVersion As Integer = _intRefreshVersion
                 Dim objBelege = Await Me.POSClient.GetPOSBelegInfo(Me.Lieferscheine, Me.POSClient.Kunde, Datum, SelectedBelegartInfo)
+                If intVersion <> _intRefreshVersion Then Exit Function
                 For Each beleg In objBelege
                     _objBelege.Add(beleg)
                     AddHandler beleg.AuswahlChanged, AddressOf OnAuswahlChanged
@@ -175,7 +178,7 @@ Namespace POS.Client
 
         ''' <summary>
         ''' Async Sub: the property setters start this without waiting, so the list fills after the
-        ''' setter returns, and a rethrown exception cannot reach those callers.
+        ''' setter returns; errors are shown rather than thrown.
         ''' </summary>
         Public Async Sub RefreshBelefInfo()
 
@@ -188,6 +191,8 @@ Namespace POS.Client
 
             ' Handlers are detached before clearing so removed receipts stop raising
             ' AuswahlEnabled changes.
+            _intRefreshVersion += 1
+            Dim intVersion As Integer = _intRefreshVersion
             Me.SelectedBeleg = Nothing
             For Each b In Me.Belege
                 RemoveHandler b.AuswahlChanged, AddressOf OnAuswahlChanged
@@ -198,6 +203,7 @@ Namespace POS.Client
 
                 IsBusy = True
                 Dim objBelege = Await POSClient.GetPOSBelegInfo(Lieferscheine, POSClient.Kunde, Datum, SelectedBelegartInfo)
+                If intVersion <> _intRefreshVersion Then Exit Sub
                 For Each beleg In objBelege
                     _objBelege.Add(beleg)
                     AddHandler beleg.AuswahlChanged, AddressOf OnAuswahlChanged
@@ -205,8 +211,9 @@ Namespace POS.Client
                 IsBusy = False
                 OnPropertyChanged("Belege")
             Catch ex As Exception
+                If intVersion <> _intRefreshVersion Then Exit Sub
                 IsBusy = False
-                Throw
+                CacheContainer.UIFunctions.ShowException(ex)
             End Try
 
         End Sub
