@@ -408,9 +408,15 @@ Namespace POS.Client
                 Me.AktuellerNavigationsButton = Me.VisibleNavigationsButtons.First
 
             ElseIf Me.VisibleNavigationsButtons.First IsNot Me.AktuellerNavigationsButton Then
-                ' Each access to VisibleNavigationsButtons builds a new filtered list, and the
-                ' index is taken from that list.
-                Me.AktuellerNavigationsButton = Me.VisibleNavigationsButtons(Me.VisibleNavigationsButtons.IndexOf(Me.AktuellerNavigationsButton) - 1)
+                ' Each access to VisibleNavigationsButtons builds a new filtered list, so one list
+                ' is taken and the index is read from it. A current button that is no longer
+                ' visible selects the last visible button.
+                Dim lstVisible As List(Of Touch.INavigationsButton) = Me.VisibleNavigationsButtons
+                Dim intIndex As Integer = lstVisible.IndexOf(Me.AktuellerNavigationsButton)
+                If intIndex < 0 Then
+                    intIndex = lstVisible.Count
+                End If
+                Me.AktuellerNavigationsButton = lstVisible(intIndex - 1)
 
             End If
         End Sub
