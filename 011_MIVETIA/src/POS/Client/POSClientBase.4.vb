@@ -364,7 +364,9 @@ Partial Public MustInherit Class POSClientBase
         OnPropertyChanged("DisableEingabebereich")
         OnPropertyChanged("DisableEingabeZeile")
         OnPropertyChanged("SchnellparkenEnabled")
-        Optionen.OnCheckDisableOptionenBereich()
+        If Optionen IsNot Nothing Then
+            Optionen.OnCheckDisableOptionenBereich()
+        End If
         RaiseEvent AdminModusChanged(Me, EventArgs.Empty)
     End Sub
 
