@@ -27,9 +27,11 @@ Public Class TABLETViewSteuerung
 
         AddHandler POSClinet.ParkFunktion.PropertyChanged, AddressOf OnParkFunktionPropertyChanged
         AddHandler POSClinet.PropertyChanged, AddressOf OnClientPropertyChanged
-        AddHandler POSClinet.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
-        AddHandler POSClient.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
-        AddHandler POSClient.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahme
+        If POSClient.EinstellungenKassa.TabletModusHochformat Then
+            AddHandler POSClinet.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
+            AddHandler POSClient.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
+            AddHandler POSClient.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahme
+        End If
         ' Portrait mode decides whether the day-end, change-money and cash-deposit screens follow
         ' their Anzeigen changes. Switching it off detaches these three handlers, and switching it
         ' on attaches them again.
