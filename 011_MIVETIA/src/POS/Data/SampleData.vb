@@ -114,7 +114,7 @@ Namespace POS.Data
             .PosIndex = 2,
             .Menge = 300,
             .Preis = 1.5D,
-            .Betrag = 445.5D,
+            .Betrag = 405D,
             .Text = "Mohnzelten",
             .RabattArt = RabattArt.Prozent,
             .RabattSatz = 10})
