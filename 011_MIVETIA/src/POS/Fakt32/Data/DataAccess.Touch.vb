@@ -163,7 +163,7 @@ Namespace POS.Fakt32.Data
                     r("FavoritenID") = FavoritenBereich.ID
                     r("Text") = ProduktButton.TextOptional
                     r("PositionIndex") = ProduktButton.PositionIndex
-                    If pid = 0 Then
+                    If r.RowState = DataRowState.Detached Then
                         data.Rows.Add(r)
                     End If
                     DB.UpdateData(data, Transaction)
