@@ -100,6 +100,7 @@ Namespace POS.Fakt32.Data
                     ' More than one matching row means the key columns are ambiguous, so nothing
                     ' is written.
                     If DT.Rows.Count > 1 Then Throw New InvalidOperationException("Es wurden mehrere Ergebnisse gefunden")
+                    If DT.Rows.Count = 0 Then Return
                     ' Stored as 1/0, because ReadEinstellungenKassa treats only 1 as expanded.
                     DT.Rows(0)("TouchOptionenAusgeklappt") = IIf(Value, 1, 0)
                     DB.UpdateData(DT, Transaction)
@@ -421,8 +422,8 @@ Namespace POS.Fakt32.Data
             Using DB As DatabaseConnection32 = DatabaseConnection32.CreateDataAccess
                 ' A non-cancelled movement with Kennzeichen 9 for this receipt circle and day
                 ' marks the day as closed. Datum holds the OLE Automation day as a whole number,
-                ' so KassaDatum is converted with CLng.
-                Dim DT As DataTable = DB.GetData(String.Format("SELECT ID FROM BewegungenKassa WHERE Kennzeichen = 9 AND FlagStorno = 0 AND BelegkreisID = {0} AND Datum = {1}", BelegkreisID, CLng(KassaDatum.ToOADate)))
+                ' so the date of KassaDatum is converted with CLng.
+                Dim DT As DataTable = DB.GetData(String.Format("SELECT ID FROM BewegungenKassa WHERE Kennzeichen = 9 AND FlagStorno = 0 AND BelegkreisID = {0} AND Datum = {1}", BelegkreisID, CLng(KassaDatum.Date.ToOADate)))
                 If DT.Rows.Count > 0 Then
                     Return True
                 Else
