@@ -19,7 +19,7 @@ Partial Public NotInheritable Class DataAccess32
         If BelegkreisID <= 0 Then Return 0
         Dim Wechselgeld As Decimal = 0
 
-        Dim KassaDatumDecimal As Integer = CInt(KassaDatum.ToOADate)
+        Dim KassaDatumDecimal As Integer = CInt(KassaDatum.Date.ToOADate)
 
         Dim SQLString As New SQLStringBuilder
         SQLString.AppendLine("SELECT * FROM BewegungenKassa")
@@ -77,7 +77,7 @@ Partial Public NotInheritable Class DataAccess32
 
         ' Datum in Formulare and BewegungenKassa is compared as a whole OLE Automation day number.
         ' The same value is reused for every query below.
-        Dim KassaDatumDecimal As Integer = CInt(KassaDatum.ToOADate)
+        Dim KassaDatumDecimal As Integer = CInt(KassaDatum.Date.ToOADate)
 
         Dim SQLString As New SQLStringBuilder
 
