@@ -82,13 +82,15 @@ Namespace POS.Touch
                                                   End Sub
 
 
-            ' These four handlers are attached here regardless of the current
-            ' TabletModusHochformat value. After this, the PropertyChanged handler below switches
+            ' These four handlers are attached here only when TabletModusHochformat is off.
+            ' After this, the PropertyChanged handler below switches
             ' them on and off.
-            AddHandler Me.Client.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigenChanged
-            AddHandler Me.Client.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
-            AddHandler Me.Client.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahmeAnzeigenChanged
-            AddHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnezigenChanged
+            If Not Me.Client.EinstellungenKassa.TabletModusHochformat Then
+                AddHandler Me.Client.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigenChanged
+                AddHandler Me.Client.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
+                AddHandler Me.Client.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahmeAnzeigenChanged
+                AddHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnezigenChanged
+            End If
 
             ' The four dialog handlers must stay subscribed exactly once. VB's AddHandler does not
             ' skip a delegate that is already attached. If the Else branch ran while the handlers
@@ -606,6 +608,7 @@ Namespace POS.Touch
                 ' An empty list shows an info message and returns without opening the selection
                 ' dialog.
                 If objBelegClient.Belege.Count = 0 Then
+                    objBelegClient.Dispose()
                     MIVETIA.Caching.Client.CacheContainer.UIFunctions.ShowMessageBoxInfo("Keine offenen Lieferscheine vorgefunden!")
                     Exit Sub
                 End If
