@@ -144,12 +144,15 @@ Public Class AusgabeWertgutschein
     ''' </summary>
     Public Sub ResetWerte() Implements IAusgabeWertgutschein.ResetWerte
 
-        ' Writes the fields directly, so only Betrag is announced and no AnzeigenChanged event
-        ' fires. Nothing gives 0 for the value and False for both flags.
+        ' Writes the count, value and repeat fields directly and announces them; the display flag
+        ' goes through its property. Nothing gives 0 for the value and False for the flag.
         _intAnzahl = 1
         _decWert = Nothing
-        _booAnzeigen = Nothing
+        Me.Anzeigen = False
         _booBon_Wiederholung = Nothing
+        OnPropertyChanged("Anzahl")
+        OnPropertyChanged("Wert")
+        OnPropertyChanged("Bon_Wiederholung")
         OnPropertyChanged("Betrag")
 
     End Sub
