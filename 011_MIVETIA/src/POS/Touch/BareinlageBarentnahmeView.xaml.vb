@@ -10,11 +10,17 @@ Partial Public Class BareinlageBarentnahmeView
 
 	Private Sub BareinlageBarentnahmeView_DataContextChanged(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 		' Moves focus back to the amount each time the view model reports a change of ArtBetrag.
-		AddHandler CType(DataContext, BareinlageBarentnahmeViewModel).Client.BarEinlageEntnahme.PropertyChanged, Sub(sender1, e1)
-																													  If e1.PropertyName.Equals("ArtBetrag") Then
-																														  SetFocus()
-																													  End If
-																												  End Sub
+		Dim oldModel = TryCast(e.OldValue, BareinlageBarentnahmeViewModel)
+		If oldModel IsNot Nothing Then
+			RemoveHandler oldModel.Client.BarEinlageEntnahme.PropertyChanged, AddressOf BarEinlageEntnahme_PropertyChanged
+		End If
+		AddHandler CType(DataContext, BareinlageBarentnahmeViewModel).Client.BarEinlageEntnahme.PropertyChanged, AddressOf BarEinlageEntnahme_PropertyChanged
+	End Sub
+
+	Private Sub BarEinlageEntnahme_PropertyChanged(sender1 As Object, e1 As System.ComponentModel.PropertyChangedEventArgs)
+		If e1.PropertyName.Equals("ArtBetrag") Then
+			SetFocus()
+		End If
 	End Sub
 
 	Private Sub BareinlageBarentnahmeView_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
