@@ -160,7 +160,7 @@ Public Class BonAbschlussBereichViewModel
                     Await DialogWindow.ShowDialogWindow(New KontaktsucheViewModel(Me.Client.CreateKundeSuchenClient), New KundeAuswahlView, True)
 
                     If Me.Client.Kunde Is Nothing Then
-                        Me.Client.SelectedBelegArt_AbschlussAuswahl = BegArt_Auswahl
+                        Me.Client.SelectedBelegArt_AbschlussAuswahl = Nothing
                     End If
                 End If
             End If
