@@ -49,8 +49,8 @@ Namespace POS.Touch
             _objControl.Language = XmlLanguage.GetLanguage("de-DE")
             ' Limits the size to the primary screen's working area, so content sized to fit cannot
             ' grow past the screen.
-            _objControl.MaxHeight = My.Computer.Screen.WorkingArea.Height
-            _objControl.MaxWidth = My.Computer.Screen.WorkingArea.Width
+            _objControl.MaxHeight = SystemParameters.WorkArea.Height
+            _objControl.MaxWidth = SystemParameters.WorkArea.Width
             ' Window style.
             If FullScreen Then
                 _objControl.WindowState = WindowState.Maximized
