@@ -316,7 +316,12 @@ Public Class EingabeBereichViewModel
         Select Case e.Key
             Case Windows.Input.Key.Enter
                 ''Taste Enter zur Eingabebestätigung
-                Await Client.EingabeBestaetigen()
+                Try
+                    If Not Client.Abschluss Then Client.Check_Eingabetext_IsValid()
+                    Await Client.EingabeBestaetigen()
+                Catch ex As Exception
+                    Caching.Client.CacheContainer.UIFunctions.ShowMessageBoxError(ex.Message)
+                End Try
         End Select
 
 
