@@ -413,6 +413,7 @@ Namespace POS.Touch
                         ' settings survive toggling the flag.
                         If _objEinstellungenKellnerSchluessel Is Nothing Then
                             _objEinstellungenKellnerSchluessel = New EinstellungenKellnerSchluessel
+                            OnPropertyChanged("EinstellungenKellnerSchluessel")
                         End If
                     End If
                 End If
