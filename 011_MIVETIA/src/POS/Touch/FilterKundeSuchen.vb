@@ -40,12 +40,12 @@ Namespace POS.Touch
                 Return _strNummer
             End Get
             Set(ByVal value As String)
-                ' The check uses the value before the assignment: while the old number starts with
-                ' "$", this change does not start a search. Nothing counts as not starting with
-                ' it.
+                ' The check uses the new value: while the new number starts with
+                ' "$", this change does not start a search, nor does clearing such a number after
+                ' its search. Nothing counts as not starting with it.
                 Dim SearchNow As Boolean = True
 
-                If _strNummer?.StartsWith("$") Then
+                If value?.StartsWith("$") OrElse (String.IsNullOrEmpty(value) AndAlso _strNummer?.StartsWith("$")) Then
                     SearchNow = False
                 End If
 
