@@ -196,7 +196,7 @@ Public Class GeparktePosition
         Dim dcmNewMenge As Decimal = Math.Abs(Me.MengeUebernehmen)
 
         If Minus = True Then
-            dcmNewMenge -= 1
+            dcmNewMenge = Math.Max(dcmNewMenge - 1, 0D)
         Else
             dcmNewMenge += 1
         End If
