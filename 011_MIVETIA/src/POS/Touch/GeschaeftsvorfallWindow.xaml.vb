@@ -85,11 +85,11 @@ Namespace POS.Touch
             Dim AdminButtonHinzufuegen = Me.Where(Function(b) b.Type = NavigationsButtonType.ButtonHinzufuegen)
             If Me.AdminModus Then
                 If AdminButtonHinzufuegen.Count = 0 Then
-                    ' Insert at Count - 1 puts "+" before the last button. This needs at least one
-                    ' button; with none the index is -1 and Insert throws.
+                    ' Insert at Count - 1 puts "+" before the last button. With no buttons it
+                    ' goes in at index 0.
                     Dim AddButton As New NavigationsButton With {.Type = NavigationsButtonType.ButtonHinzufuegen, .Text = "+"}
                     'Schaltfläche +:
-                    Insert(Me.Count - 1, AddButton)
+                    Insert(If(Me.Count > 0, Me.Count - 1, 0), AddButton)
                 End If
             Else
                 If AdminButtonHinzufuegen.Count > 0 Then
