@@ -270,6 +270,9 @@ Public Class KassierWechselViewModel
         Me.Close(True)
     End Sub
     Private Sub KassierWechselViewModel_WindowClosed(sender As Object, e As EventArgs) Handles Me.WindowClosed
+        If Me.Client.KeyManager IsNot Nothing Then
+            RemoveHandler Me.Client.KeyManager.KellnerSchuesselGesteckt, AddressOf HandleKellnerSchuesselGesteckt
+        End If
         ' This passes True when the dialog closed unconfirmed: cancel, the close button, or
         ' closing the window.
         Me.Client.LogOnDialogClosed(_booOK = False)
@@ -282,7 +285,7 @@ Public Class KassierWechselViewModel
         End Try
     End Sub
 
-    Private Sub HandleKellnerSchuesselGesteckt()
+    Private Sub HandleKellnerSchuesselGesteckt(sender As Object, e As EventArgs)
         _booOK = True
         Me.Close(False)
     End Sub
