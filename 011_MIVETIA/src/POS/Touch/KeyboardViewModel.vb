@@ -45,7 +45,7 @@ Public Class KeyboardViewModel
     Public Property NurTextCommand As Command
 
     Private Sub NurTextDelegate()
-        If (Client IsNot Nothing) Then
+        If (Client IsNot Nothing) AndAlso Client.AktuellePosition IsNot Nothing Then
             Client.AktuellePosition.NurText = Not Client.AktuellePosition.NurText
         End If
     End Sub
