@@ -33,7 +33,10 @@ Partial Public Class KundeAuswahlView
 			e.Handled = True
 		End If
 
-		_objVM.KeyDown_Delegate(sender, e)
+		' Enter inside the grid is forwarded by the grid's own handler.
+		If Not (e.Key = Key.Return AndAlso KundenListeDataGrid.IsKeyboardFocusWithin) Then
+			_objVM.KeyDown_Delegate(sender, e)
+		End If
 		If _objVM.Client.Kunden.CurrentItem IsNot Nothing Then
 			KundenListeDataGrid.ScrollIntoView(_objVM.Client.Kunden.CurrentItem)
 		End If
