@@ -19,11 +19,11 @@ Namespace POS.Touch
                     LaufKundschafInfoArt = .LaufkundschaftInfoArt
                     AnzahlLeerzeilen = .LaufkundschaftAnzahlLeerzeilen
 
-                    ' The list is a reference type, so the dialog edits the customer's own line
-                    ' list rather than a copy, and edits made before cancelling remain in it. The
+                    ' The lines are copied, so the dialog edits its own lines rather than the
+                    ' customer's, and edits made before cancelling do not reach the customer. The
                     ' backing field is set directly because the property is read-only, so the
                     ' change notification has to be raised by hand.
-                    _objLaufkundschaftZeilen = .LaufkundschaftZeilen
+                    _objLaufkundschaftZeilen = New List(Of ILaufkundschaftInfoZeile)(From Zeile As ILaufkundschaftInfoZeile In .LaufkundschaftZeilen Select New LaufkundschaftInfoZeile With {.Text = Zeile.Text})
                     OnPropertyChanged("LaufkundschaftZeilen")
                 End With
             Else
