@@ -185,9 +185,10 @@ Namespace POS.Touch.LogOnKey
                                            Else
                                                ' Any other message needs at least 14 characters.
                                                ' The 12 after the first two are passed on, and
-                                               ' shorter text throws ArgumentOutOfRangeException on
-                                               ' the dispatcher thread.
-                                               RaiseEvent StateChanged(Me, New StateChangedEventArgs(_strState.Substring(2, 12)))
+                                               ' shorter text is ignored.
+                                               If _strState.Length >= 14 Then
+                                                   RaiseEvent StateChanged(Me, New StateChangedEventArgs(_strState.Substring(2, 12)))
+                                               End If
                                            End If
                                        End Sub))
 
