@@ -28,9 +28,9 @@ Public Class NumericKeypadView
                                                                               Me.txtEingabe.Focus()
                                                                           End Sub), DispatcherPriority.ContextIdle)
 
-            End If
+            Else
 
-            ' Queued at the same priority after the dialog work above, so it runs after it.
+            ' Other view models get the value's text selected instead of the caret placement.
             Me.Dispatcher.BeginInvoke(New Action(Sub()
 
                                                                           ' Selects from the start, three characters past the
@@ -40,6 +40,8 @@ Public Class NumericKeypadView
                                                                           Me.txtEingabe.Focus()
 
                                                                       End Sub), DispatcherPriority.ContextIdle)
+
+            End If
 
         End If
 
