@@ -11,9 +11,9 @@ Public Class OptionenView
     End Sub
 
     Private Sub Optionsbereich_SizeChanged(ByVal sender As Object, ByVal e As System.Windows.SizeChangedEventArgs) Handles Optionsbereich.SizeChanged
-        ' Queued on the dispatcher so the width changes after this layout pass. Each resize adds
-        ' 45 to the current width, e.g. 300 becomes 345.
-        Dispatcher.CurrentDispatcher.BeginInvoke(Sub() Canvas1.Width = Canvas1.ActualWidth + 45)
+        ' Queued on the dispatcher so the width changes after this layout pass. Each resize sets
+        ' the width to the options area's new width plus 45, e.g. 300 becomes 345.
+        Dispatcher.CurrentDispatcher.BeginInvoke(Sub() Canvas1.Width = e.NewSize.Width + 45)
     End Sub
 
 End Class
