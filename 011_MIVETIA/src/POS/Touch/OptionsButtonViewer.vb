@@ -244,6 +244,9 @@ Namespace POS.Touch
                 Else
                     _intPageCount = 1
                 End If
+                If AdminModus AndAlso _intPageCount < _intPageNumber Then
+                    _intPageCount = _intPageNumber
+                End If
             End If
             ' PageCount never drops below 1, even when nothing matches or no size is known yet.
             If _intPageCount = 0 Then
@@ -261,9 +264,9 @@ Namespace POS.Touch
         ''' restarts at page 1.
         ''' </summary>
         Private Sub OnSizeChanged()
-            OnPropertyChanged("PageCount")
             SetPageNumber(1)
             UpdateCurrentPage()
+            OnPropertyChanged("PageCount")
 
             OnPropertyChanged("PrevNextButtonPositionX")
             OnPropertyChanged("PrevNextButtonPositionY")
@@ -336,6 +339,7 @@ Namespace POS.Touch
                         lstOptions.Add(b)
                         Index += 1
                     Next
+                    _intButtonsToSelectedPosition = lstOptions.Count
                 Else
                     'wenn nicht Adminmodus:
                     'Alle anzuzeigenden Options-Buttons anhand des Positionsindex hinzufügen
@@ -464,7 +468,11 @@ Namespace POS.Touch
         Public Sub RefreshOptionenAuswahl(ByVal Position As IPOSPosition) Implements IOptionsButtonViewer.RefreshOptionenAuswahl
             ' The page is only rebuilt while the options panel is expanded.
             If _objPOSClientBase.EinstellungenKassa.Optionen.Ausgeklappt Then
+                If Not AdminModus Then
+                    SetPageNumber(1)
+                End If
                 UpdateCurrentPage()
+                OnPropertyChanged("PageCount")
             End If
         End Sub
 
