@@ -76,6 +76,7 @@ Namespace POS.Touch
                 _decGesamtSumme = value
 
                 OnPropertyChanged(NameOf(GesamtSumme))
+                OnPropertyChanged(NameOf(ZahlungsdatenAnzeigen))
 
                 ' Every total change recalculates the change-due and open-amount rows, because
                 ' OffenerBetrag has no setter of its own to raise it.
