@@ -570,6 +570,9 @@ Namespace POS.Touch
                     For Each AuwahlItem In e.OldItems
                         RemoveHandler DirectCast(AuwahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
                     Next
+                    For Each AuwahlItem In e.NewItems
+                        AddHandler DirectCast(AuwahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
+                    Next
 
             End Select
 
