@@ -14,6 +14,9 @@ Public Class ParkbereichView
     End Sub
 
     Private Sub DataContextChanged_Sub(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
+        If e.OldValue IsNot Nothing Then
+            RemoveHandler DirectCast(e.OldValue, ParkbereichViewModel).Client.ParkFunktion.PropertyChanged, AddressOf pc
+        End If
         If e.NewValue IsNot Nothing Then
             _objVM = DirectCast(DataContext, ParkbereichViewModel)
             AddHandler _objVM.Client.ParkFunktion.PropertyChanged, AddressOf pc
