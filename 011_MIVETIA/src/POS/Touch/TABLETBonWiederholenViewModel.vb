@@ -43,6 +43,7 @@ Public Class TABLETBonWiederholenViewModel
 			Dim objClient = Await TABLETMainViewModel.Current.Client.CreatePOSBelegInfoClient(False)
 			' Without cash sales only a message is shown and no view is opened.
 			If objClient.Belege.Count = 0 Then
+				objClient.Dispose()
                 CacheContainer.UIFunctions.ShowMessageBoxInfo("Keine Barverkäufe zum Wiederholen vorgefunden!")
 				Exit Sub
 			End If
