@@ -220,6 +220,7 @@ Public Class TABLETFunktionsButtonDefinierenViewModel
 #Region "Commands"
 
     Private Sub SetPositionsebene()
+        Dim objVorherigeEbene As FunktionsButtonEbene = _objSelectedFunktionsEbene
         Try
 
             ' A selected button with invalid data blocks the level switch.
@@ -236,12 +237,13 @@ Public Class TABLETFunktionsButtonDefinierenViewModel
             CacheContainer.UIFunctions.ShowMessageBoxError(ex.Message)
             ' On failure only SelectedFunktionsEbene is raised, not OnFunktionsebeneChanged, so
             ' the selected button stays as it was.
-            _objSelectedFunktionsEbene = FunktionsButtonEbene.Gesamtebene
+            _objSelectedFunktionsEbene = objVorherigeEbene
             OnPropertyChanged("SelectedFunktionsEbene")
         End Try
     End Sub
 
     Private Sub SetGesamtEbene()
+        Dim objVorherigeEbene As FunktionsButtonEbene = _objSelectedFunktionsEbene
         Try
 
             If (SelectedFunktionsButton IsNot Nothing) Then
@@ -255,7 +257,7 @@ Public Class TABLETFunktionsButtonDefinierenViewModel
 
         Catch ex As Exception
             CacheContainer.UIFunctions.ShowMessageBoxError(ex.Message)
-            _objSelectedFunktionsEbene = FunktionsButtonEbene.PositionsEbene
+            _objSelectedFunktionsEbene = objVorherigeEbene
             OnPropertyChanged("SelectedFunktionsEbene")
         End Try
     End Sub
@@ -280,6 +282,7 @@ Public Class TABLETFunktionsButtonDefinierenViewModel
             Me.Client.POSClient.AdminModus = False
             TABLETMainViewModel.Current.ZurueckZuEinstieg()
         Catch ex As Exception
+            _booAbbrechen = False
             CacheContainer.UIFunctions.ShowMessageBoxError(ex.Message)
         End Try
     End Sub
