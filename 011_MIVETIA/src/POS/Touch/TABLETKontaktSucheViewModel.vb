@@ -88,10 +88,10 @@ Public Class TABLETKontaktSucheViewModel
 #Region "Methoden"
 
     Private Sub Abbrechen()
-        ' Assigning the property to itself runs its setter again. This happens only when the
-        ' screen was opened from document-type selection and no customer is set yet.
+        ' A document type that needs a customer is taken back when the screen was opened from
+        ' document-type selection and no customer is set yet.
         If _booAufrufBelegArtAuswahl = True AndAlso Me.Client.POSClient.Kunde Is Nothing Then
-            Me.Client.POSClient.SelectedBelegArt_AbschlussAuswahl = Me.Client.POSClient.SelectedBelegArt_AbschlussAuswahl
+            Me.Client.POSClient.SelectedBelegArt_AbschlussAuswahl = Nothing
         End If
 
 
@@ -100,8 +100,12 @@ Public Class TABLETKontaktSucheViewModel
 
     Public Sub KontaktAuswaehlen()
 
-        ' Expects Kunden.CurrentItem to be set. The Enter path only calls this when it is.
+        ' Does nothing when Kunden.CurrentItem is not set. The Enter path only calls this when it is.
         ' Customers with a delivery block are refused and the screen stays open.
+        If Me.Client.Kunden.CurrentItem Is Nothing Then
+            Return
+        End If
+
         If Me.Client.Kunden.CurrentItem.Liefersperre = True Then
             CacheContainer.UIFunctions.ShowMessageBoxError("ACHTUNG: Liefersperre!")
             Return
