@@ -9,6 +9,9 @@ Public Class TABLETEinstiegView
     Private _objVM As TABLETEinstiegViewModel = Nothing
     Private _objSBOpacityAnimation As Storyboard
     Private Sub TABLETEinstiegView_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
+        If _objVM IsNot Nothing Then
+            RemoveHandler _objVM.Client.Sicherheitseinrichtung.StatusChanged, AddressOf CheckAnimationState
+        End If
         If e.NewValue IsNot Nothing Then
 
             _objVM = DirectCast(Me.DataContext, TABLETEinstiegViewModel)
