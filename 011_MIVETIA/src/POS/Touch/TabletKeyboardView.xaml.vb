@@ -29,7 +29,7 @@ Namespace POS.Touch
 #Region "eventhandler"
 
         ''' <summary>
-        ''' The keyboard is rebuilt into KeyboardContainer on every non-null DataContext change. A
+        ''' The keyboard is rebuilt into KeyboardContainer on every non-null DataContext change once a view model is known. A
         ''' context of another type leaves _objVM as it was, and that earlier view model still
         ''' generates the keyboard.
         ''' </summary>
@@ -38,7 +38,9 @@ Namespace POS.Touch
                 If GetType(TabletKeyboardViewModel).IsAssignableFrom(e.NewValue.GetType()) Then
                     _objVM = DirectCast(e.NewValue, TabletKeyboardViewModel)
                 End If
-                _objVM.GenerateVirtualKeyboard(Me.KeyboardContainer)
+                If _objVM IsNot Nothing Then
+                    _objVM.GenerateVirtualKeyboard(Me.KeyboardContainer)
+                End If
             End If
         End Sub
 
