@@ -111,6 +111,10 @@ Public Class TabletKeyboardViewModel
     ''' reverse happens.
     ''' </summary>
     Private Sub OnSwitchZahlenSonderzeichen(sender As Object, e As EventArgs)
+        If SonderzeichenGrid Is Nothing Or ZahlenGrid Is Nothing Or BuchstabenGrid Is Nothing Then
+            Exit Sub
+        End If
+
         ChangeVisibillity(ZahlenGrid)
         ChangeVisibillity(SonderzeichenGrid)
 
@@ -139,6 +143,8 @@ Public Class TabletKeyboardViewModel
     ''' the references.
     ''' </summary>
     Public Sub GenerateVirtualKeyboard(ContainerElement As StackPanel)
+        ContainerElement.Children.Clear()
+
         _objBuchstabenGrid = GetGrid(TabletKeyMembership.Buchstaben)
         _objZahlenGrid = GetGrid(TabletKeyMembership.Zahlen)
         _objSonderzeichenGrid = GetGrid(TabletKeyMembership.Sonderzeichen)
