@@ -204,7 +204,7 @@ Private Sub SetPageCount()
     If Not _booInitialized Then Exit Sub
 
     If PageSize > 0 Then
-        If _objNavigationsButtons.Count > PageSize AndAlso PageSize > 0 Then
+        If _objNavigationsButtons.Count > PageSize AndAlso PageSize > 1 Then
             ' Example: 4 columns by 5 rows give 20 cells, and 45 buttons fill 19 per page, so
             ' Ceiling(45 / 19) = 3 pages.
             _intPageCount = CInt(Math.Ceiling(_objNavigationsButtons.Count / (PageSize - 1)))
