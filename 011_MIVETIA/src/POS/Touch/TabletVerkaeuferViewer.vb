@@ -236,7 +236,7 @@ Private Sub SetPageCount()
     If Not _booInitialized Then Exit Sub
 
     If PageSize > 0 Then
-        If _objVerkaeufer.Count > PageSize AndAlso PageSize > 0 Then
+        If _objVerkaeufer.Count > PageSize AndAlso PageSize > 1 Then
             ' One cell per page is reserved, so each page holds PageSize - 1 sellers. Example: 3
             ' columns by 2 rows give 6 cells, and 13 sellers fill 5 per page, so Ceiling(13 / 5) =
             ' 3 pages.
