@@ -137,7 +137,10 @@ Namespace POS.Touch
                 Return _booKassabuchAktiv
             End Get
             Set(value As Boolean)
-                SetProperty(_booKassabuchAktiv, value)
+                If SetProperty(_booKassabuchAktiv, value) Then
+                    OnBetragChanged()
+                    OnPropertyChanged("IstKassastandEnabled")
+                End If
             End Set
         End Property
         Private _booKassabuchAktiv As Boolean = False
@@ -158,8 +161,8 @@ Namespace POS.Touch
 #Region "Methoden"
 
         ''' <summary>
-        ''' Only the Ist and Soll setters call this, and only on a real change; KassastandDifferenz
-        ''' is a stored value, not computed on read.
+        ''' Only the Ist, Soll and KassabuchAktiv setters call this, and only on a real change;
+        ''' KassastandDifferenz is a stored value, not computed on read.
         ''' </summary>
         Private Sub OnBetragChanged()
             If _objPOSClient.EinstellungenKassa.KassabuchVerwenden Then
