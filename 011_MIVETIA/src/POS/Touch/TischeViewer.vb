@@ -177,7 +177,7 @@ Public Class TischeViewer
 #End Region
 
     Public Sub Initialize(Tische As IEnumerable(Of ITisch), PositionenAufnehmen As Boolean) Implements ITischeViewer.Initialize
-        If PositionenAufnehmen Then
+        If PositionenAufnehmen AndAlso Tische IsNot Nothing Then
             ' When PositionenAufnehmen is True, only tables with at least one position are paged.
             Me.Tische = From t In Tische Where t.AnzahlPositionen > 0
         Else
@@ -244,7 +244,7 @@ Public Class TischeViewer
         If PageSize > 0 Then
             ' The setting is read on every call, so a change of orientation takes effect at the
             ' next resize or paging step.
-            If _objParkfunktionSteuerung.POSClient.EinstellungenKassa.TabletModusHochformat Then
+            If _objParkfunktionSteuerung.POSClient.EinstellungenKassa.TabletModusHochformat AndAlso PageSize > 1 Then
                 If Tische.Count > PageSize Then
                     ' Portrait example: 4 columns by 3 rows give 12 cells, and 23 tables fill 11
                     ' per page, so Ceiling(23 / 11) = 3 pages.
@@ -271,7 +271,7 @@ Public Class TischeViewer
         _intActualWidth = Width
         OnPropertyChanged("ActualHeight")
         OnPropertyChanged("ActualWidth")
-        SetButtonSize(ButtonSizeType.None)
+        SetButtonSize(Me.ButtonSizeType)
         OnSizeChanged()
     End Sub
 
@@ -280,8 +280,8 @@ Public Class TischeViewer
         _objTischeCurrentPage.Clear()
         Dim PageSize1 As Integer
         ' Must apply the same rule as SetPageCount: one cell fewer only in portrait mode with more
-        ' tables than cells.
-        If Tische.Count > PageSize AndAlso _objParkfunktionSteuerung.POSClient.EinstellungenKassa.TabletModusHochformat Then
+        ' tables than cells and more than one cell.
+        If Tische.Count > PageSize AndAlso PageSize > 1 AndAlso _objParkfunktionSteuerung.POSClient.EinstellungenKassa.TabletModusHochformat Then
             '-1 für Prev Next Buttons
             PageSize1 = PageSize - 1
         Else
