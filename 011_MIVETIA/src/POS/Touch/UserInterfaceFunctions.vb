@@ -88,14 +88,13 @@ Namespace POS.Touch
         End Function
 
         ''' <summary>
-        ''' With ErrorIcon True the call goes through the one-argument overload, which sets focus
-        ''' back to No. The MessageBoxFocus argument therefore applies only when ErrorIcon is False,
-        ''' and both branches show the Question icon.
+        ''' With ErrorIcon True the box shows the Error icon, otherwise the Question icon. The
+        ''' MessageBoxFocus argument applies in both cases.
         ''' </summary>
         Function ShowMessageBoxYesNo(messageBoxText As String, ErrorIcon As Boolean, MessageBoxFocus As IUserInterfaceFunctions.MessageBoxFocus) As Boolean Implements IUserInterfaceFunctions.ShowMessageBoxYesNo
             _enuMessageBoxFunction = MessageBoxFocus
             If ErrorIcon = True Then
-                Return Me.ShowMessageBoxYesNo(messageBoxText)
+                Return Me.ShowMessageBox(messageBoxText, IUserInterfaceFunctions.MessageBoxButton.YesNo, IUserInterfaceFunctions.MessageBoxIcon.Error)
             Else
                 Return Me.ShowMessageBox(messageBoxText, IUserInterfaceFunctions.MessageBoxButton.YesNo, IUserInterfaceFunctions.MessageBoxIcon.Question)
             End If
