@@ -8,13 +8,15 @@ Public Class TextBox
     Inherits System.Windows.Controls.TextBox
 
     ''' <summary>
-    ''' The immediate SelectAll does not check the flag. The ContextIdle one runs after the click
+    ''' The immediate SelectAll also checks the flag. The ContextIdle one runs after the click
     ''' that gave focus has placed the caret, which would otherwise leave nothing selected.
     ''' </summary>
     Private Sub TextBox_GotFocus(sender As Object, e As RoutedEventArgs) Handles Me.GotKeyboardFocus
 
         ' 'SelectAll' for textBox
-        Me.SelectAll()
+        If Me.SelectAllOnFocus Then
+            Me.SelectAll()
+        End If
         Me.Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.ContextIdle, Sub()
                                                                                         If Me.SelectAllOnFocus Then
                                                                                             Me.SelectAll()
