@@ -15,7 +15,8 @@ Public Class TurnBooleanConverter : Implements IValueConverter
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
-        ' Passes the value back without negating it.
+        ' Negates the value on the way back, as Convert does.
+        If value IsNot Nothing Then Return Not CBool(value)
         Return value
     End Function
 End Class
