@@ -292,19 +292,16 @@ Public Class RefundTransaction
             If (e.APDUBlock.APDUType = APDUType.StatusInformation) Then
                 Dim objAPDU As StatusInformationAPDU = e.APDUBlock
 
-                ' If ReceiptNr, Amount or CardType is missing, its .Value throws and the copy
-                ' stops at that point. Fields after it keep their defaults, but the
-                ' acknowledgement below is still sent.
+                ' A missing ReceiptNr, Amount or CardType keeps its default and the remaining
+                ' fields are still copied. The acknowledgement below is sent either way.
                 Try
 
-                    ' Order matters here: a missing receipt number leaves every field below
-                    ' unset.
-                    _objResultData.ReceiptNr = objAPDU.ReceiptNr.Value
-                    _objResultData.Amount = objAPDU.Amount.Value
+                    If objAPDU.ReceiptNr.HasValue Then _objResultData.ReceiptNr = objAPDU.ReceiptNr.Value
+                    If objAPDU.Amount.HasValue Then _objResultData.Amount = objAPDU.Amount.Value
                     _objResultData.TerminalID = objAPDU.TerminalID
                     _objResultData.CardName = objAPDU.CardName
                     _objResultData.CardNumber = objAPDU.PAN
-                    _objResultData.CardID = objAPDU.CardType.Value
+                    If objAPDU.CardType.HasValue Then _objResultData.CardID = objAPDU.CardType.Value
                     ' The ECR receipt number is taken from the request, not from the terminal.
                     _objResultData.ECRReceiptNr = _data.ECRReceiptID
                     _objResultData.GenNr = objAPDU.GenNr
