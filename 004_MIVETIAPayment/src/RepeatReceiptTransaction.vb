@@ -60,17 +60,17 @@ Public Class RepeatReceiptTransaction
             If (e.APDUBlock.APDUType = APDUType.StatusInformation) Then
                 Dim objAPDU As StatusInformationAPDU = e.APDUBlock
 
-                ' If ReceiptNr, Amount or CardType is missing, its .Value throws and the copy
-                ' stops there; the acknowledgement is sent anyway. ECRReceiptNr is never set
-                ' for a repeat.
+                ' A missing ReceiptNr, Amount or CardType keeps its default and the remaining
+                ' fields are still copied; the acknowledgement is sent anyway. ECRReceiptNr is
+                ' never set for a repeat.
                 Try
 
-                    _objResultData.AuthorizationTransactionResultData.ReceiptNr = objAPDU.ReceiptNr.Value
-                    _objResultData.AuthorizationTransactionResultData.Amount = objAPDU.Amount.Value
+                    If objAPDU.ReceiptNr.HasValue Then _objResultData.AuthorizationTransactionResultData.ReceiptNr = objAPDU.ReceiptNr.Value
+                    If objAPDU.Amount.HasValue Then _objResultData.AuthorizationTransactionResultData.Amount = objAPDU.Amount.Value
                     _objResultData.AuthorizationTransactionResultData.TerminalID = objAPDU.TerminalID
                     _objResultData.AuthorizationTransactionResultData.CardName = objAPDU.CardName
                     _objResultData.AuthorizationTransactionResultData.CardNumber = objAPDU.PAN
-                    _objResultData.AuthorizationTransactionResultData.CardID = objAPDU.CardType.Value
+                    If objAPDU.CardType.HasValue Then _objResultData.AuthorizationTransactionResultData.CardID = objAPDU.CardType.Value
                     _objResultData.AuthorizationTransactionResultData.GenNr = objAPDU.GenNr
                     _objResultData.AuthorizationTransactionResultData.SignatureRequired = objAPDU.SignatureRequired
                     _objResultData.AuthorizationTransactionResultData.NFC = objAPDU.NFC
