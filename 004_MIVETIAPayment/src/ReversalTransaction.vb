@@ -68,11 +68,11 @@ Public Class ReversalTransaction
             If (e.APDUBlock.APDUType = APDUType.StatusInformation) Then
                 Dim objAPDU As StatusInformationAPDU = e.APDUBlock
 
-                ' ReceiptNr and CardType are required. If either is missing, its .Value throws
-                ' and the copy stops there, though the acknowledgement is still sent.
+                ' A missing ReceiptNr or CardType keeps its default and the remaining fields are
+                ' still copied. The acknowledgement is sent either way.
                 Try
 
-                    _objResultData.AuthorizationTransactionResultData.ReceiptNr = objAPDU.ReceiptNr.Value
+                    If objAPDU.ReceiptNr.HasValue Then _objResultData.AuthorizationTransactionResultData.ReceiptNr = objAPDU.ReceiptNr.Value
 
                     ' Amount is checked first, so a status message without an amount does not
                     ' stop the copy.
@@ -83,7 +83,7 @@ Public Class ReversalTransaction
                     _objResultData.AuthorizationTransactionResultData.TerminalID = objAPDU.TerminalID
                     _objResultData.AuthorizationTransactionResultData.CardName = objAPDU.CardName
                     _objResultData.AuthorizationTransactionResultData.CardNumber = objAPDU.PAN
-                    _objResultData.AuthorizationTransactionResultData.CardID = objAPDU.CardType.Value
+                    If objAPDU.CardType.HasValue Then _objResultData.AuthorizationTransactionResultData.CardID = objAPDU.CardType.Value
                     _objResultData.AuthorizationTransactionResultData.GenNr = objAPDU.GenNr
                     _objResultData.AuthorizationTransactionResultData.SignatureRequired = objAPDU.SignatureRequired
                     _objResultData.AuthorizationTransactionResultData.NFC = objAPDU.NFC
