@@ -20,6 +20,18 @@ Public Class ProtocolFaultTests
     End Sub
 
     <Fact>
+    Public Sub PaymentKeepsAmountAndCardTypeOfAStatusWithoutReceiptNumber()
+        Dim info As New StatusInformationAPDU()
+        info.FromBytes(New List(Of Byte) From {4, &HF, 11, &H27, 0, 4, 0, 0, 0, 0, &H12, &H50, &H8A, 5})
+        Dim payment As New AuthorizationTransaction(New ApplicationProtocol(), New PaymentActionData(12.5D, 0, 0))
+        Dim result As AuthorizationTransactionResultData = Nothing
+        AddHandler payment.TransactionCompleted, Sub(s, e) result = e.Status
+        payment.APDUReceived(Nothing, New APDUReceivedEventArgs(info))
+        payment.SendSuccessful(Nothing, New AppSendSuccessfulEventArgs(New APDUResponse(128, 0) With {.APDUType = APDUType.CompletionResponse}))
+        Assert.Equal((TransactionStatusCode.Success, 12.5D, 5), (result.CodeNumber, result.Amount, result.CardID))
+    End Sub
+
+    <Fact>
     Public Sub NakWritesThePendingFrameAgain()
         Using pair As New PtyPair()
             Dim connection As New SerialConnection()
