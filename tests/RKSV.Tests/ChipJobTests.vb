@@ -59,6 +59,7 @@ Public Class ChipJobTests
         Assert.Equal("123456789", kasse.Element(ns + "fastnr").Value)
         Assert.Equal(KassenID, kasse.Descendants(ns + "kassenidentifikationsnummer").Single().Value)
         Assert.Equal(aesKey, kasse.Descendants(ns + "benutzerschluessel").Single().Value)
+        Assert.Equal("1", kasse.Descendants(ns + "satznr").Single().Value)
         Dim serial = Xml.Linq.XDocument.Load(IO.Path.Combine(folder, "se.xml")).Descendants(ns + "zertifikatsseriennummer").Single()
         Assert.Equal("1A2B", serial.Value)
         Assert.Equal("true", serial.Attribute("hex").Value)
