@@ -163,6 +163,17 @@ Public Class TerminalJobTests
     End Sub
 
     <Fact>
+    Public Sub LogOnSucceedsWithConnectionSettingsSetBeforehand()
+        Dim terminal As New PaymentTerminal() With {.ConSettings = New ConnectionSettings With {.PortName = _pair.Ecr}}
+        Dim results As New BlockingCollection(Of IActionCompletedEventArgs)
+        AddHandler terminal.ActionCompleted, Sub(s, e) results.Add(e)
+        terminal.StartAction(New LogOnActionData("123456", New PortSettings With {.PortName = _pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two}))
+        Dim completed As IActionCompletedEventArgs = Nothing
+        Assert.True(results.TryTake(completed, 20000), "no result for LogOn")
+        Assert.Equal(CompletionCode.Success, completed.Status)
+    End Sub
+
+    <Fact>
     Public Sub PaymentBeforeLogOnIsRefused()
         Assert.Throws(Of ZVTConnectionException)(Sub() Initialised().ZahlungsvorgangStarten(12.5, 0, False))
     End Sub
