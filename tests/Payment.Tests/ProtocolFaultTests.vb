@@ -48,6 +48,21 @@ Public Class ProtocolFaultTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ReportAcknowledgesAStatusWithoutAmount()
+        Using pair As New PtyPair()
+            Dim protocol As New ApplicationProtocol()
+            protocol.OpenConnection(New ConnectionSettings With {.PortName = pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two, .ReadTimeout = 500, .WriteTimeout = 500})
+            Dim status As New StatusInformationAPDU()
+            status.FromBytes(New List(Of Byte) From {4, &HF, 2, &H27, 0})
+            Using far As New FileStream(pair.Far, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                Call New ReportTransaction(protocol, "123456").APDUReceived(protocol, New APDUReceivedEventArgs(status))
+                Assert.Equal(New Byte() {&H10, 2, &H80, 0, 0, &H10, 3}, ReadBytes(far, 9).Take(7))
+            End Using
+            protocol.CloseConnection()
+        End Using
+    End Sub
+
     ''' <summary>Count bytes from the far end, or Nothing when they don't come within 3 s.</summary>
     Private Function ReadBytes(stream As FileStream, count As Integer) As Byte()
         Dim reading = Task.Run(Function()
