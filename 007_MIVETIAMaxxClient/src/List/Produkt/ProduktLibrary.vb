@@ -63,12 +63,12 @@ Namespace List.Produkt
           hasChages = True
         End If
 
-        If produktInfo.FaktArtikelId IsNot Nothing Then
-          If produktInfo.FaktArtikelId.Value <> item.GetValue(Of Integer)("faktArtikelId") Then
-            item.SetValue("faktArtikelId", produktInfo.FaktArtikelId.Value)
-            hasChages = True
-          End If
+      End If
 
+      If produktInfo.FaktArtikelId IsNot Nothing Then
+        If produktInfo.FaktArtikelId.Value <> item.GetValue(Of Integer)("faktArtikelId") Then
+          item.SetValue("faktArtikelId", produktInfo.FaktArtikelId.Value)
+          hasChages = True
         End If
 
       End If
