@@ -940,7 +940,7 @@ Namespace Document.Query
 
 		Protected Overrides Function GetViewFieldNames(includeCustomFields As Boolean) As IEnumerable(Of String)
 
-			Return New List(Of String)(MyBase.GetViewFieldNames(True)) From {
+			Return New List(Of String)(MyBase.GetViewFieldNames(includeCustomFields)) From {
 				"File_x0020_Size",
 				"UniqueId",
 				"ContentVersion",
