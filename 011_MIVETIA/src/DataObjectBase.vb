@@ -197,6 +197,7 @@ Public MustInherit Class DataObjectBase
     ''' </summary>
     Public Shared Sub MapDataObjectBaseProperties(ObjectDestination As DataObjectBase, ObjectSource As DataObjectBase)
         ObjectDestination.MapDataObjectBasePropertiesInProgress = True
+        Try
         ObjectDestination.ID = ObjectSource.ID
         ObjectDestination.TimestampGuid = ObjectSource.TimestampGuid
         ObjectDestination.CreatedBy = ObjectSource.CreatedBy
@@ -204,7 +205,9 @@ Public MustInherit Class DataObjectBase
         ObjectDestination.LastModifiedBy = ObjectSource.LastModifiedBy
         ObjectDestination.LastModifiedDate = ObjectSource.LastModifiedDate
         ObjectDestination.SetGuid(ObjectSource.Guid)
-        ObjectDestination.MapDataObjectBasePropertiesInProgress = False
+        Finally
+            ObjectDestination.MapDataObjectBasePropertiesInProgress = False
+        End Try
     End Sub
 
     Public Class PrimaryKeyNotChangeableException
