@@ -9,7 +9,7 @@ Public Interface IDataObjectBase
     ReadOnly Property AutoID As Boolean
 
     ''' <summary>
-    ''' Audit columns use orders 900 to 902 and are not editable. They are disabled in the
+    ''' Audit columns use orders 900 to 903 and are not editable. They are disabled in the
     ''' Kontaktliste custom display.
     ''' </summary>
     <ColumnDisplay(900, "Erstelldatum", DateFormat:="dd.MM.yyyy, HH:mm:ss", IsEditable:=False)>
@@ -27,7 +27,7 @@ Public Interface IDataObjectBase
     <PrintDefaultColumn(18, False)>
     ReadOnly Property CreatedByName As String
 
-    <ColumnDisplay(901, "Änderungsdatum", DateFormat:="dd.MM.yyyy, HH:mm:ss", IsEditable:=False)>
+    <ColumnDisplay(902, "Änderungsdatum", DateFormat:="dd.MM.yyyy, HH:mm:ss", IsEditable:=False)>
     <CustomColumnDisplay("Kontaktliste", DisableColumn:=True)>
     <PrintDefaultColumn(30, False)>
     Property LastModifiedDate As Date
@@ -37,7 +37,7 @@ Public Interface IDataObjectBase
     ''' </summary>
     Property LastModifiedBy As Integer
 
-    <ColumnDisplay(902, "Geändert von", HorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, HeaderHorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, IsEditable:=False)>
+    <ColumnDisplay(903, "Geändert von", HorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, HeaderHorizontalAlignment:=ColumnDisplayAttribute.ColumnHorizontalAlignment.Left, IsEditable:=False)>
     <CustomColumnDisplay("Kontaktliste", DisableColumn:=True)>
     <PrintDefaultColumn(21, False)>
     ReadOnly Property LastModifiedByName As String
