@@ -172,4 +172,15 @@ Public Class FrameworkTests
         Assert.Throws(Of ArgumentException)(Sub() b.CreatedDate = d.AddSeconds(2))
         Assert.Throws(Of ArgumentException)(Sub() b.LastModifiedDate = d.AddSeconds(-2))
     End Sub
+
+    <Fact>
+    Public Sub UndoToPoint_AfterEndEdit_UndoesTheEditsListChanges()
+        Dim k = NeuerKunde()
+        Dim p1 = k.CreateUndoPoint("1")
+        k.BeginEdit()
+        k.Kontakte.Add(New Kontakt With {.Name = "Carl"})
+        k.EndEdit()
+        k.UndoToPoint(p1)
+        Assert.Equal({"Anna"}, k.Kontakte.Select(Function(c) c.Name))
+    End Sub
 End Class
