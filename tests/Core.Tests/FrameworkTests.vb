@@ -183,4 +183,14 @@ Public Class FrameworkTests
         k.UndoToPoint(p1)
         Assert.Equal({"Anna"}, k.Kontakte.Select(Function(c) c.Name))
     End Sub
+
+    <Fact>
+    Public Sub MapDataObjectBaseProperties_FailedMapping_KeepsChangeNotifications()
+        Dim b As New Beleg With {.ID = 7}
+        Assert.Throws(Of DataObjectBase.PrimaryKeyNotChangeableException)(Sub() DataObjectBase.MapDataObjectBaseProperties(b, New Beleg With {.ID = 8}))
+        Dim names As New List(Of String)
+        AddHandler b.PropertyChanged, Sub(s, e) names.Add(e.PropertyName)
+        b.CreatedBy = 3
+        Assert.Contains("CreatedBy", names)
+    End Sub
 End Class
