@@ -165,9 +165,9 @@ Namespace POS.Fakt32.Data
                                     param.SourceColumn = col.ColumnName
                                     param.DbType = GetDatentyp(col.DataType)
                                     ' For Jet the value is rebuilt to whole seconds, for example
-                                    ' 10:15:30.750 becomes 10:15:30. A DBNull date makes CDate
-                                    ' throw.
-                                    If param.DbType = DbType.DateTime And Not Settings32.UseSQLServer Then
+                                    ' 10:15:30.750 becomes 10:15:30. A DBNull date is passed on
+                                    ' as it is.
+                                    If param.DbType = DbType.DateTime And Not Settings32.UseSQLServer AndAlso Not row.IsNull(col.ColumnName) Then
                                         Dim Dat As Date = CDate(row(col.ColumnName))
                                         param.Value = New Date(Dat.Year, Dat.Month, Dat.Day, Dat.Hour, Dat.Minute, Dat.Second)
                                     Else
