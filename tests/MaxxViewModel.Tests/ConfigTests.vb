@@ -32,6 +32,12 @@ Public Class ConfigTests
     End Function
 
     <Fact>
+    Public Sub KeywordName_IsValidatedBesideANewRowWithoutName()
+        Dim keywords As New KeywordConfigItemCollection({New KeywordConfigItem(Guid.NewGuid(), "Rechnung"), New KeywordConfigItem()})
+        Assert.Empty(keywords.First().GetValidationErrors())
+    End Sub
+
+    <Fact>
     Public Async Function Users_AreNotLoadedWhenTheLicenceIsRefused() As Task
         Dim data = Await MaxxSite.NewLibraryAsync("Benutzer")
         Dim failure As Exception = Nothing
