@@ -59,4 +59,20 @@ Public Class PropertiesTests
             Assert.Equal("Bestellung 42.msg", list.CollectionView.Single().Name)
         End Using
     End Function
+
+    <Fact>
+    Public Async Function DroppedAttachments_AFailedOneIsListedByItsName() As Task
+        Dim data = Await MaxxSite.NewLibraryAsync("Anhaenge")
+        Using list = Await MaxxSite.OpenListAsync(data, New TestMessageService)
+            ' The second attachment came in a medium the drop does not read, so it has no content.
+            Dim items = {New EmailDataItem("Angebot.txt", New IO.MemoryStream(Text.Encoding.UTF8.GetBytes("Angebot")), False), New EmailDataItem("Preisliste.pdf", Nothing, False)}
+            Using properties = Await list.CreateDocumentPropertiesViewModelAsync(items)
+                Await MaxxSite.WaitUntilAsync(Function() properties.CurrentDocument IsNot Nothing)
+                properties.CurrentDocument.FolderItem = list.DocumentLibrary.FolderItems.Single()
+                properties.PropertiesOption = PropertiesOption.AllDocuments
+                Dim result = Await properties.Save()
+                Assert.Equal("Preisliste.pdf", result.Infos.Single().DocumentName)
+            End Using
+        End Using
+    End Function
 End Class
