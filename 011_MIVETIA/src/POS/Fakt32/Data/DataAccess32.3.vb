@@ -448,12 +448,11 @@ Namespace POS.Fakt32.Data
                         SQL.AppendLine(String.Format("WHERE F.Erledigt = 0 AND B.FormularArt = 2 AND F.AdressenID = {0} AND B.FiliallagerID = {1}",
                                                      Kunde.Nummer, intFiliallagerID))
                     Else
-                        ' Datum is stored as an OLE Automation day number. CInt rounds, so
-                        ' TagesDatum is expected without a time of day; a time after noon would
-                        ' select the next day.
+                        ' Datum is stored as an OLE Automation day number. CInt rounds, so only the
+                        ' date of TagesDatum is taken; a time after noon would select the next day.
                         SQL.AppendLine(String.Format("WHERE F.BelegkreisID = {0} AND F.Datum = {1} AND (F.POSFlag = 0 OR F.POSFlag IS NULL)",
                                                      BelegkreisID,
-                                                     CInt(TagesDatum.ToOADate)))
+                                                     CInt(TagesDatum.Date.ToOADate)))
                     End If
 
                     SQL.AppendLine("ORDER BY F.Datum DESC, F.Nummer DESC")
@@ -514,7 +513,7 @@ Namespace POS.Fakt32.Data
                     SQL.AppendLine("FROM BewegungenKassa")
                     SQL.AppendSearchCondition(String.Format("BelegkreisID = {0} AND Datum = {1}",
                                                             BelegkreisID,
-                                                            CInt(TagesDatum.ToOADate)))
+                                                            CInt(TagesDatum.Date.ToOADate)))
                     ' Opens the group of Kennzeichen alternatives that the ")" appended below
                     ' closes; removing either side unbalances the statement.
                     SQL.AppendSearchCondition("AND", "(Kennzeichen = 4")
