@@ -218,6 +218,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Admin_ProduktButton_NachLoeschenImNetzwerkWiederGespeichert()
+        Dim k As New Kassa()
+        k.Client.SetValue("AdminModus", True)
+        Dim Button = k.POS.ProduktButtonViewer.ProduktButtons.First(Function(b) b.Nummer = "300")
+        Dim Definition = CType(k.Aufruf("CreateProduktButtonDefinitionClient", Button), ProduktButtonDefinitionClient)
+        Definition.Speichern().Wait()
+        ' Another till deletes the stored key; saving it here stores it anew.
+        Kassa.Ausfuehren(Kassa.Datenbank, "DELETE FROM POSProduktButtons")
+        Definition.Speichern().Wait()
+        Assert.NotEqual(0L, Button.ID)
+    End Sub
+
+    <Fact>
     Public Sub Kartenzahlung_UeberDenHost()
         Dim k As New Kassa("UPDATE DiverseEinstellungen SET POSKartenzahlungen = 1;")
         k.Eingabe(FunktionsType.ProduktEingeben, "300")
