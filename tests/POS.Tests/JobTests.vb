@@ -195,6 +195,18 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub BelegListe_TagGewechseltVorDemLaden_NurDerNeueTag()
+        Dim k As New Kassa("INSERT INTO Formulare (ID, AdressenID, BelegkreisID, Brutto, Jahr, Nummer, Datum) VALUES (7, 10, 1, 12.5, @jahr, 42, @heute), (8, 10, 1, 3.2, @jahr, 41, @heute - 1);")
+        Dim Liste = CType(k.Aufruf("CreatePOSBelegInfoClient", False), POSBelegInfoClient)
+        ' Yesterday chosen and, before its list came, today again: only today's receipt is listed.
+        Liste.Datum = Liste.Datum.AddDays(-1)
+        Liste.Datum = Liste.Datum.AddDays(1)
+        Dim Ende = Date.Now.AddSeconds(1)
+        Warte(Function() Date.Now > Ende AndAlso Not Liste.IsBusy)
+        Assert.Equal(7L, Assert.Single(Liste.Belege).BelegID)
+    End Sub
+
+    <Fact>
     Public Sub KassaSperre_MitKennwortAufheben()
         Dim k As New Kassa()
         k.Aufruf("KassaSperren")
