@@ -22,11 +22,18 @@ Partial Public Class AdminEingabeaufforderungBereichView
 		' the previous _objVm in place.
 		If e.NewValue IsNot Nothing Then
 			If GetType(AdminEingabeaufforderungBereichViewModel).IsAssignableFrom(e.NewValue.GetType) Then
+				If _objVm IsNot Nothing Then
+					RemoveHandler _objVm.Client.AdminViewSteuerung.SetFocusAdminViewEingabeSteuerung, AddressOf SetFocusPwdBox
+				End If
 				_objVm = CType(DataContext, AdminEingabeaufforderungBereichViewModel)
 				' Lets the view model move focus to the password box.
-				AddHandler _objVm.Client.AdminViewSteuerung.SetFocusAdminViewEingabeSteuerung, Sub(s As Object, a As EventArgs) Me.PwdBox.Focus()
+				AddHandler _objVm.Client.AdminViewSteuerung.SetFocusAdminViewEingabeSteuerung, AddressOf SetFocusPwdBox
 			End If
 		End If
+	End Sub
+
+	Private Sub SetFocusPwdBox(s As Object, a As EventArgs)
+		Me.PwdBox.Focus()
 	End Sub
 
 	''' <summary>
