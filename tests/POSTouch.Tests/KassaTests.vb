@@ -91,4 +91,15 @@ Public Class KassaTests
         Assert.Equal(3, objPark.UmparkenTischeViewer.PageCount)
     End Sub
 
+    <Fact>
+    Public Sub GeparktePositionMitBruchmengeZaehltBisNullZurueck()
+        Dim objPosition As New GeparktePosition(1, 2.5D, "100", "Käse", 0D, True)
+        For i = 1 To 3
+            objPosition.MengeUebernahmeVerringern()
+        Next
+        Assert.Equal(0D, objPosition.MengeUebernehmen)
+        Assert.False(objPosition.Uebernehmen)
+        Assert.Equal(2.5D, objPosition.TabletViewAnzeigeMenge)
+    End Sub
+
 End Class
