@@ -102,4 +102,11 @@ Public Class KassaTests
         Assert.Equal(2.5D, objPosition.TabletViewAnzeigeMenge)
     End Sub
 
+    <Fact>
+    Public Sub AdminModusOhneNavigationsButtonsZeigtPlus()
+        Dim objButtons As New NavigationsButtonsCollection
+        objButtons.AdminModus = True
+        Assert.Equal("+", Assert.Single(objButtons).Text)
+    End Sub
+
 End Class
