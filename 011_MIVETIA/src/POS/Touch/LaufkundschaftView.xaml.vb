@@ -9,6 +9,9 @@ Partial Public Class LaufkundschaftView
 
     Private Sub LaufkundschaftView_DataContextChanged(ByVal sender As Object, ByVal e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.DataContextChanged
 
+        If Not e.OldValue Is Nothing Then
+            RemoveHandler DirectCast(e.OldValue, LaufkundschaftViewModel).PropertyChanged, AddressOf LaufKundschaftInfoArt_Changed
+        End If
         If Not e.NewValue Is Nothing Then
             _objVM = DirectCast(e.NewValue, LaufkundschaftViewModel)
             AddHandler _objVM.PropertyChanged, AddressOf LaufKundschaftInfoArt_Changed
