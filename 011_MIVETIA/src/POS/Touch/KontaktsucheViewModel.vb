@@ -148,6 +148,8 @@ Public Class KontaktsucheViewModel
 
     Public Async Sub Auswaehlen()
         Try
+            ' Without a highlighted customer nothing is selected.
+            If Client.Kunden.CurrentItem Is Nothing Then Exit Sub
             ' A customer under a delivery ban is not selected, and the search stays open.
             If Not Client.Kunden.CurrentItem.Liefersperre Then
                 Client.POSClient.KundeAuswaehlen(Client.Kunden.CurrentItem, False)
