@@ -55,6 +55,14 @@ Public Class KassaTests
     End Sub
 
     <Fact>
+    Public Sub TagesabschlussDifferenzNachAktivierenDesKassabuchs()
+        _objClient.EinstellungenKassa.KassabuchVerwenden = True
+        Dim objAbschluss As New Tagesabschluss(_objClient) With {.SollKassastand = 100D, .IstKassastand = 90D}
+        objAbschluss.KassabuchAktiv = True
+        Assert.Equal(-10D, objAbschluss.KassastandDifferenz)
+    End Sub
+
+    <Fact>
     Public Sub TischbereicheWerdenSeitenweiseGezeigt()
         Dim objPark = _objClient.ParkFunktion
         For i = 1 To 5
