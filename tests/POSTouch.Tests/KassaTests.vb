@@ -117,4 +117,13 @@ Public Class KassaTests
         Assert.Equal("+", Assert.Single(objButtons).Text)
     End Sub
 
+    <Fact>
+    Public Sub TischeImHochformatVorDerGroesseEinTischJeSeite()
+        _objClient.EinstellungenKassa.TabletModusHochformat = True
+        Dim objPark = _objClient.ParkFunktion
+        objPark.AktuellerTischBereich = New TischBereich(3, "Saal", 1, 1, Nothing)
+        Assert.Equal(3, objPark.TischeViewer.PageCount)
+        Assert.Equal({1}, objPark.TischeViewer.TischeCurrentPage.Select(Function(t) t.Nummer).ToArray())
+    End Sub
+
 End Class
