@@ -170,6 +170,30 @@ Public Class JobTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Kellnerschluessel_KurzeMeldungWirdUebergangen()
+        Dim Ordner = IO.Path.Combine(IO.Path.GetTempPath(), "key-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Ordner)
+        Dim Kasse = IO.Path.Combine(Ordner, "kasse"), Schluessel = IO.Path.Combine(Ordner, "schluessel")
+        Using Paar = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("socat", $"pty,raw,echo=0,link={Kasse} pty,raw,echo=0,link={Schluessel}") With {.UseShellExecute = False})
+            Try
+                Warte(Function() IO.File.Exists(Kasse) AndAlso IO.File.Exists(Schluessel))
+                Environment.SetEnvironmentVariable("MIVETIA_COM7", Kasse)
+                Dim k As New Kassa("UPDATE EinstellungenKassaPC SET KellnerschluesselPort = 7;")
+                Dim Eva = k.POS.VerkaeuferCollection.First(Function(v) v.ID = 2)
+                k.Client.SetValue("Verkaeufer", k.POS.VerkaeuferCollection.First(Function(v) v.ID = 1))
+                ' A message shorter than a key code, read on its own, then the key.
+                IO.File.WriteAllText(Schluessel, "01AB" & vbCr)
+                Threading.Thread.Sleep(1000)
+                IO.File.WriteAllText(Schluessel, "01AB1234567890" & vbCr)
+                Warte(Function() k.Client.GetValue("Verkaeufer") Is Eva)
+                Assert.Same(Eva, k.Client.GetValue("Verkaeufer"))
+            Finally
+                Paar.Kill()
+            End Try
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Lets the till's dispatcher run (the key's reports come through it) until the condition holds.
     ''' </summary>
