@@ -119,7 +119,6 @@ Partial Public MustInherit Class POSClientBase
 
     Public Property VorschlagGegenscheinDrucken As Boolean
         Get
-            'TFS Item 4539
             Return _booVorschlagGegenscheinDrucken
         End Get
         Set(ByVal Value As Boolean)
@@ -131,7 +130,6 @@ Partial Public MustInherit Class POSClientBase
 
     Public Property ZweitschriftGegenscheinDrucken As Boolean
         Get
-            'TFS Item 5495
             Return _booZweitschriftGegenscheinDrucken
         End Get
         Set(ByVal Value As Boolean)
@@ -150,7 +148,6 @@ Partial Public MustInherit Class POSClientBase
     ''' </summary>
     Public ReadOnly Property ZweitschriftGegenscheinDruckenVisibe() As Boolean
         Get
-            'TFS Item 5853
             If EinstellungenKassa.SchnellAbschluss AndAlso ParkFunktion.AusBonSplitten Or ZweitschriftGegenscheinDrucken Then
                 Return False
             Else
@@ -161,7 +158,6 @@ Partial Public MustInherit Class POSClientBase
 
     Public ReadOnly Property TextAbschlussZweitdruck() As String
         Get
-            'TFS Item 5495
             If SelectedBelegArt_AbschlussAuswahl?.BelegArtType = BelegArtType.Lieferschein Then
                 Return "Gegenschein drucken"
             Else
@@ -304,7 +300,6 @@ Partial Public MustInherit Class POSClientBase
         'Bargeld
         objZahlungsmittelListe.Add(New Zahlungsmittel(ZahlungsmittelType.Bargeld))
         'Bankomat
-        'TFS Item 3687
         If BankomatTerminal.Aktiv And
             BankomatStornoVorhanden = False And Beleg.GesamtSumme > 0 And Beleg.IstStornoBeleg = False Then
             objZahlungsmittelListe.Add(New Zahlungsmittel(ZahlungsmittelType.PaymentTerminal))
