@@ -4,7 +4,7 @@ Imports MIVETIA.POS.Objects
 Namespace POS.Client
 Public Class AdminViewEingabeSteuerung
     Inherits ObjectBase
-    Private _objPOSClinet As POSClientBase = Nothing
+    Private _objPOSClient As POSClientBase = Nothing
 
     Public Enum AdminViewFunktion
         none
@@ -12,8 +12,8 @@ Public Class AdminViewEingabeSteuerung
         Rabatt
     End Enum
 
-    Public Sub New(POSClinet As POSClientBase)
-        _objPOSClinet = POSClinet
+    Public Sub New(POSClient As POSClientBase)
+        _objPOSClient = POSClient
     End Sub
 
 #Region "Ansicht Steuerung"
@@ -77,7 +77,7 @@ Public Class AdminViewEingabeSteuerung
     ''' </summary>
     Public Function Eingabebestätigen() As Boolean
         If AdminFunktion = AdminViewFunktion.KassaSperreAufheben Then
-            If _objPOSClinet.KassaSperreAufheben(PasswortEingabe, True) Then
+            If _objPOSClient.KassaSperreAufheben(PasswortEingabe, True) Then
                 _booAdminEingabeaufforderungVisible = False
                 OnPropertyChanged("AdminEingabeaufforderungVisible")
                 PasswortEingabe = Nothing
@@ -96,7 +96,7 @@ Public Class AdminViewEingabeSteuerung
     Public Async Sub AdminEingabeaufforderungAnzeigen(AdminViewFunktion As AdminViewFunktion)
         _enuAdminFunktion = AdminViewFunktion
         Try
-            Me._objAdmin = Await _objPOSClinet.GetAdmin()
+            Me._objAdmin = Await _objPOSClient.GetAdmin()
         Catch ex As Exception
             Throw ex
         End Try

@@ -345,7 +345,7 @@ Namespace POS.Client
             Return vorPosition
         End Function
 
-#Region "Zustände und Variabeln"
+#Region "Zustände und Variablen"
         Public ReadOnly Property BenutzerFunktionsButtons As List(Of Touch.IFunktionsButton)
             Get
                 Return _objBenutzerFunktionsButtons

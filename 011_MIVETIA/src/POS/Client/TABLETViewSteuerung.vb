@@ -18,17 +18,17 @@ Public Class TABLETViewSteuerung
 
 #Region "Konstrukor"
 
-    Public Sub New(ByVal POSClinet As POSClientBase)
-        _objPOSClient = POSClinet
-        _objNavigationButtonsViewer = New TabletNavigationButtonsViewer(POSClinet.NavigationsButtons)
+    Public Sub New(ByVal POSClient As POSClientBase)
+        _objPOSClient = POSClient
+        _objNavigationButtonsViewer = New TabletNavigationButtonsViewer(POSClient.NavigationsButtons)
 
         ' Sets the initial button state before any change handlers are attached.
         SetButtonsEnabled()
 
-        AddHandler POSClinet.ParkFunktion.PropertyChanged, AddressOf OnParkFunktionPropertyChanged
-        AddHandler POSClinet.PropertyChanged, AddressOf OnClientPropertyChanged
+        AddHandler POSClient.ParkFunktion.PropertyChanged, AddressOf OnParkFunktionPropertyChanged
+        AddHandler POSClient.PropertyChanged, AddressOf OnClientPropertyChanged
         If POSClient.EinstellungenKassa.TabletModusHochformat Then
-            AddHandler POSClinet.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
+            AddHandler POSClient.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
             AddHandler POSClient.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
             AddHandler POSClient.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahme
         End If
@@ -39,18 +39,18 @@ Public Class TABLETViewSteuerung
 
                                                                      If (e.PropertyName.Equals("TabletModusHochformat")) Then
                                                                          If POSClient.EinstellungenKassa.TabletModusHochformat = False Then
-                                                                             RemoveHandler POSClinet.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
+                                                                             RemoveHandler POSClient.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
                                                                              RemoveHandler POSClient.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
                                                                              RemoveHandler POSClient.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahme
                                                                          Else
-                                                                             AddHandler POSClinet.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
+                                                                             AddHandler POSClient.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigeChanged
                                                                              AddHandler POSClient.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
                                                                              AddHandler POSClient.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahme
                                                                          End If
                                                                      End If
                                                                  End Sub
 
-        _objVerkaeuferViewer = New TabletVerkaeuferViewer(POSClinet.VerkaeuferCollection)
+        _objVerkaeuferViewer = New TabletVerkaeuferViewer(POSClient.VerkaeuferCollection)
 
         ' Flag 1 buttons go to position level and Flag 2 buttons to total level. Buttons with any
         ' other flag get no command. Each command list keeps the same order as its button list.
