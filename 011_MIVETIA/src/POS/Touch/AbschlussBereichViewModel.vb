@@ -89,7 +89,7 @@ Namespace POS.Touch
                 AddHandler Me.Client.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigenChanged
                 AddHandler Me.Client.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
                 AddHandler Me.Client.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahmeAnzeigenChanged
-                AddHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnezigenChanged
+                AddHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnzeigenChanged
             End If
 
             ' The four dialog handlers must stay subscribed exactly once. VB's AddHandler does not
@@ -109,14 +109,14 @@ Namespace POS.Touch
                                                                                  RemoveHandler Me.Client.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigenChanged
                                                                                  RemoveHandler Me.Client.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
                                                                                  RemoveHandler Me.Client.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahmeAnzeigenChanged
-                                                                                 RemoveHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnezigenChanged
+                                                                                 RemoveHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnzeigenChanged
 
                                                                              Else
 
                                                                                  AddHandler Me.Client.Tagesabschluss.AnzeigenChanged, AddressOf OnTagesabschlussAnzeigenChanged
                                                                                  AddHandler Me.Client.WechselGeld.AnzeigenChanged, AddressOf OnWechselgeldAnzeigenChanged
                                                                                  AddHandler Me.Client.BarEinlageEntnahme.AnzeigenChanged, AddressOf OnBarEinlageEntnahmeAnzeigenChanged
-                                                                                 AddHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnezigenChanged
+                                                                                 AddHandler Me.Client.AusgabeWertgutschein.AnzeigenChanged, AddressOf OnAusgabeWertgutscheinAnzeigenChanged
                                                                              End If
 
                                                                          End If
@@ -525,7 +525,7 @@ Namespace POS.Touch
 
             End If
         End Sub
-        Private Async Sub OnAusgabeWertgutscheinAnezigenChanged(sender As Object, e As EventArgs)
+        Private Async Sub OnAusgabeWertgutscheinAnzeigenChanged(sender As Object, e As EventArgs)
             If Me.Client.AusgabeWertgutschein.Anzeigen Then
                 Await DialogWindow.ShowDialogWindow(New WertgutscheinViewModel(Me.Client),
                                                 New WertgutscheinView(), False)

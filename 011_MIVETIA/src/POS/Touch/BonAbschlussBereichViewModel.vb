@@ -77,7 +77,7 @@ Public Class BonAbschlussBereichViewModel
         ' raised the event.
         Me.Client.CurrentDispatcher.BeginInvoke(Sub() SetBonAbschlussFertigstellenEnabledstate(True))
     End Sub
-    Private Sub OnAbschlussCommandKlicked()
+    Private Sub OnAbschlussCommandClicked()
         Me.Client.CurrentDispatcher.BeginInvoke(Sub() SetBonAbschlussFertigstellenEnabledstate(False))
     End Sub
     Private Sub SetBonAbschlussFertigstellenEnabledstate(Value As Boolean)
@@ -92,7 +92,7 @@ Public Class BonAbschlussBereichViewModel
 
 
         If Not Me.Client.AdminModus And Funktion.Type = FunktionsType.BonAbschlussFertigstellen Then
-            Me.OnAbschlussCommandKlicked()
+            Me.OnAbschlussCommandClicked()
 
             ' If the payment cannot be completed, the button is enabled again and the base
             ' function is not run.

@@ -28,14 +28,14 @@ Public Class ExceptionDialogViewModel
         ' InnerException.
         If (ex.InnerException IsNot Nothing) Then
 
-            AppendInnerExeption(ex.InnerException, sb)
+            AppendInnerException(ex.InnerException, sb)
 
         End If
 
         _strErrorText = sb.ToString
     End Sub
 
-    Private Sub AppendInnerExeption(ex As Exception, StringBuilder As StringBuilder)
+    Private Sub AppendInnerException(ex As Exception, StringBuilder As StringBuilder)
 
         StringBuilder.AppendLine("InnerException:")
         StringBuilder.AppendLine(ex.Message)
@@ -44,7 +44,7 @@ Public Class ExceptionDialogViewModel
 
         If (ex.InnerException IsNot Nothing) Then
 
-            AppendInnerExeption(ex.InnerException, StringBuilder)
+            AppendInnerException(ex.InnerException, StringBuilder)
 
         End If
 

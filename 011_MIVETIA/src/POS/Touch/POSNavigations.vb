@@ -558,20 +558,20 @@ Namespace POS.Touch
             Select Case e.Action
                 Case Specialized.NotifyCollectionChangedAction.Add
 
-                    For Each AuwahlItem In e.NewItems
+                    For Each AuswahlItem In e.NewItems
                         ' Items must be WarengruppenAuswahlItem. Any other
                         ' IWarengruppenAuswahlItem in the collection makes this DirectCast throw
                         ' InvalidCastException.
-                        AddHandler DirectCast(AuwahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
+                        AddHandler DirectCast(AuswahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
                     Next
 
                 Case Specialized.NotifyCollectionChangedAction.Replace
 
-                    For Each AuwahlItem In e.OldItems
-                        RemoveHandler DirectCast(AuwahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
+                    For Each AuswahlItem In e.OldItems
+                        RemoveHandler DirectCast(AuswahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
                     Next
-                    For Each AuwahlItem In e.NewItems
-                        AddHandler DirectCast(AuwahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
+                    For Each AuswahlItem In e.NewItems
+                        AddHandler DirectCast(AuswahlItem, WarengruppenAuswahlItem).AuswahlTextChanged, AddressOf OnAuswahlTextChanged
                     Next
 
             End Select

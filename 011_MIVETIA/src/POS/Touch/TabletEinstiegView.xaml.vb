@@ -33,7 +33,7 @@ Public Class TABLETEinstiegView
         End If
     End Sub
 
-    Private Sub TischebreichSizeChanged(sender As Object, e As SizeChangedEventArgs) Handles TischBereiche.SizeChanged
+    Private Sub TischBereichSizeChanged(sender As Object, e As SizeChangedEventArgs) Handles TischBereiche.SizeChanged
         ' Size events can fire before a DataContext is set.
         If _objVM IsNot Nothing Then
             _objVM.Client.ParkFunktion.TabletTischBereicheViewer.SetActualSize(CType(Me.TischBereiche.ActualWidth, Integer))

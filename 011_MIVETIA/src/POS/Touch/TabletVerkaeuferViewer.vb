@@ -172,12 +172,12 @@ Private Sub GotoCurrentVerkaufer(Verkaeufer As IVerkaeufer) Implements ITabletVe
         intPageSize = PageSize
     End If
 
-    Dim intVerkauferindex As Integer = _objVerkaeufer.IndexOf(Verkaeufer)
-    If intVerkauferindex >= 0 AndAlso intPageSize > 0 Then
+    Dim intVerkaeuferIndex As Integer = _objVerkaeufer.IndexOf(Verkaeufer)
+    If intVerkaeuferIndex >= 0 AndAlso intPageSize > 0 Then
         ' Uses the same per-page size as UpdateCurrentPage. Example: index 7 with 5 per page gives
         ' Ceiling(8 / 5) = page 2. A seller that is not in the list (index -1) or a page size of
         ' zero leaves the page number unchanged.
-        Dim intPage As Integer = CInt(Math.Ceiling((intVerkauferindex + 1) / intPageSize))
+        Dim intPage As Integer = CInt(Math.Ceiling((intVerkaeuferIndex + 1) / intPageSize))
         If intPage <> PageNumber Then
             SetPageNumber(intPage)
         End If

@@ -12,7 +12,7 @@ Namespace POS.Touch
         Implements ITagesabschluss
 
         Private _objPOSClient As POSClientBase = Nothing
-        Private _booIstKassastndErfasst As Boolean = False
+        Private _booIstKassastandErfasst As Boolean = False
 
         Public Sub New(POSClient As MIVETIA.POS.Client.POSClientBase)
             _objPOSClient = POSClient
@@ -217,7 +217,7 @@ Namespace POS.Touch
 
         Public Sub SetIstKassastand() Implements ITagesabschluss.SetIstKassastand
             ' Read by CheckIstKassastand in portrait tablet mode; only a direct closing resets it.
-            _booIstKassastndErfasst = True
+            _booIstKassastandErfasst = True
             JournalKassastand.Clear()
             _objPOSClient.OnTagesabschluss(POSClientBase.ArtTagesabschluss.IstKassastand)
         End Sub
@@ -228,7 +228,7 @@ Namespace POS.Touch
         ''' </summary>
         Private Function CheckIstKassastand() As Boolean
             If _objPOSClient.EinstellungenKassa.TabletModusHochformat Then
-                Return _booIstKassastndErfasst
+                Return _booIstKassastandErfasst
             Else
                 Return IstKassastand > 0
             End If
@@ -257,7 +257,7 @@ Namespace POS.Touch
                 End If
             Else
                 ' Reset so a later closing in portrait mode needs a new SetIstKassastand.
-                _booIstKassastndErfasst = False
+                _booIstKassastandErfasst = False
                 JournalKassastand.Clear()
                 _objPOSClient.OnTagesabschluss(POSClientBase.ArtTagesabschluss.Durchfuehren)
                 Return True

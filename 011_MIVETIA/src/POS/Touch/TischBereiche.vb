@@ -33,37 +33,37 @@ Public Class TischBereiche
 
         ResetAnzeigeTische()
 
-        For Each objGeparkerBon In GeparkteBons.AsParallel
+        For Each objGeparkterBon In GeparkteBons.AsParallel
             ' Areas marked NeuerBarverkauf never get parked receipts. Receipts whose area is not
             ' found are dropped.
-            Dim TischBereich = (From t In Me.Elements Where t.ID = objGeparkerBon.TischBereichID And t.NeuerBarverkauf = False).FirstOrDefault
+            Dim TischBereich = (From t In Me.Elements Where t.ID = objGeparkterBon.TischBereichID And t.NeuerBarverkauf = False).FirstOrDefault
             If TischBereich IsNot Nothing Then
                 Dim Tisch As ITisch = Nothing
                 ' A designation ID above zero matches by that ID, otherwise by table number. The
                 ' first matching table wins.
-                If objGeparkerBon.TischBezeichnungID > 0 Then
-                    Tisch = (From t In TischBereich.Tische Where t.TischBezeichnungID = objGeparkerBon.TischBezeichnungID).FirstOrDefault
+                If objGeparkterBon.TischBezeichnungID > 0 Then
+                    Tisch = (From t In TischBereich.Tische Where t.TischBezeichnungID = objGeparkterBon.TischBezeichnungID).FirstOrDefault
                 Else
-                    Tisch = (From t In TischBereich.Tische Where t.Nummer = objGeparkerBon.TischNummer).FirstOrDefault
+                    Tisch = (From t In TischBereich.Tische Where t.Nummer = objGeparkterBon.TischNummer).FirstOrDefault
                 End If
 
                 If Tisch IsNot Nothing Then
-                    If objGeparkerBon.TischBezeichnungID > 0 Then
+                    If objGeparkterBon.TischBezeichnungID > 0 Then
                         ' The text is the area name plus the table designation or number, e.g.
                         ' area "Bar" and table 4 give "Bar 4".
-                        objGeparkerBon.Text = String.Format("{0} {1}", TischBereich.Bezeichnung, Tisch.Bezeichnung)
+                        objGeparkterBon.Text = String.Format("{0} {1}", TischBereich.Bezeichnung, Tisch.Bezeichnung)
                     Else
-                        objGeparkerBon.Text = String.Format("{0} {1}", TischBereich.Bezeichnung, Tisch.Nummer)
+                        objGeparkterBon.Text = String.Format("{0} {1}", TischBereich.Bezeichnung, Tisch.Nummer)
                     End If
 
-                    Tisch.GeparkterBon = objGeparkerBon
+                    Tisch.GeparkterBon = objGeparkterBon
 
                     If _booResetSelected Then
-                        If objGeparkerBon IsNot Nothing Then
+                        If objGeparkterBon IsNot Nothing Then
                             ' FirstOrDefault returns 0 when the ID is absent, so only IDs above
                             ' zero restore a selection. Selection is only set here, never cleared.
-                            If (From b In _objSelectedBons Where b.Equals(objGeparkerBon.ID)).FirstOrDefault > 0 Then
-                                objGeparkerBon.IsSelected = True
+                            If (From b In _objSelectedBons Where b.Equals(objGeparkterBon.ID)).FirstOrDefault > 0 Then
+                                objGeparkterBon.IsSelected = True
                             End If
                         End If
                     End If

@@ -24,7 +24,7 @@ Namespace POS.Touch
         Private _booOnAltKeyChanging As Boolean = False
         Private _booOnShiftKeyChanging As Boolean = False
 
-        Private Const _intDefaulKeytWidth As Integer = 65
+        Private Const _intDefaultKeyWidth As Integer = 65
         Private _booIstTabletKeyboard As Boolean = False
         Private Const _intDefaultTabletKeyWidth As Integer = 26
 
@@ -256,7 +256,7 @@ Namespace POS.Touch
             _objKeys.Add(New VirtualKey(Me, 2, 11, "ä", True, TabletKeyMembership.None))
             _objKeys.Add(New VirtualKey(Me, 2, 12, VirtualKeyCode.RETURN, 119, "Enter.png", TabletKeyMembership.None))
 
-            _objKeys.Add(GetLeftShiftKey(3, 0, _intDefaulKeytWidth, "Shift.png", TabletKeyMembership.None))
+            _objKeys.Add(GetLeftShiftKey(3, 0, _intDefaultKeyWidth, "Shift.png", TabletKeyMembership.None))
             _objKeys.Add(New VirtualKey(Me, 3, 1, "<", False, ">", "|", TabletKeyMembership.None))
             _objKeys.Add(New VirtualKey(Me, 3, 2, "y", True, TabletKeyMembership.None))
             _objKeys.Add(New VirtualKey(Me, 3, 3, "x", True, TabletKeyMembership.None))
@@ -325,7 +325,7 @@ Namespace POS.Touch
                 If _booIstTabletKeyboard Then
                     Return _intDefaultTabletKeyWidth
                 Else
-                    Return _intDefaulKeytWidth
+                    Return _intDefaultKeyWidth
                 End If
             End Get
         End Property
@@ -496,16 +496,16 @@ Namespace POS.Touch
                 ' The tablet board has only one Shift key, so this finds nothing there and no
                 ' mirroring happens. On the standard board it finds the partner of the pressed
                 ' key.
-                Dim objOtherSfiftKey = _objKeys.Where(Function(sk) sk.FunctionKeyCode = VirtualKeyCode.SHIFT AndAlso
+                Dim objOtherShiftKey = _objKeys.Where(Function(sk) sk.FunctionKeyCode = VirtualKeyCode.SHIFT AndAlso
                                                                     Not sk Is objShiftKey).
                                                 FirstOrDefault
 
-                If Not objOtherSfiftKey Is Nothing Then
+                If Not objOtherShiftKey Is Nothing Then
 
                     ' This runs while _booOnShiftKeyChanging is True, so any PropertyChanged the
                     ' partner raises here is dropped by its handler instead of re-entering this
                     ' method.
-                    DirectCast(objOtherSfiftKey, VirtualKey).SetActivationState(objShiftKey.Activated)
+                    DirectCast(objOtherShiftKey, VirtualKey).SetActivationState(objShiftKey.Activated)
 
                 End If
 

@@ -63,7 +63,7 @@ Namespace POS.Touch
 		Inherits ObjectBase
 		Implements IWarengruppenAuswahlItem
 
-		Private _booAdminModeInitialitzed As Boolean = False
+		Private _booAdminModeInitialized As Boolean = False
 		Private _booOnChecked As Boolean = False
 
 		Private _objChildren As ObjectModel.ObservableCollection(Of IWarengruppenAuswahlItem) = New ObjectModel.ObservableCollection(Of IWarengruppenAuswahlItem)
@@ -83,13 +83,13 @@ Namespace POS.Touch
 		''' Builds the "Alle" node over the same root items. Their Parent stays Nothing, so
 		''' GetFarbeRoot on a root still returns its own colour.
 		''' </summary>
-		Friend Sub New(Warengruppen As IWarengruppenAuswahl, OptionsButtonZuordungen As Generic.List(Of IOptionButtonsZuordnungDataItem), NeuDefinition As Boolean)
+		Friend Sub New(Warengruppen As IWarengruppenAuswahl, OptionsButtonZuordnungen As Generic.List(Of IOptionButtonsZuordnungDataItem), NeuDefinition As Boolean)
 			MyBase.New()
 			Me._strText = "Alle"
 			For Each warengruppe As IWarengruppenAuswahlItem In Warengruppen.RootItems
 				_objChildren.Add(warengruppe)
 			Next
-			InitializeAdminMode(OptionsButtonZuordungen, NeuDefinition)
+			InitializeAdminMode(OptionsButtonZuordnungen, NeuDefinition)
 		End Sub
 
 		Friend Sub New(ID As Long, Nummer As String, Text As String, Farbe As Integer, DefaultText As String, ArtikelgruppenID As Long, UntergruppenID As Long)
@@ -271,7 +271,7 @@ Namespace POS.Touch
 			Return strBuilder.ToString
 		End Function
 
-		Private Sub InitializeAdminMode(OptionsButtonZuordungen As Generic.List(Of IOptionButtonsZuordnungDataItem), NeuDefinition As Boolean)
+		Private Sub InitializeAdminMode(OptionsButtonZuordnungen As Generic.List(Of IOptionButtonsZuordnungDataItem), NeuDefinition As Boolean)
 			Me._booChecked = False
 			For Each Warengruppe As IWarengruppenAuswahlItem In Me.Children
 				AddHandler Warengruppe.CheckedChanged, Sub() CheckMeChecked(Nothing)
@@ -279,16 +279,16 @@ Namespace POS.Touch
 
 				' Children are initialized first, so their assignment state is known before this
 				' node computes its own.
-				CType(Warengruppe, WarengruppenAuswahlItem).InitializeAdminMode(OptionsButtonZuordungen, NeuDefinition)
+				CType(Warengruppe, WarengruppenAuswahlItem).InitializeAdminMode(OptionsButtonZuordnungen, NeuDefinition)
 			Next
 			' For a new definition nothing is read from the assignments, and every node stays
 			' unchecked.
 			If NeuDefinition = False Then
-				CheckMeChecked(OptionsButtonZuordungen)
+				CheckMeChecked(OptionsButtonZuordnungen)
 			End If
 			' Set last, so CheckedChanged events from children during initialization do not
 			' trigger a recount.
-			Me._booAdminModeInitialitzed = True
+			Me._booAdminModeInitialized = True
 		End Sub
 
 		Public Overrides Function ToString() As String
@@ -317,21 +317,21 @@ Namespace POS.Touch
 		''' Without them, only the fully initialized "Alle" node recounts: it is checked when every
 		''' descendant is checked.
 		''' </summary>
-		Private Sub CheckMeChecked(OptionsButtonZuordungen As Generic.List(Of IOptionButtonsZuordnungDataItem))
-			If OptionsButtonZuordungen IsNot Nothing Then
+		Private Sub CheckMeChecked(OptionsButtonZuordnungen As Generic.List(Of IOptionButtonsZuordnungDataItem))
+			If OptionsButtonZuordnungen IsNot Nothing Then
 				' An empty assignment list on the node with ID 0 selects everything, and the
 				' setter cascades to all groups.
-				If OptionsButtonZuordungen.Count = 0 AndAlso ID = 0 Then
+				If OptionsButtonZuordnungen.Count = 0 AndAlso ID = 0 Then
 					Me.Checked = True
 				ElseIf Not Me.ArtikelgruppenID = 0 And Me.UntergruppenID = 0 Then
 					' A group counts as chosen only through an assignment for the whole group,
 					' that is one with UntergruppenID 0.
-					_booChecked = OptionsButtonZuordungen.Where(Function(z) z.ArtikelgruppenID = Me.ArtikelgruppenID AndAlso z.UntergruppenID = 0).Count <> 0
+					_booChecked = OptionsButtonZuordnungen.Where(Function(z) z.ArtikelgruppenID = Me.ArtikelgruppenID AndAlso z.UntergruppenID = 0).Count <> 0
 
 				ElseIf Not Me.UntergruppenID = 0 Then
-					_booChecked = OptionsButtonZuordungen.Where(Function(z) z.UntergruppenID = Me.UntergruppenID AndAlso z.ArtikelgruppenID = Me.ArtikelgruppenID).Count <> 0
+					_booChecked = OptionsButtonZuordnungen.Where(Function(z) z.UntergruppenID = Me.UntergruppenID AndAlso z.ArtikelgruppenID = Me.ArtikelgruppenID).Count <> 0
 				End If
-			ElseIf Me._booAdminModeInitialitzed AndAlso Me._booOnChecked = False AndAlso (Me.ArtikelgruppenID = 0 And Me.UntergruppenID = 0) Then
+			ElseIf Me._booAdminModeInitialized AndAlso Me._booOnChecked = False AndAlso (Me.ArtikelgruppenID = 0 And Me.UntergruppenID = 0) Then
 				Dim allWarengruppen As IEnumerable(Of IWarengruppenAuswahlItem) = GetAllItems(Children)
 				_booChecked = allWarengruppen.Count.Equals(allWarengruppen.Where(Function(i) i.Checked).Count)
 			End If
