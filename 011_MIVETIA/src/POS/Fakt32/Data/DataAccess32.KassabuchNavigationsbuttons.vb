@@ -27,10 +27,10 @@ Partial Public NotInheritable Class DataAccess32
         SQLString.AppendSearchCondition(String.Format("BelegkreisID = {0}", BelegkreisID))
         SQLString.AppendSearchCondition(String.Format("Datum = {0}", KassaDatumDecimal))
 
-        Dim DTWechelgeld As DataTable = ObjDB.GetData(SQLString.ToString)
-        If DTWechelgeld.Rows.Count > 0 Then
+        Dim DTWechselgeld As DataTable = ObjDB.GetData(SQLString.ToString)
+        If DTWechselgeld.Rows.Count > 0 Then
             ' Only one matching row is read, and there is no ORDER BY to decide which.
-            With DTWechelgeld.Rows(0)
+            With DTWechselgeld.Rows(0)
                 If Not IsDBNull(.Item("Betrag")) Then
                     Wechselgeld = CDec(.Item("Betrag"))
                 End If
@@ -51,9 +51,9 @@ Partial Public NotInheritable Class DataAccess32
             ' latest balance before this day.
             SQLString.AppendSearchCondition(String.Format("Datum < {0}", CLng(Format(KassaDatum, "yyyyMMdd"))))
             SQLString.AppendLine(" ORDER BY Datum DESC")
-            DTWechelgeld = ObjDB.GetData(SQLString.ToString)
-            If DTWechelgeld.Rows.Count > 0 Then
-                With DTWechelgeld.Rows(0)
+            DTWechselgeld = ObjDB.GetData(SQLString.ToString)
+            If DTWechselgeld.Rows.Count > 0 Then
+                With DTWechselgeld.Rows(0)
                     If Not IsDBNull(.Item("Saldo")) Then
                         Wechselgeld = CDec(.Item("Saldo"))
                     End If

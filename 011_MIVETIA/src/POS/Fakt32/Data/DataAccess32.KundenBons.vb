@@ -327,16 +327,16 @@ Namespace POS.Fakt32.Data
 
                 ' Only articles with StatusArtikel below 2 and a scale setting above 999 are read.
                 Dim WaagenArtikel As DataTable = DB.GetData(String.Format("SELECT ID, Waagen_Einstellung, Waagen_EANNummer FROM Artikelstamm WHERE Waagen_Einstellung > 999 AND StatusArtikel < 2"))
-                For Each drWaaren As DataRow In WaagenArtikel.Rows
+                For Each drWaagenArtikel As DataRow In WaagenArtikel.Rows
                     Dim WaagenArtikelInfo As New WaagenArtikelInfoData
-                    WaagenArtikelInfo.ArtikelID = drWaaren.Item("ID")
-                    WaagenArtikelInfo.Waagen_EANNummer = drWaaren.Item("Waagen_EANNummer")
+                    WaagenArtikelInfo.ArtikelID = drWaagenArtikel.Item("ID")
+                    WaagenArtikelInfo.Waagen_EANNummer = drWaagenArtikel.Item("Waagen_EANNummer")
                     ' Waagen_Einstellung above 999 leaves values of at least four digits, which
                     ' are read by position. Index 1 is the EAN length, index 2 the content, index
                     ' 3 the weighting and the last digit the minus flag. With four digits, the
                     ' weighting and the minus flag share one digit: 1601 gives length 6, Preis,
                     ' weighting 1 and Minus.
-                    Dim strWaagenArtikelEinstellung As String = drWaaren.Item("Waagen_Einstellung")
+                    Dim strWaagenArtikelEinstellung As String = drWaagenArtikel.Item("Waagen_Einstellung")
                     'Einstellungen Waagen Artikel
                     'Wenn Individuell Einstellungen Waagen Artikel setzen:
                     If EinstellungenKassa.EinstellungenWaagenArtikel.Individuell Then

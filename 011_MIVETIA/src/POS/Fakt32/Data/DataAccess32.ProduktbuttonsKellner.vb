@@ -82,7 +82,7 @@ Namespace POS.Fakt32.Data
         ''' <summary>
         ''' These buttons carry no group and no photo, only the given price list ID.
         ''' </summary>
-        Private Shared Function CreateProduktButtons(Table As DataTable, FremdPreisLitenID As Long, Einstellungen As IEinstellungenKassa) As IEnumerable(Of ProduktButton)
+        Private Shared Function CreateProduktButtons(Table As DataTable, FremdPreisListenID As Long, Einstellungen As IEinstellungenKassa) As IEnumerable(Of ProduktButton)
             Dim Result = New List(Of ProduktButton)
 
             For Each Row As DataRow In Table.Rows
@@ -90,7 +90,7 @@ Namespace POS.Fakt32.Data
                 Dim Text As String = CStr(Row("Text"))
                 Dim Preis As Decimal = GetPreisFremdpreisliste(Row, Einstellungen)
 
-                Dim Button = ProduktButton.CreateProduktButton(Nummer, Text, Preis, CInt(Row("ID")), 0, Nothing, FremdPreisLitenID)
+                Dim Button = ProduktButton.CreateProduktButton(Nummer, Text, Preis, CInt(Row("ID")), 0, Nothing, FremdPreisListenID)
                 Result.Add(Button)
             Next
 

@@ -229,10 +229,10 @@ Namespace POS.Fakt32.Data
                         ' connection right after the insert. Setting ID leaves the row in the
                         ' Added state.
                         If (row.RowState = DataRowState.Added And IDAutoIncrement And Not Settings32.UseSQLServer) Then
-                            Using CmdIDentity As IDbCommand = DBConnection.CreateCommand
-                                CmdIDentity.CommandText = "Select @@Identity"
-                                CmdIDentity.Transaction = CurrentTransaction
-                                Dim NewID As Object = CmdIDentity.ExecuteScalar
+                            Using CmdIdentity As IDbCommand = DBConnection.CreateCommand
+                                CmdIdentity.CommandText = "Select @@Identity"
+                                CmdIdentity.Transaction = CurrentTransaction
+                                Dim NewID As Object = CmdIdentity.ExecuteScalar
                                 If Not NewID Is Nothing Then row.Item("ID") = CInt(NewID)
                             End Using
                         End If
