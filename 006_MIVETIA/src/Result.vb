@@ -8,7 +8,7 @@ Public Class Result
 
     Private _genVisited As HashSet(Of Guid)
     Private _objRestoreLock As Object
-    Private _booNotAllItemsFounded As Boolean
+    Private _booNotAllItemsFound As Boolean
     Private _genVisitedMembers As HashSet(Of Object)
 
 #End Region
@@ -27,7 +27,7 @@ Public Class Result
     Private Sub Initialize()
         _genVisited = New HashSet(Of Guid)
         _objRestoreLock = New Object
-        _booNotAllItemsFounded = False
+        _booNotAllItemsFound = False
         _genVisitedMembers = New HashSet(Of Object)
     End Sub
 
@@ -92,7 +92,7 @@ Public Class Result
             Else
                 ' A node with no entry makes RefreshKeysSwitcher return True; the walk still goes
                 ' on into its related objects.
-                _booNotAllItemsFounded = True
+                _booNotAllItemsFound = True
             End If
         End If
         _genVisited.Add(node.Guid)
@@ -243,12 +243,12 @@ Public Class Result
     Protected Friend Function RefreshKeysSwitcher(nodeornodes As Object) As Boolean
         _genVisited.Clear()
         _genVisitedMembers.Clear()
-        _booNotAllItemsFounded = False
+        _booNotAllItemsFound = False
         SyncLock _objRestoreLock
             visitSwitcher(nodeornodes, False)
         End SyncLock
 
-        Return Me._booNotAllItemsFounded
+        Return Me._booNotAllItemsFound
     End Function
 
     Function RefreshObject(DataObject As IDataObjectBase) As Boolean
