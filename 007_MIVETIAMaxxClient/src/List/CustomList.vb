@@ -103,7 +103,7 @@ Public Class CustomList
         For Each Item As CustomListItem In Items
             Item.UpdateSPListItem()
             ' load base propierties to be able to set properties which are missing in this object
-            Item.LoadBasePropierties()
+            Item.LoadBaseProperties()
         Next
         ' SetBaseProperties reads values loaded by this single batch, so it must run after the
         ' query.

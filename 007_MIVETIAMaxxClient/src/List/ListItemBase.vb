@@ -202,7 +202,7 @@ Namespace List
         ''' Die Basis-Eigenschaften (gehostet im Base-Property "Item") überleben nämlich eine 
         '''   Client Query-Ausführung!
         ''' </remarks>
-        Friend Sub LoadBasePropierties()
+        Friend Sub LoadBaseProperties()
             ' Context.Load only queues the request, and nothing arrives until ExecuteQueryAsync.
             ' An Id of 0 means the system fields were never read, so ID, Created and Author are
             ' requested only once.
@@ -327,7 +327,7 @@ Namespace List
             ' Field values must be queued before the loads, so that the query returns the values
             ' SharePoint holds after the update.
             UpdateSPListItem()          ' Speichere die Anwenderdaten des Data-Entity in der SharePoint-Liste
-            LoadBasePropierties()       ' Load-Statements für die Basis-Objekte ausführen (ID, Created, ...)
+            LoadBaseProperties()       ' Load-Statements für die Basis-Objekte ausführen (ID, Created, ...)
             Await ListDefinition.Client.Context.ExecuteQueryAsync
 
             ' This runs only after the query, because the queued loads fill the fields only then.

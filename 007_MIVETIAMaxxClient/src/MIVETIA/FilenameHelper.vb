@@ -56,8 +56,8 @@ Namespace Global.MIVETIA
 			Return True
 		End Function
 
-		Public Shared Function FileNameValidation(ByVal value As String, ByVal allowAsterik As Boolean, ByVal name As String) As ValidationResult
-			If Not IsValidFileName(value, allowAsterik) Then
+		Public Shared Function FileNameValidation(ByVal value As String, ByVal allowAsterisk As Boolean, ByVal name As String) As ValidationResult
+			If Not IsValidFileName(value, allowAsterisk) Then
 				Return New InvalidValidationResult(name)
 			Else
 				Return ValidationResult.Success

@@ -49,18 +49,18 @@ Namespace List.Produkt
     ''' </summary>
     Public Async Function UpdateListItemAsync(item As CustomListItem, produktInfo As ProduktInfo) As Task
 
-      Dim hasChages As Boolean = False
+      Dim hasChanges As Boolean = False
 
       If Not item.Title.Equals(produktInfo.Title) Then
         item.Title = produktInfo.Title
-        hasChages = True
+        hasChanges = True
       End If
 
       If produktInfo.WorxxProduktId IsNot Nothing Then
 
         If produktInfo.WorxxProduktId.Value <> item.GetValue(Of Integer)("worxxProduktId") Then
           item.SetValue("worxxProduktId", produktInfo.WorxxProduktId.Value)
-          hasChages = True
+          hasChanges = True
         End If
 
       End If
@@ -68,13 +68,13 @@ Namespace List.Produkt
       If produktInfo.FaktArtikelId IsNot Nothing Then
         If produktInfo.FaktArtikelId.Value <> item.GetValue(Of Integer)("faktArtikelId") Then
           item.SetValue("faktArtikelId", produktInfo.FaktArtikelId.Value)
-          hasChages = True
+          hasChanges = True
         End If
 
       End If
 
       ' Without changes, no request is sent to the server.
-      If hasChages Then
+      If hasChanges Then
         Await item.ExecuteUpdateAsync()
       End If
 
