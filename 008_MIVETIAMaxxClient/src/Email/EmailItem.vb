@@ -42,13 +42,13 @@ Namespace Email
             Dim recipients As New List(Of String)
             ' Only the first recipient whose property is non-empty supplies the address, and it is
             ' lowercased.
-            Dim recipientEmailAdress As String = Nothing
+            Dim recipientEmailAddress As String = Nothing
             For Each recipient As Microsoft.Office.Interop.Outlook.Recipient In mailItem.Recipients
                 recipients.Add(recipient.Name)
-                If recipientEmailAdress Is Nothing Then
+                If recipientEmailAddress Is Nothing Then
                     Dim pa = GetPropertyOrNothing(recipient.PropertyAccessor, "http://schemas.microsoft.com/mapi/proptag/0x39FE001E")
                     If pa IsNot Nothing Then
-                        recipientEmailAdress = pa.ToString.ToLower()
+                        recipientEmailAddress = pa.ToString.ToLower()
                     End If
                 End If
             Next
@@ -65,7 +65,7 @@ Namespace Email
                 _Direction = EmailDirection.Outgoing
                 ' An outgoing mail gets an address only when it has exactly one recipient.
                 If mailItem.Recipients.Count = 1 Then
-                    _EmailAddress = recipientEmailAdress
+                    _EmailAddress = recipientEmailAddress
                 End If
             Else
                 _Direction = EmailDirection.Incoming

@@ -314,10 +314,10 @@ Namespace ViewModel
                     If subDirectories.Count > 0 Then
                         ' The subfolder question is asked at most once per dialog; the answer
                         ' applies to every nested folder.
-                        If (Not InculdeSubFolder.HasValue) Then
-                            InculdeSubFolder = Me.ListViewModel.MessageService.ShowYesNoMessageBox("Wollen Sie auch die Dateien aller Unterordner übernehmen?")
+                        If (Not IncludeSubFolder.HasValue) Then
+                            IncludeSubFolder = Me.ListViewModel.MessageService.ShowYesNoMessageBox("Wollen Sie auch die Dateien aller Unterordner übernehmen?")
                         End If
-                        If InculdeSubFolder.Value Then
+                        If IncludeSubFolder.Value Then
                             AddFileNames(subDirectories)
                         End If
                     End If
@@ -373,7 +373,7 @@ Namespace ViewModel
             End If
         End Sub
 
-        Private Property InculdeSubFolder As Boolean? = Nothing
+        Private Property IncludeSubFolder As Boolean? = Nothing
         Private Property RefreshDocumentListItems As Boolean = False
         Private ReadOnly Property FilesToAdd As New List(Of FileAddInformation)
 
