@@ -51,17 +51,17 @@ Public Class FilterUserControl
     ''' </summary>
     Protected Overridable Sub FilterChanged(e As DependencyPropertyChangedEventArgs)
         If e.OldValue IsNot Nothing Then
-            RemoveHandler DirectCast(e.OldValue, FilterSetting).RefreshFilterSettingEvent, AddressOf RefrehFilter
+            RemoveHandler DirectCast(e.OldValue, FilterSetting).RefreshFilterSettingEvent, AddressOf RefreshFilter
         End If
         If e.NewValue IsNot Nothing Then
-            AddHandler DirectCast(e.NewValue, FilterSetting).RefreshFilterSettingEvent, AddressOf RefrehFilter
+            AddHandler DirectCast(e.NewValue, FilterSetting).RefreshFilterSettingEvent, AddressOf RefreshFilter
             ' Only a non-null FilterSetting rebuilds; setting Nothing leaves the previous fields
             ' in place.
             GenerateParameters(Me, DirectCast(DataContext, ViewModelBase))
         End If
     End Sub
 
-    Private Sub RefrehFilter(sender As Object, e As EventArgs)
+    Private Sub RefreshFilter(sender As Object, e As EventArgs)
         GenerateParameters(Me, DirectCast(DataContext, ViewModelBase))
     End Sub
 
@@ -318,27 +318,27 @@ Public Class FilterUserControl
     ''' DataContext is set to source, so every binding here without an explicit Source resolves
     ''' against it. For BindingPath "X" the header binds "X.HeaderInfo" and the tooltip "X.ToolTip".
     ''' </summary>
-    Private Shared Function GenerateDropDownControl(paramter As ParameterSetting, source As Object, styleResources As ResourceDictionary) As MaxxDropDown
+    Private Shared Function GenerateDropDownControl(parameter As ParameterSetting, source As Object, styleResources As ResourceDictionary) As MaxxDropDown
         Dim dropDown As New MaxxDropDown
 
         ' This key, SelektiertItemTemplate and BooleanToVisibilityConverter must exist in
         ' Style.xaml; the dictionary indexer returns Nothing for a missing key.
         dropDown.Style = styleResources("MehrfachzuordnungDeleteButtonStyle")
 
-        dropDown.SetBinding(C1.WPF.C1HeaderedContentControl.HeaderProperty, New Binding(String.Format("{0}.HeaderInfo", paramter.BindingPath)))
-        dropDown.SetBinding(FrameworkElement.ToolTipProperty, New Binding(String.Format("{0}.ToolTip", paramter.BindingPath)))
+        dropDown.SetBinding(C1.WPF.C1HeaderedContentControl.HeaderProperty, New Binding(String.Format("{0}.HeaderInfo", parameter.BindingPath)))
+        dropDown.SetBinding(FrameworkElement.ToolTipProperty, New Binding(String.Format("{0}.ToolTip", parameter.BindingPath)))
         dropDown.DataContext = source
-        dropDown.Tag = paramter.BindingPath
+        dropDown.Tag = parameter.BindingPath
 
         Dim itemsListBox = New MaxxDropDownListBox()
-        itemsListBox.SetBinding(ItemsControl.ItemsSourceProperty, New Binding(paramter.BindingPath))
+        itemsListBox.SetBinding(ItemsControl.ItemsSourceProperty, New Binding(parameter.BindingPath))
         itemsListBox.Background = New Media.SolidColorBrush(System.Windows.Media.Colors.White)
         itemsListBox.ItemTemplate = styleResources("SelektiertItemTemplate")
 
 
         ' A second, auto-height row holds the "Alle zutreffend" check box only when its property
         ' name is set; the list takes the remaining height.
-        If Not String.IsNullOrEmpty(paramter.ParameterAttribute.PropertyNameAlleZutreffend) Then
+        If Not String.IsNullOrEmpty(parameter.ParameterAttribute.PropertyNameAlleZutreffend) Then
             Dim contentGrid = New Grid
             contentGrid.RowDefinitions.Add(New RowDefinition() With
                                 {
@@ -359,7 +359,7 @@ Public Class FilterUserControl
             ' Left, right and bottom edges only; the top edge is left open toward the list above.
             bd.BorderThickness = New Thickness(1, 0, 1, 1)
             bd.Background = New Media.SolidColorBrush(System.Windows.Media.Colors.White)
-            bd.SetBinding(UIElement.VisibilityProperty, New Binding(paramter.ParameterAttribute.PropertyNameAlleZutreffendVisibility) With {
+            bd.SetBinding(UIElement.VisibilityProperty, New Binding(parameter.ParameterAttribute.PropertyNameAlleZutreffendVisibility) With {
                 .Mode = BindingMode.OneWay,
                 .Converter = styleResources("BooleanToVisibilityConverter")
             })
@@ -371,7 +371,7 @@ Public Class FilterUserControl
                 .Margin = New Thickness(6, 3, 1, 3)
             }
 
-            alleCheckBox.SetBinding(Primitives.ToggleButton.IsCheckedProperty, New Binding(paramter.ParameterAttribute.PropertyNameAlleZutreffend))
+            alleCheckBox.SetBinding(Primitives.ToggleButton.IsCheckedProperty, New Binding(parameter.ParameterAttribute.PropertyNameAlleZutreffend))
 
             bd.Child = alleCheckBox
 

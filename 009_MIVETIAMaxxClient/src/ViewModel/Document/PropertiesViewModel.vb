@@ -177,7 +177,7 @@ Public Class PropertiesViewModel
         _faktMainWindow_hWnd = FaktMainWindow_hWnd
 
         'Übernehmen Command initialisieren
-        SelectionCommited = New Command(Of C1.WPF.PropertyChangedEventArgs(Of Object))(AddressOf SelectionKeyWordCommited)
+        SelectionCommited = New Command(Of C1.WPF.PropertyChangedEventArgs(Of Object))(AddressOf SelectionKeyWordCommitted)
 
         CloseCommand = New Command(AddressOf CloseDelegate)
         SaveCommand = New Command(AddressOf SaveDelegate)
@@ -194,7 +194,7 @@ Public Class PropertiesViewModel
         End Try
     End Sub
 
-    Private Sub SelectionKeyWordCommited(ByVal e As C1.WPF.PropertyChangedEventArgs(Of Object))
+    Private Sub SelectionKeyWordCommitted(ByVal e As C1.WPF.PropertyChangedEventArgs(Of Object))
         Try
             ' A commit without a selected keyword does nothing.
             If CurrentKeyword Is Nothing Then Return

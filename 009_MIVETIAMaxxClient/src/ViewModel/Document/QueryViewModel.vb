@@ -30,12 +30,12 @@ Public Class QueryViewModel
             SetProperty(_produktRemoveable, False, NameOf(ProduktRemoveable))
         End If
 
-        ' RefreshListeEnter must be assigned before Enter is pressed, because RefreshDocumente
+        ' RefreshListeEnter must be assigned before Enter is pressed, because RefreshDokumente
         ' invokes it without a null check.
-        Me.EnterKeyDown = AddressOf RefreshDocumente
+        Me.EnterKeyDown = AddressOf RefreshDokumente
     End Sub
 
-    Private Sub RefreshDocumente()
+    Private Sub RefreshDokumente()
         Me.RefreshListeEnter.Invoke()
     End Sub
 
