@@ -47,12 +47,12 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
     ''' Set once in the constructor. Dispatcher, InitializeAsync and every contact lookup or
     ''' update go through it.
     ''' </summary>
-    Private _documentlistUserControll As DocumentListUserControl = Nothing
+    Private _documentListUserControl As DocumentListUserControl = Nothing
 
     Public ReadOnly Property Dispatcher As Dispatcher Implements IDocumentListDataService(Of T).Dispatcher
         Get
             ' Callers marshal onto this control's UI thread through the returned dispatcher.
-            Return _documentlistUserControll.CurrentDispatcher
+            Return _documentListUserControl.CurrentDispatcher
         End Get
     End Property
 
@@ -62,12 +62,12 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
     Private _currentProdukt As ProduktInfo = Nothing
     Private _isMaxxBoxx As Boolean = False
     ''' <summary>
-    ''' documentlistUserControll must not be Nothing, because it is read at once for the entry
+    ''' documentListUserControl must not be Nothing, because it is read at once for the entry
     ''' point. KontaktInfo32 may be Nothing; an e-mail update then always asks the user first.
     ''' </summary>
-    Public Sub New(settings As T, documentListType As DocumentListType, Kontakt As KontaktInfo, KontaktInfo32 As IAddressInfo32_DTO, Produkt As ProduktInfo, documentlistUserControll As DocumentListUserControl)
+    Public Sub New(settings As T, documentListType As DocumentListType, Kontakt As KontaktInfo, KontaktInfo32 As IAddressInfo32_DTO, Produkt As ProduktInfo, documentListUserControl As DocumentListUserControl)
 
-        _documentlistUserControll = documentlistUserControll
+        _documentListUserControl = documentListUserControl
         ClientSettings = settings
         Me.DocumentListType = documentListType
         ' Wraps the same settings instance, so options written through UserSettings end up in
@@ -79,7 +79,7 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
         _currentProdukt = Produkt
 
         ' Only the Boxx entry point sets IsMaxxBoxx; every other entry point leaves it False.
-        If documentlistUserControll.ProgrammEinstiegsPunkt = ProgrammEinstiegsPunkt.Boxx Then
+        If documentListUserControl.ProgrammEinstiegsPunkt = ProgrammEinstiegsPunkt.Boxx Then
             _isMaxxBoxx = True
         End If
 
@@ -142,7 +142,7 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
         ' overlap.
         Await MyBase.InitializeAsync()
 
-        Await ClientSettings.InitializeAsync(DocumentListType, _documentlistUserControll.ProgrammEinstiegsPunkt)
+        Await ClientSettings.InitializeAsync(DocumentListType, _documentListUserControl.ProgrammEinstiegsPunkt)
 
     End Function
 
@@ -150,7 +150,7 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
         Dim retVal As KontaktInfo = Nothing
         ' The lookup runs on a thread-pool thread to keep the UI responsive. retVal is set
         ' inside the lambda and read only after the await.
-        Await Task.Run(Sub() retVal = _documentlistUserControll.GetKontaktInfoByEmailAddress(emailAddress))
+        Await Task.Run(Sub() retVal = _documentListUserControl.GetKontaktInfoByEmailAddress(emailAddress))
         Return retVal
     End Function
 
@@ -172,10 +172,10 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
                         ' An empty stored address is filled silently. If one is already
                         ' stored, the user must confirm.
                         If String.IsNullOrEmpty(_addressInfo32_DTO.EmailAddress) Then
-                            Await Task.Run(Sub() _documentlistUserControll.UpdateKontaktEmailAddress(_addressInfo32_DTO.ID, emailAddress))
+                            Await Task.Run(Sub() _documentListUserControl.UpdateKontaktEmailAddress(_addressInfo32_DTO.ID, emailAddress))
                         Else
                             If System.Windows.Forms.MessageBox.Show("Soll die E-Mail-Adresse beim verknüpften Kontakt hinterlegt werden?", "maxx", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                                Await Task.Run(Sub() _documentlistUserControll.UpdateKontaktEmailAddress(_addressInfo32_DTO.ID, emailAddress))
+                                Await Task.Run(Sub() _documentListUserControl.UpdateKontaktEmailAddress(_addressInfo32_DTO.ID, emailAddress))
                             End If
                         End If
                     End If
@@ -183,7 +183,7 @@ Public Class DocumentListDataService(Of T As DocumentListClientSettings)
                     ' The e-mail state of this address is not loaded here, so the user is
                     ' always asked.
                     If System.Windows.Forms.MessageBox.Show("Soll die E-Mail-Adresse beim verknüpften Kontakt hinterlegt werden?", "maxx", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                        Await Task.Run(Sub() _documentlistUserControll.UpdateKontaktEmailAddress(kontaktInfo.FaktAdressenId.Value, emailAddress))
+                        Await Task.Run(Sub() _documentListUserControl.UpdateKontaktEmailAddress(kontaktInfo.FaktAdressenId.Value, emailAddress))
                     End If
                 End If
             End If

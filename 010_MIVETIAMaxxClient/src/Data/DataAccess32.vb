@@ -14,7 +14,7 @@ Namespace Data
 		''' </summary>
 		Public Const ProgrammKey As DataContracts.ProgramKey = DataContracts.ProgramKey.Fakt
 
-		Private Shared _synlockObject As New Object()
+		Private Shared _syncLockObject As New Object()
 
 		Private Sub New()
 		End Sub
@@ -71,7 +71,7 @@ Namespace Data
 		Public Shared Sub StoreMaxxWindowSettings(key As String, windowSettings As WindowSettings32_DTO)
 			' The stores of MAXX_Benutzereinstellungen share one lock object. The lock serialises
 			' only concurrent stores within this process.
-			SyncLock _synlockObject
+			SyncLock _syncLockObject
 				Dim dataTable As DataTable
 				Dim insertDataRow As Boolean
 
@@ -131,7 +131,7 @@ Namespace Data
 		''' Speichert die Einstellungen des angemeldeten Benutzers die die Suchspalten und Suchwerte der MaxxBoxx betreffen.
 		''' </summary>
 		Public Shared Sub StoreMaxxBoxxUserSettings(key As String, userSettings As String)
-			SyncLock _synlockObject
+			SyncLock _syncLockObject
 				Dim dataTable As DataTable
 				Dim insertDataRow As Boolean
 
@@ -188,7 +188,7 @@ Namespace Data
 		''' Speichert die Einstellungen des angemeldeten Benutzers unabhängig von der Maxxoberfläche.
 		''' </summary>
 		Public Shared Sub StoreMaxxUserSetting(key As String, userSettings As UserSettings)
-			SyncLock _synlockObject
+			SyncLock _syncLockObject
 				Dim dataTable As DataTable
 				Dim insertDataRow As Boolean
 
