@@ -12,8 +12,8 @@ Public Class RKSVServiceClient
       BasicHttp.SendTimeout = TimeSpan.FromSeconds(15)
 
       ' Only host and port vary; the path must match the service endpoint.
-      Dim RemoteAdress As String = String.Format("http://{0}:{1}/RKSV/services/IRegKaService", Computername, Port)
-      Dim Fac As New ChannelFactory(Of T)(BasicHttp, RemoteAdress)
+      Dim RemoteAddress As String = String.Format("http://{0}:{1}/RKSV/services/IRegKaService", Computername, Port)
+      Dim Fac As New ChannelFactory(Of T)(BasicHttp, RemoteAddress)
       KnownTypesSerializerBehavior.Apply(Fac.Endpoint.Contract)
       Return Fac.CreateChannel
    End Function

@@ -202,7 +202,7 @@ Public Class Sicherheitsverordnung
                     ' "header.payload", as ES256 expects. The hash is computed here, not on the
                     ' card.
                     Dim tmpSigbyteBuffer = Convert.ToUtf8Bytes(kopfNutzdaten)
-                    Dim tmpSignatre As Byte() = Nothing
+                    Dim tmpSignatur As Byte() = Nothing
                     Dim tmpHash As Byte()
                     Dim objSHA256 = New System.Security.Cryptography.SHA256Managed()
                     tmpHash = objSHA256.ComputeHash(tmpSigbyteBuffer, 0, tmpSigbyteBuffer.Length)
@@ -218,7 +218,7 @@ Public Class Sicherheitsverordnung
                                 context.Establish(SCardScope.System)
 
                                 Dim cashRegisterSmartCard = CashRegisterSmartCardFactory.createInstance(New PCSC.Iso7816.IsoReader(context, Me._strKartenLeser, SCardShareMode.Shared, SCardProtocol.Any, True))
-                                tmpSignatre = cashRegisterSmartCard.sign(tmpStrDefaultPIN, tmpHash)
+                                tmpSignatur = cashRegisterSmartCard.sign(tmpStrDefaultPIN, tmpHash)
                             End Using
                         End SyncLock
 
@@ -229,8 +229,8 @@ Public Class Sicherheitsverordnung
                         End If
                     End Try
 
-                    If tmpSignatre IsNot Nothing Then
-                        tmpSig = Convert.ToBase64URL(tmpSignatre)
+                    If tmpSignatur IsNot Nothing Then
+                        tmpSig = Convert.ToBase64URL(tmpSignatur)
                     Else
                         tmpSig = Convert.ToBase64URL("Sicherheitseinrichtung ausgefallen")
                         SignaturAusgefallen = True
