@@ -355,11 +355,11 @@ Public Class BCD
     ''' <summary>
     ''' Concatenates ByteToChars over all bytes in order; an empty list gives "".
     ''' </summary>
-    Public Shared Function BCDToString(Data As List(Of Byte), Optional ByVal SeperatorCharacter As String = "") As String
+    Public Shared Function BCDToString(Data As List(Of Byte), Optional ByVal SeparatorCharacter As String = "") As String
         Dim Value As String = ""
         Dim strValue As String
         For intIndex As Integer = 0 To Data.Count - 1
-            strValue = ByteToChars(Data(intIndex), SeperatorCharacter)
+            strValue = ByteToChars(Data(intIndex), SeparatorCharacter)
             Value = Value & strValue
         Next
         Return Value
@@ -369,7 +369,7 @@ Public Class BCD
     ''' as its decimal value, so &amp;H1F gives "115". With a separator, such nibbles print as that
     ''' separator, so &amp;H1F with "-" gives "1-".
     ''' </summary>
-    Public Shared Function ByteToChars(Data As Byte, Optional ByVal SeperatorCharacter As String = "") As String
+    Public Shared Function ByteToChars(Data As Byte, Optional ByVal SeparatorCharacter As String = "") As String
         Dim byteHigh, byteLow As Byte
         byteHigh = Data >> 4
         ' Byte shifts discard the bits pushed out, so this keeps only the low nibble, the same as
@@ -377,12 +377,12 @@ Public Class BCD
         byteLow = (Data << 4) >> 4
         Dim strHigh As String = byteHigh
         Dim strLow As String = byteLow
-        If SeperatorCharacter <> "" Then
+        If SeparatorCharacter <> "" Then
             If byteHigh > 9 Then
-                strHigh = SeperatorCharacter
+                strHigh = SeparatorCharacter
             End If
             If byteLow > 9 Then
-                strLow = SeperatorCharacter
+                strLow = SeparatorCharacter
             End If
         End If
         Return strHigh & strLow
