@@ -26,7 +26,7 @@ Public Class RegKaService
     End Function
 
     Public Function GetAssemblyVersion() As String Implements IRegKaService.GetAssemblyVersion
-        Return Sicherheitsverordnung.GetAssemblyVerion()
+        Return Sicherheitsverordnung.GetAssemblyVersion()
     End Function
 
     ''' <summary>Opens the service on the given host name or address and port.</summary>

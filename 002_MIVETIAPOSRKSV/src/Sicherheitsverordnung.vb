@@ -646,7 +646,7 @@ Public Class Sicherheitsverordnung
 
 #Region "KryptografischeNeuerungen"
 
-    Public Shared Function GetAssemblyVerion() As String
+    Public Shared Function GetAssemblyVersion() As String
         Return System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString()
     End Function
 
