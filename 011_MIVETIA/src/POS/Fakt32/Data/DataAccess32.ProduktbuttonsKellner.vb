@@ -405,14 +405,14 @@ Namespace POS.Fakt32.Data
 
                 ' Key codes are loaded only when the setting to use waiter keys is on.
                 If Einstellungen.KellnerSchluesselVerwenden = True Then
-                    SetKellnerSchluesselZuordungen(Result)
+                    SetKellnerSchluesselZuordnungen(Result)
                 End If
             End Using
 
             Return Result
         End Function
 
-        Public Shared Sub SetKellnerSchluesselZuordungen(Verkaeufer As IEnumerable(Of IVerkaeufer))
+        Public Shared Sub SetKellnerSchluesselZuordnungen(Verkaeufer As IEnumerable(Of IVerkaeufer))
             Using DBV = DatabaseConnection32.CreateDataAccess
                 Dim DtDD = DBV.GetData("SELECT * FROM DiverseDaten WHERE Kennzeichen = 82")
                 For Each Row As DataRow In DtDD.Rows
