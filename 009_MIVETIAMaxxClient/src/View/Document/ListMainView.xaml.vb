@@ -49,7 +49,7 @@ Namespace View.Document
                                                   MainGrid.RowDefinitions(1).MinHeight = 0
                                               End If
 
-                                              _vm.ResfreshSize(Me.ActualWidth, Me.ActualHeight)
+                                              _vm.RefreshSize(Me.ActualWidth, Me.ActualHeight)
                                               ' Stays False while ClientSettings is Nothing, so
                                               ' the next DataContext change retries.
                                               _init = True
@@ -68,7 +68,7 @@ Namespace View.Document
         End Sub
 
         Private Sub ListMainView_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
-            _vm?.ResfreshSize(e.NewSize.Width, e.NewSize.Height)
+            _vm?.RefreshSize(e.NewSize.Width, e.NewSize.Height)
         End Sub
 
         Private Sub ListMainView_Unloaded(sender As Object, e As RoutedEventArgs) Handles Me.Unloaded

@@ -167,7 +167,7 @@ Namespace ViewModel.Document
 
         End Sub
 
-        Public Sub ResfreshSize(ByVal Width As Double, ByVal Height As Double)
+        Public Sub RefreshSize(ByVal Width As Double, ByVal Height As Double)
             Me.ListViewModel.RefreshUserControlSize(Width, Height)
         End Sub
 
