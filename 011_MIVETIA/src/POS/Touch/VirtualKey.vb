@@ -45,7 +45,7 @@ Public Class VirtualKey
         ' field is set.
         Me.New(Keyboard, GridRow, GridCol, Text,
                CaseSensitive, TextShift, TextAltGr,
-               Keyboard.DefaulKeytWidth,
+               Keyboard.DefaultKeyWidth,
                Member)
     End Sub
 

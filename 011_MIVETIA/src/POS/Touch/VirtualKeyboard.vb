@@ -268,17 +268,17 @@ Namespace POS.Touch
             _objKeys.Add(New VirtualKey(Me, 3, 9, ",", False, ";", "", TabletKeyMembership.None))
             _objKeys.Add(New VirtualKey(Me, 3, 10, ".", False, ":", "", TabletKeyMembership.None))
             _objKeys.Add(New VirtualKey(Me, 3, 11, "-", False, "_", "", TabletKeyMembership.None))
-            _objKeys.Add(New VirtualKey(Me, 3, 12, VirtualKeyCode.UP, DefaulKeytWidth, "Up.png", TabletKeyMembership.None))
+            _objKeys.Add(New VirtualKey(Me, 3, 12, VirtualKeyCode.UP, DefaultKeyWidth, "Up.png", TabletKeyMembership.None))
             _objKeys.Add(GetRightShiftKey(3, 13, 103, "Shift.png"))
 
-            _objKeys.Add(New VirtualKey(Me, 4, 1, VirtualKeyCode.KeyboardExit, DefaulKeytWidth, "VirtKeybAusblenden.png", TabletKeyMembership.None))
+            _objKeys.Add(New VirtualKey(Me, 4, 1, VirtualKeyCode.KeyboardExit, DefaultKeyWidth, "VirtKeybAusblenden.png", TabletKeyMembership.None))
             _objKeys.Add(GetLeftAltKey(4, 2, 79, Nothing))
             ' The space bar spans six default widths less 3: 65 * 6 - 3 = 387.
-            _objKeys.Add(New VirtualKey(Me, 4, 3, VirtualKeyCode.SPACE, DefaulKeytWidth * 6 - 3, Nothing, TabletKeyMembership.None))
+            _objKeys.Add(New VirtualKey(Me, 4, 3, VirtualKeyCode.SPACE, DefaultKeyWidth * 6 - 3, Nothing, TabletKeyMembership.None))
             _objKeys.Add(GetRightAltKey(4, 4, 79, Nothing))
-            _objKeys.Add(New VirtualKey(Me, 4, 5, VirtualKeyCode.LEFT, DefaulKeytWidth, "Left.png", TabletKeyMembership.None))
-            _objKeys.Add(New VirtualKey(Me, 4, 6, VirtualKeyCode.DOWN, DefaulKeytWidth, "Down.png", TabletKeyMembership.None))
-            _objKeys.Add(New VirtualKey(Me, 4, 7, VirtualKeyCode.RIGHT, DefaulKeytWidth, "Right.png", TabletKeyMembership.None))
+            _objKeys.Add(New VirtualKey(Me, 4, 5, VirtualKeyCode.LEFT, DefaultKeyWidth, "Left.png", TabletKeyMembership.None))
+            _objKeys.Add(New VirtualKey(Me, 4, 6, VirtualKeyCode.DOWN, DefaultKeyWidth, "Down.png", TabletKeyMembership.None))
+            _objKeys.Add(New VirtualKey(Me, 4, 7, VirtualKeyCode.RIGHT, DefaultKeyWidth, "Right.png", TabletKeyMembership.None))
 
         End Sub
 
@@ -320,7 +320,7 @@ Namespace POS.Touch
         ''' <summary>
         ''' Returns 26 on the tablet board and 65 otherwise.
         ''' </summary>
-        Friend ReadOnly Property DefaulKeytWidth As Integer
+        Friend ReadOnly Property DefaultKeyWidth As Integer
             Get
                 If _booIstTabletKeyboard Then
                     Return _intDefaultTabletKeyWidth
