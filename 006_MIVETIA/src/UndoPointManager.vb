@@ -302,7 +302,7 @@ Public Class UndoPointManager
         ' Check if we have an IUndoableAttr to sort from
         Dim objAttr As Object() = PropInfo.GetCustomAttributes(GetType(IUndoableAttr), True)
         If objAttr.Count > 0 Then
-            Return CType(CType(objAttr.First(), IUndoableAttr), IUndoableAttr).OrderNumber
+            Return CType(objAttr.First(), IUndoableAttr).OrderNumber
         End If
         ' Default Order is 0
         Return 0
