@@ -57,8 +57,7 @@ Partial Public Class WebApiClient
             Dim response = Await SendRequestMessageAsync(request)
             ' The body is read as a JSON boolean, so the server must answer with a bare true
             ' or false.
-            Dim temp = Await response.Content.ReadAsAsync(Of Boolean)
-            Return temp
+            Return Await response.Content.ReadAsAsync(Of Boolean)
         End Using
     End Function
 #End Region
@@ -68,8 +67,7 @@ Partial Public Class WebApiClient
         Using request = CreateRequestMessage(HttpMethod.Get, $"Taxonomy/GetKeywords")
             Dim response = Await SendRequestMessageAsync(request)
             ' The sequence is deserialized in full before the request is disposed.
-            Dim temp = Await response.Content.ReadAsAsync(Of IEnumerable(Of Keyword))
-            Return temp
+            Return Await response.Content.ReadAsAsync(Of IEnumerable(Of Keyword))
         End Using
     End Function
 #End Region

@@ -25,8 +25,7 @@ Partial Public Class WebApiClient
       Using response = Await SendRequestMessageAsync(request)
         ' The body must be read here, before the Using block disposes the response and its
         ' content.
-        Dim result = Await response.Content.ReadAsAsync(Of KontaktInfo)
-        Return result
+        Return Await response.Content.ReadAsAsync(Of KontaktInfo)
       End Using
     End Using
 
@@ -51,8 +50,7 @@ Partial Public Class WebApiClient
     ' no value, for example "worxxKontaktId=&faktAdressenId=5".
     Using request = CreateRequestMessage(HttpMethod.Get, $"Kontakt/GetKontaktDocumentsExists?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}&worxxKontaktId={worxxKontaktId}&faktAdressenId={faktAdressenId}")
       Using response = Await SendRequestMessageAsync(request)
-        Dim result = Await response.Content.ReadAsAsync(Of Boolean)
-        Return result
+        Return Await response.Content.ReadAsAsync(Of Boolean)
       End Using
     End Using
 
@@ -86,8 +84,7 @@ Partial Public Class WebApiClient
 
     Using request = CreateRequestMessage(HttpMethod.Get, $"Produkt/GetProduktDocumentsExists?documentLibraryName={System.Net.WebUtility.UrlEncode(CurrentSettings.DocumentLibraryName)}&worxxProduktId={worxxProduktId}&faktArtikelId={faktArtikelId}")
       Using response = Await SendRequestMessageAsync(request)
-        Dim result = Await response.Content.ReadAsAsync(Of Boolean)
-        Return result
+        Return Await response.Content.ReadAsAsync(Of Boolean)
       End Using
     End Using
 

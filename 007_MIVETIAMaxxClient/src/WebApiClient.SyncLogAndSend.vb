@@ -28,8 +28,7 @@ Partial Public Class WebApiClient
         Dim request As HttpRequestMessage = CreateRequestMessage(HttpMethod.Get, "Management/GetCountSyncLogItems")
         Using request
             Dim response As HttpResponseMessage = Await SendRequestMessageAsync(request)
-            Dim result As Integer = Await response.Content.ReadAsAsync(Of Integer)()
-            Return result
+            Return Await response.Content.ReadAsAsync(Of Integer)()
         End Using
     End Function
 
@@ -37,8 +36,7 @@ Partial Public Class WebApiClient
         Dim request As HttpRequestMessage = CreateRequestMessage(HttpMethod.Get, "Management/GetSyncLogItems")
         Using request
             Dim response As HttpResponseMessage = Await SendRequestMessageAsync(request)
-            Dim result As IEnumerable(Of SyncLogItem) = Await response.Content.ReadAsAsync(Of IEnumerable(Of SyncLogItem))()
-            Return result
+            Return Await response.Content.ReadAsAsync(Of IEnumerable(Of SyncLogItem))()
         End Using
     End Function
 

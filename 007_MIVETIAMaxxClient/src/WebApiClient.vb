@@ -172,8 +172,7 @@ Partial Public Class WebApiClient
             Dim responseMessage As HttpResponseMessage = Await SendRequestMessageAsync(requestMessage)
             ' Json.NET reads a Byte() from a base64 string, so the response body must be a JSON
             ' string, not a number array.
-            Dim response As Byte() = Await responseMessage.Content.ReadAsAsync(Of Byte())
-            Return response
+            Return Await responseMessage.Content.ReadAsAsync(Of Byte())
         End Using
     End Function
 
@@ -189,8 +188,7 @@ Partial Public Class WebApiClient
             requestMessage.Content = New ObjectContent(Of ConvertDocumentContentRequestData)(requestData, New JsonMediaTypeFormatter)
 
             Dim responseMessage As HttpResponseMessage = Await SendRequestMessageAsync(requestMessage)
-            Dim response As Byte() = Await responseMessage.Content.ReadAsAsync(Of Byte())
-            Return response
+            Return Await responseMessage.Content.ReadAsAsync(Of Byte())
         End Using
     End Function
 
