@@ -177,8 +177,7 @@ Public Class Sicherheitsverordnung
         ' The third JWS part is the signature. It is converted from Base64URL to Base64 and
         ' appended after "_".
         Dim sigWert = JWSSignatur.Split(CChar(".")).Last
-        Dim MaschinenLesbarerCode = $"{AufbereiteteDaten}_{Convert.Base64URLToBase64(sigWert)}"
-        Return MaschinenLesbarerCode
+        Return $"{AufbereiteteDaten}_{Convert.Base64URLToBase64(sigWert)}"
     End Function
 
     '' Erstellen der JSONWebSignatur
@@ -394,8 +393,7 @@ Public Class Sicherheitsverordnung
     Public Function GetQRCodeRepForUnitTest(Input As ISignaturParameter, SignatureinrichtungAusgefallen As Boolean) As String Implements ISicherheitsverordnung.GetQRCodeRepForUnitTest
         Dim BelegdatenAufbereitet As String = AufbereitungBelegdaten(Input)
         Dim JWSSignatur As String = CreateJWSSignatur(BelegdatenAufbereitet, SignatureinrichtungAusgefallen)
-        Dim MaschinenLesbarerCode = AufbereitungMaschinenLesbarerCode(BelegdatenAufbereitet, JWSSignatur)
-        Return MaschinenLesbarerCode
+        Return AufbereitungMaschinenLesbarerCode(BelegdatenAufbereitet, JWSSignatur)
     End Function
 
     ''' <summary>

@@ -135,8 +135,7 @@ Public Class TischeViewer
 
     Private ReadOnly Property PageSize() As Integer
         Get
-            Dim intPageSize As Integer = AnzahlSpalten * AnzahlZeilen
-            Return intPageSize
+            Return AnzahlSpalten * AnzahlZeilen
         End Get
     End Property
 

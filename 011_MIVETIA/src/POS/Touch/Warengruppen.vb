@@ -37,8 +37,7 @@ Namespace POS.Touch
 		''' The new item is attached only to Parent's children, never to RootItems.
 		''' </summary>
 		Public Function AddWarengruppe(ID As Long, Nummer As String, Text As String, Farbe As Integer, DefaultText As String, Parent As IWarengruppenAuswahlItem, ArtikelgruppenID As Long, UntergruppenID As Long) As IWarengruppenAuswahlItem Implements IWarengruppenAuswahl.AddWarengruppe
-			Dim Warengruppe As WarengruppenAuswahlItem = New WarengruppenAuswahlItem(ID, Nummer, Text, Farbe, DefaultText, Parent, ArtikelgruppenID, UntergruppenID)
-			Return Warengruppe
+			Return New WarengruppenAuswahlItem(ID, Nummer, Text, Farbe, DefaultText, Parent, ArtikelgruppenID, UntergruppenID)
 		End Function
 
 		Public Function GetWarengruppenUebersichtButtons() As IEnumerable(Of IProduktButton) Implements IWarengruppenAuswahl.GetWarengruppenUebersichtButtons

@@ -65,8 +65,7 @@ Namespace POS.Fakt32.Data
 
         Public Shared Function GetProduktButtons(ArtikelgruppenID As Long, UntergruppenID As Long, Produktfotos As IObjectCollection(Of IProduktFoto), Warengruppen As WarengruppenCollection, Einstellungen As IEinstellungenKassa) As IEnumerable(Of ProduktButton)
             If Einstellungen.TabletModusHochformat AndAlso CheckDBConnection() = False Then
-                Dim A = New List(Of ProduktButton)
-                Return A
+                Return New List(Of ProduktButton)
             End If
 
             Using DB = DatabaseConnection32.CreateDataAccess
@@ -329,8 +328,7 @@ Namespace POS.Fakt32.Data
             Dim Dt As DataTable = DB.GetData($"SELECT * FROM DiverseDaten WHERE Kennzeichen = 17 AND Kennzeichen2 = {ArtListe} ")
             If Dt.Rows.Count > 0 Then nSort = CInt(Dt.Rows(0)("WertInteger"))
             ' 0 or a missing entry sorts by Bezeichnung, and any other value sorts by Nummer.
-            Dim sSort As String = CStr(IIf(nSort = 0, "Bezeichnung", "Nummer"))
-            Return sSort
+            Return CStr(IIf(nSort = 0, "Bezeichnung", "Nummer"))
         End Function
 #End Region
 
