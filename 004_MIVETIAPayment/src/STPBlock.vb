@@ -192,8 +192,8 @@ Public Class STPBlock
         ' The index skips both the inserted and the original 0x10, so neither is doubled again. 10
         ' 05 becomes 10 10 05.
         While i < Data.Count
-            If Data(i) = &H10 Then
-                Data.Insert(i, &H10)
+            If Data(i) = DLE Then
+                Data.Insert(i, DLE)
                 i += 1
             End If
 
@@ -209,7 +209,7 @@ Public Class STPBlock
         While i < Data.Count
             ' Each 10 10 pair collapses to one byte, and the index then moves past it, so 10 10 10
             ' 10 becomes 10 10.
-            If Data(i) = &H10 AndAlso Data(i + 1) = &H10 Then
+            If Data(i) = DLE AndAlso Data(i + 1) = DLE Then
                 Data.RemoveAt(i + 1)
             End If
 
@@ -222,8 +222,8 @@ Public Class STPBlock
 
         Dim bytes As New List(Of Byte)
 
-        bytes.Add(&H10)
-        bytes.Add(&H2)
+        bytes.Add(DLE)
+        bytes.Add(STX)
 
         Return bytes
     End Function
@@ -233,8 +233,8 @@ Public Class STPBlock
 
         Dim bytes As New List(Of Byte)
 
-        bytes.Add(&H10)
-        bytes.Add(&H3)
+        bytes.Add(DLE)
+        bytes.Add(ETX)
 
         Return bytes
     End Function
@@ -248,7 +248,7 @@ Public Class STPBlock
         If Me.APDUData IsNot Nothing Then
             bytes.AddRange(Me.APDUData)
         End If
-        bytes.Add(3)
+        bytes.Add(ETX)
 
         Dim int As Integer = MIVETIA.Payment.CRC16.CRC16Kermit(bytes)
         ' Worked example: a CRC of 0x1234 gives high 0x12 and low 0x34, sent as 34 12.
