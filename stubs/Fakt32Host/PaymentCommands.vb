@@ -88,10 +88,10 @@ Partial Public Module HostCommands
                 Continue While
             End If
             Select Case dataFlag
-                Case 1 : Print("status {0}: {1}", statusFlag, data)
-                Case 3 : Print("receipt:{0}  {1}", vbCrLf, Replace(data, vbCrLf, vbCrLf & "  "))
-                Case 4 : Print("timeout: {0}", data) : Return
-                Case 2 : PrintResult(data) : Return
+                Case MIVETIA.Payment.PaymentDataFlag.Status : Print("status {0}: {1}", statusFlag, data)
+                Case MIVETIA.Payment.PaymentDataFlag.Printout : Print("receipt:{0}  {1}", vbCrLf, Replace(data, vbCrLf, vbCrLf & "  "))
+                Case MIVETIA.Payment.PaymentDataFlag.Timeout : Print("timeout: {0}", data) : Return
+                Case MIVETIA.Payment.PaymentDataFlag.Result : PrintResult(data) : Return
             End Select
         End While
     End Sub
@@ -104,12 +104,12 @@ Partial Public Module HostCommands
     Private Sub PrintResult(result As Object)
         Print("result {0} {1}: {2}", CInt(result.Status), result.ActionCode, result.StatusText)
         Select Case CInt(result.ActionCode)
-            Case 1
+            Case MIVETIA.Payment.ActionCode.LogOn
                 Print("terminal id {0}", result.TerminalID)
-            Case 10, 11, 12, 13, 14
+            Case MIVETIA.Payment.ActionCode.Payment, MIVETIA.Payment.ActionCode.DeletePayment, MIVETIA.Payment.ActionCode.Refund, MIVETIA.Payment.ActionCode.RepeatReceipt, MIVETIA.Payment.ActionCode.TelephonicAuthorisation
                 Dim info = result.TransactionInfo
                 Print("receipt {0}, amount {1}, trace {2}, card {3}", info.PTReceiptID, info.Amount, info.TraceNumber, info.CardName)
-            Case 101
+            Case MIVETIA.Payment.ActionCode.EndOfDay
                 Print("receipts {0} - {1}", result.ReceiptNrStart, result.ReceiptNrEnd)
                 ' A refused end of day has no totals.
                 If result.Payments IsNot Nothing Then
@@ -117,7 +117,7 @@ Partial Public Module HostCommands
                         Print("{0}: {1}, amount {2}", total.CardName, total.NumPayments, total.TotalAmount)
                     Next
                 End If
-            Case 102
+            Case MIVETIA.Payment.ActionCode.GetTransactions
                 Print("amount {0}", result.Amount)
         End Select
     End Sub
