@@ -18,7 +18,7 @@ Partial Public Module HostCommands
         input.Passwort = RksvSetting(args, "password", Nothing)
         input.Logging = RksvSetting(args, "logging", "false") = "true"
         input.KartenLeser = RksvSetting(args, "reader", Nothing)
-        If input.KartenLeser Is Nothing AndAlso input.Art <> 2 Then
+        If input.KartenLeser Is Nothing AndAlso input.Art <> MIVETIA.POS.RKSV.ZugriffsArt32.Mobile Then
             Dim readers = CreateObject("MIVETIA.POS.RKSV.Sicherheitsverordnung32").GetKartenleser(input)
             If readers.Length > 0 Then input.KartenLeser = readers(0).Name
         End If
