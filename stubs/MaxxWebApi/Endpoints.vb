@@ -60,7 +60,7 @@ Public Module Endpoints
                 Return Refuse()
 
             Case "Management/GetDocumentLibraryNames"
-                Return SiteStore.Run(r.SiteUrl, Function(s) s.Lists.Where(Function(l) l.BaseType = 1 AndAlso Not l.Hidden).Select(Function(l) l.Title).ToList())
+                Return SiteStore.Run(r.SiteUrl, Function(s) s.Lists.Where(Function(l) l.BaseType = Microsoft.SharePoint.Client.BaseType.DocumentLibrary AndAlso Not l.Hidden).Select(Function(l) l.Title).ToList())
             Case "Management/GetDocumentLibraryRootFolderNames"
                 Return SiteStore.Run(r.SiteUrl, Function(s)
                                                     Dim library = s.GetList(r.Q("documentLibraryName"))
@@ -255,7 +255,7 @@ Public Module Endpoints
             New BelegartListDefinition(client), New BelegListDefinition(client), New DocumentLibraryDefinition(client, libraryName)}
         SiteStore.Run(r.SiteUrl, Function(site)
                                      For Each definition In definitions
-                                         Dim list = site.EnsureList(definition.Title, If(definition.ListType = ListType.DocumentLibrary, 1, 0), definition.Hidden)
+                                         Dim list = site.EnsureList(definition.Title, If(definition.ListType = ListType.DocumentLibrary, Microsoft.SharePoint.Client.BaseType.DocumentLibrary, Microsoft.SharePoint.Client.BaseType.GenericList), definition.Hidden)
                                          Dim fields = definition.Fields.ToList()
                                          If definition.UseReferenceId Then fields.Add(ListDefinitionBase.FieldDefinitionReferenceId)
                                          For Each field In fields.Where(Function(f) list.FindField(f.Name) Is Nothing)

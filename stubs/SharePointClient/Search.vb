@@ -38,7 +38,7 @@ Namespace Global.Microsoft.SharePoint.Client.Search.Query
                               Dim parts = text.Split({" AND "}, StringSplitOptions.RemoveEmptyEntries)
                               Dim terms = parts(0).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(t) t.Trim(""""c, "*"c)).ToList()
                               Dim hits As New List(Of Dictionary(Of String, Object))
-                              For Each list In site.Lists.Where(Function(l) l.BaseType = 1)
+                              For Each list In site.Lists.Where(Function(l) l.BaseType = BaseType.DocumentLibrary)
                                   For Each item In list.LiveItems.OrderBy(Function(i) i.Id)
                                       Dim body = If(item.IsFolder, "", System.Text.Encoding.UTF8.GetString(SiteStore.ReadContent(site, item)))
                                       If Not terms.All(Function(t) body.IndexOf(t, StringComparison.OrdinalIgnoreCase) >= 0 OrElse item.Leaf.IndexOf(t, StringComparison.OrdinalIgnoreCase) >= 0) Then Continue For

@@ -34,9 +34,9 @@ Namespace Global.MaxxStubs.SharePoint
             Dim list = FindList(title)
             If list Is Nothing Then
                 list = New ListData With {.Id = Guid.NewGuid, .Title = title, .BaseType = baseType, .Hidden = hidden,
-                    .Url = If(baseType = 1, $"{ServerRelativeUrl}/{title}", $"{ServerRelativeUrl}/Lists/{title}")}
+                    .Url = If(baseType = Microsoft.SharePoint.Client.BaseType.DocumentLibrary, $"{ServerRelativeUrl}/{title}", $"{ServerRelativeUrl}/Lists/{title}")}
                 list.Fields.Add(New FieldData With {.Id = Guid.NewGuid, .InternalName = "Title", .TypeName = "Text"})
-                If baseType = 1 Then list.Fields.Add(New FieldData With {.Id = Guid.NewGuid, .InternalName = "TaxKeyword", .TypeName = "TaxonomyFieldTypeMulti"})
+                If baseType = Microsoft.SharePoint.Client.BaseType.DocumentLibrary Then list.Fields.Add(New FieldData With {.Id = Guid.NewGuid, .InternalName = "TaxKeyword", .TypeName = "TaxonomyFieldTypeMulti"})
                 Lists.Add(list)
             End If
             Return list
