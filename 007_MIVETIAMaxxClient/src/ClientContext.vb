@@ -317,7 +317,7 @@ Public Class ClientContext
     End If
     ' New Guid throws if NameId is not in GUID form.
     Me._currentUserAadObjectId = New Guid(Me.Context.Web.CurrentUser.AadObjectId.NameId)
-    Me._currentUserTitle = CType(Me.Context.Web.CurrentUser, Principal).Title
+    Me._currentUserTitle = Me.Context.Web.CurrentUser.Title
   End Function
 
 

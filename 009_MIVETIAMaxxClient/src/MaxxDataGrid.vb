@@ -155,7 +155,7 @@ Public Class MaxxDataGrid
             End If
         End Get
         Set(ByVal value As IAutoPaging)
-            SetValue(AutoPagingProperty, CType(value, IAutoPaging))
+            SetValue(AutoPagingProperty, value)
         End Set
     End Property
 

@@ -296,7 +296,7 @@ Namespace Query
                     logicalOperator.AppendChild(secondParameter.GetXmlElement(document))
 
                 Else
-                    Dim thirdParameter As QueryParameter = CType(parameterList.Item(parameterList.IndexOf(secondParameter) + 1), QueryParameter)
+                    Dim thirdParameter As QueryParameter = parameterList.Item(parameterList.IndexOf(secondParameter) + 1)
                     logicalOperator.AppendChild(CreateOperatorsXmlElement(document, secondParameter, thirdParameter, parameterList))
 
                 End If

@@ -12,7 +12,7 @@ Namespace Input
         ''' Presses and releases one key, e.g. BACKSPACE or RETURN.
         ''' </summary>
         Public Shared Sub SendKeyPress(KeyCode As VirtualKeyCode)
-            Dim objTarget = TryCast(WpfKeyboard.FocusedElement, Windows.IInputElement)
+            Dim objTarget = WpfKeyboard.FocusedElement
             Dim objVisual = TryCast(objTarget, Windows.Media.Visual)
             If objTarget Is Nothing OrElse objVisual Is Nothing Then Exit Sub
             Dim objSource = Windows.PresentationSource.FromVisual(objVisual)

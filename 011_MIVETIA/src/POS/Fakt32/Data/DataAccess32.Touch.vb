@@ -290,7 +290,7 @@ Namespace POS.Fakt32.Data
 
             ' First throws on an empty GruppenAuswahl. When its first entry is checked, every
             ' stored assignment is removed and none is written.
-            If CType(Button.GruppenAuswahl.First, IWarengruppenAuswahlItem).Checked Then
+            If Button.GruppenAuswahl.First.Checked Then
                 For Each d As DataRow In data.Rows
                     GeloeschteDSMerken(DB, Transaction, Einstellungen, "POSOptionButtonsZuordnung", CType(d("ID"), Long))
                     d.Delete()
