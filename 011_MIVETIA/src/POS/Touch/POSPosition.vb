@@ -928,7 +928,7 @@ Public Class POSBelegInfo
     Get
       ' Kennzeichen 4 and 7 show the total negated. GesamtSumme keeps the sign it was constructed
       ' with.
-      If Kennzeichen = 4 Or Kennzeichen = 7 Then
+      If Kennzeichen = POSBelegKennzeichen.Barentnahme Or Kennzeichen = POSBelegKennzeichen.KundengeldAuszahlung Then
         Return GesamtSumme * -1
       Else
         Return GesamtSumme
