@@ -1,5 +1,5 @@
 ''' <summary>
-''' Entry of an EventBehaviorCollection (011 EventCommand.vb, 009). No caller reads a member of it.
+''' Entry of an EventBehaviorCollection (EventCommand.vb, MIVETIA.MaxxClient). No caller reads a member of it.
 ''' </summary>
 Public Class EventBehavior
 End Class

@@ -44,7 +44,7 @@ Partial Public Module HostCommands
 
     ''' <summary>
     ''' MaxxEinrichten &lt;siteUrl&gt; [licence]: what the settings dialog (WPF) stores, for the stand-in's own
-    ''' database: the MAXX tables from the schema that ships with 010, the site's library set up on the Web API,
+    ''' database: the MAXX tables from the schema that ships with MIVETIA.MaxxClient, the site's library set up on the Web API,
     ''' maxx switched on with the site and the licence given (none without it).
     ''' </summary>
     Public Sub MaxxEinrichten(args As String())
@@ -57,7 +57,7 @@ Partial Public Module HostCommands
             Using connection As New SqlOnMariaDb.MariaDbConnection(host.SQLServerName, Nothing, host.SQLUserName, host.SQLUserPassword, 15)
                 connection.Open()
                 For Each statement In {$"CREATE DATABASE IF NOT EXISTS {database.Name}", $"USE {database.Name}",
-                                 IO.File.ReadAllText(IO.Path.Combine(folder, "010_MIVETIAMaxxClient", "src", "Data", database.Schema))}
+                                 IO.File.ReadAllText(IO.Path.Combine(folder, "MIVETIA.MaxxClient", "src", "Data", database.Schema))}
                     Using command = connection.CreateCommand()
                         command.CommandText = statement
                         command.ExecuteNonQuery()

@@ -1,4 +1,4 @@
-' The endpoints of the Maxx Web API stand-in. SharePoint data is read and written through 007's own list classes
+' The endpoints of the Maxx Web API stand-in. SharePoint data is read and written through the business logic's own list classes
 ' (signed in on the token path) or straight in the shared site store; the service's own data (sync log, read
 ' states, chosen user groups) lies beside the site's file in the same store folder.
 
@@ -248,7 +248,7 @@ Public Module Endpoints
         Return NoContent
     End Function
 
-    ''' <summary>Creates or completes the document library and the hidden lists from 007's list definitions.</summary>
+    ''' <summary>Creates or completes the document library and the hidden lists from the business logic's list definitions.</summary>
     Private Async Function ProvisionAsync(r As Request, libraryName As String) As Task
         Dim client = Await SignInAsync(r)
         Dim definitions As ListDefinitionBase() = {New KontaktListDefinition(client), New ProduktListDefinition(client), New BelegkreisListDefinition(client),

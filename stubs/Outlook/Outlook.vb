@@ -1,5 +1,5 @@
 ' Stand-in for Microsoft Outlook and its interop assembly (a host program that is not here): only
-' the members that 008/Email calls. The mail store is a folder tree on disk, by default
+' the members that the view models' Email classes call. The mail store is a folder tree on disk, by default
 ' <temp>/outlook-store or the folder named by the environment variable OUTLOOK_STORE: each folder
 ' is a mail folder and each .msg file in it a mail item, read with the served MsgReader; the
 ' folders at the top are the mailboxes. Deleting moves the file to the first mailbox's

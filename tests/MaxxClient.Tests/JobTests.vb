@@ -1,4 +1,4 @@
-''' <summary>One test a job, through 007's own classes against the SharePoint and Web API stand-ins.</summary>
+''' <summary>One test a job, through the business logic's own classes against the SharePoint and Web API stand-ins.</summary>
 Public Class JobTests
 
     <Fact>

@@ -2,7 +2,7 @@ Imports MySqlConnector
 
 ''' <summary>
 ''' The host's databases for these tests on MariaDB (user mivetia from .ci/run), created from the
-''' schema files that ship with 010 and emptied for each test; the data access is pointed at them
+''' schema files that ship with MIVETIA.MaxxClient and emptied for each test; the data access is pointed at them
 ''' the way the host does it (Settings32_DTO).
 ''' </summary>
 Public Class MaxxDatabase
@@ -11,7 +11,7 @@ Public Class MaxxDatabase
 
     Public Sub New()
         Environment.SetEnvironmentVariable("MIVETIA_DATABASE", "MariaDB")
-        Dim schema = IO.Path.Combine(SourceRoot(), "010_MIVETIAMaxxClient", "src", "Data")
+        Dim schema = IO.Path.Combine(SourceRoot(), "MIVETIA.MaxxClient", "src", "Data")
         Execute("", $"CREATE DATABASE IF NOT EXISTS {Name}; CREATE DATABASE IF NOT EXISTS {NameBenutzer}")
         Execute(Name, IO.File.ReadAllText(IO.Path.Combine(schema, "Schema.sql")) & "TRUNCATE MAXX_Einstellungen; TRUNCATE MAXX_Benutzereinstellungen;")
         Execute(NameBenutzer, IO.File.ReadAllText(IO.Path.Combine(schema, "SchemaBenutzer.sql")) & "TRUNCATE LizenzMaxx;")

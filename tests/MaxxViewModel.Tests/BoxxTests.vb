@@ -1,5 +1,5 @@
 ''' <summary>
-''' The inbox (008 MaxxBoxx): the signed-in user's documents in the chosen states, with read states
+''' The inbox (MaxxBoxx): the signed-in user's documents in the chosen states, with read states
 ''' kept by the Web API.
 ''' </summary>
 Public Class BoxxTests

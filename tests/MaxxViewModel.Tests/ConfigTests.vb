@@ -1,5 +1,5 @@
 ''' <summary>
-''' The settings view models (008) against the Web API stand-in.
+''' The settings view models against the Web API stand-in.
 ''' </summary>
 Public Class ConfigTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The document list (008 DocumentListViewModel) over the SharePoint and Web API stand-ins.
+''' The document list (DocumentListViewModel) over the SharePoint and Web API stand-ins.
 ''' </summary>
 Public Class DocumentListTests
 

@@ -1,4 +1,4 @@
-' One site store and the shared caches of 007: the tests run one after another.
+' One site store and the shared caches of the business logic: the tests run one after another.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Reading Outlook's mail folders (008 OutlookHelper, EmailItem) through the Outlook stand-in, over
+''' Reading Outlook's mail folders (OutlookHelper, EmailItem) through the Outlook stand-in, over
 ''' .msg files in a folder of the test's own.
 ''' </summary>
 Public Class OutlookTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Adding documents through the properties view model (008 DocumentPropertiesViewModel), as the
+''' Adding documents through the properties view model (DocumentPropertiesViewModel), as the
 ''' list creates it.
 ''' </summary>
 Public Class PropertiesTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' What the host (Fakt32 through 010's DocumentListDataService) hands the document list: its
+''' What the host (Fakt32 through DocumentListDataService) hands the document list: its
 ''' settings, user settings and address book, here held in memory.
 ''' </summary>
 Public Class TestDataService

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The preview (001 DocumentViewManager) of the documents of a list.
+''' The preview (DocumentViewManager) of the documents of a list.
 ''' </summary>
 Public Class ViewerTests
 
