@@ -11,10 +11,7 @@ Public Class C1NumericBox
     ''' until it is found.
     ''' </summary>
     Public Overrides Sub OnApplyTemplate()
-        _objTextBox = Nothing
-        If _objTextBox Is Nothing Then
-            _objTextBox = Me.GetTemplateChild("Text")
-        End If
+        _objTextBox = Me.GetTemplateChild("Text")
 
         MyBase.OnApplyTemplate()
 
