@@ -54,9 +54,7 @@ Public Class ReportTransaction
                 Dim objAPDU As StatusInformationAPDU = e.APDUBlock
                 ' Amount is optional. It is only read when present, so the acknowledgement below
                 ' is always reached.
-                If (objAPDU.Amount IsNot Nothing) Then
-                    _objResultData.Amount = objAPDU.Amount.Value
-                End If
+                If objAPDU.Amount.HasValue Then _objResultData.Amount = objAPDU.Amount.Value
 
                 Dim objResponse As New APDUResponse(128, 0)
                 _objAppProtocol.SendResponse(objResponse)
