@@ -416,10 +416,6 @@ Public Class PaymentTerminal
 
         End If
 
-        ' This runs again after the events are raised. It does nothing if the transaction was
-        ' already cleared.
-        ClearTransaction()
-
     End Sub
 
     ''' <summary>

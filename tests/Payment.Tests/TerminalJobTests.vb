@@ -163,6 +163,20 @@ Public Class TerminalJobTests
     End Sub
 
     <Fact>
+    Public Sub JobStartedFromTheCompletionEventRuns()
+        Dim terminal As New PaymentTerminal()
+        Dim results As New BlockingCollection(Of IActionCompletedEventArgs)
+        AddHandler terminal.ActionCompleted, Sub(s, e)
+                                                 results.Add(e)
+                                                 If e.ActionCode = ActionCode.LogOn Then terminal.StartAction(New DiagnosticsActionData())
+                                             End Sub
+        terminal.StartAction(New LogOnActionData("123456", New PortSettings With {.PortName = _pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two}))
+        Dim completed As IActionCompletedEventArgs = Nothing
+        Assert.True(results.TryTake(completed, 20000) AndAlso results.TryTake(completed, 20000), "no result for the job started from the event")
+        Assert.Equal((ActionCode.Diagnostics, CompletionCode.Success), (completed.ActionCode, completed.Status))
+    End Sub
+
+    <Fact>
     Public Sub LogOnSucceedsWithConnectionSettingsSetBeforehand()
         Dim terminal As New PaymentTerminal() With {.ConSettings = New ConnectionSettings With {.PortName = _pair.Ecr}}
         Dim results As New BlockingCollection(Of IActionCompletedEventArgs)
