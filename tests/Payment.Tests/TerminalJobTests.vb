@@ -42,14 +42,18 @@ Public Class TerminalJobTests
         Return Poll(terminal).Last().Data
     End Function
 
+    ''' <summary>A .NET caller's log on to the terminal stand-in.</summary>
+    Private Function LogOnData() As LogOnActionData
+        Return New LogOnActionData("123456", New PortSettings With {.PortName = _pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two})
+    End Function
+
     ''' <summary>A .NET caller's PaymentTerminal: log on, then the jobs, each awaited by its event.</summary>
     Private Function RunDotNet(ParamArray jobs As IActionData()) As IActionCompletedEventArgs
         Dim terminal As New PaymentTerminal()
         Dim results As New BlockingCollection(Of IActionCompletedEventArgs)
         AddHandler terminal.ActionCompleted, Sub(s, e) results.Add(e)
-        Dim port As New PortSettings With {.PortName = _pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two}
         Dim completed As IActionCompletedEventArgs = Nothing
-        For Each job In New IActionData() {New LogOnActionData("123456", port)}.Concat(jobs)
+        For Each job In New IActionData() {LogOnData()}.Concat(jobs)
             terminal.StartAction(job)
             Assert.True(results.TryTake(completed, 20000), "no result for " & job.ActionCode.ToString())
         Next
@@ -170,7 +174,7 @@ Public Class TerminalJobTests
                                                  results.Add(e)
                                                  If e.ActionCode = ActionCode.LogOn Then terminal.StartAction(New DiagnosticsActionData())
                                              End Sub
-        terminal.StartAction(New LogOnActionData("123456", New PortSettings With {.PortName = _pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two}))
+        terminal.StartAction(LogOnData())
         Dim completed As IActionCompletedEventArgs = Nothing
         Assert.True(results.TryTake(completed, 20000) AndAlso results.TryTake(completed, 20000), "no result for the job started from the event")
         Assert.Equal((ActionCode.Diagnostics, CompletionCode.Success), (completed.ActionCode, completed.Status))
@@ -181,7 +185,7 @@ Public Class TerminalJobTests
         Dim terminal As New PaymentTerminal() With {.ConSettings = New ConnectionSettings With {.PortName = _pair.Ecr}}
         Dim results As New BlockingCollection(Of IActionCompletedEventArgs)
         AddHandler terminal.ActionCompleted, Sub(s, e) results.Add(e)
-        terminal.StartAction(New LogOnActionData("123456", New PortSettings With {.PortName = _pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two}))
+        terminal.StartAction(LogOnData())
         Dim completed As IActionCompletedEventArgs = Nothing
         Assert.True(results.TryTake(completed, 20000), "no result for LogOn")
         Assert.Equal(CompletionCode.Success, completed.Status)
