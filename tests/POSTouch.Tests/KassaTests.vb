@@ -126,4 +126,20 @@ Public Class KassaTests
         Assert.Equal({1}, objPark.TischeViewer.TischeCurrentPage.Select(Function(t) t.Nummer).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub ProduktButtonLoeschenSetztPlatzhalterAufDenListenplatz()
+        ' Portrait tablet mode keeps the buttons unpadded: the deleted one's slot is list index 0, not 5.
+        _objClient.EinstellungenKassa.TabletModusHochformat = True
+        Dim objViewer As New ProduktButtonViewer(ButtonSizeType.Small, _objClient.EinstellungenKassa)
+        objViewer.AddProduktButtons({5, 6, 7}.Select(Function(i) New ProduktButton With {.PositionIndex = i, .Type = ProduktButtonType.Produkt}).ToList())
+        objViewer.ProduktButtonLoeschen(objViewer.ProduktButtons(0))
+        Assert.Equal({5, 6, 7}, objViewer.ProduktButtons.Select(Function(b) b.PositionIndex).ToArray())
+        Assert.Equal(ProduktButtonType.Platzhalter, objViewer.ProduktButtons(0).Type)
+
+        ' A padded slot of the page is not stored: deleting it leaves the list as it is.
+        objViewer.SetActualSize(300, 150)
+        objViewer.ProduktButtonLoeschen(objViewer.ProduktButtonsCurrentPage.Last)
+        Assert.Equal(3, objViewer.ProduktButtons.Count)
+    End Sub
+
 End Class

@@ -543,22 +543,22 @@ Namespace POS.Touch
 
         Public Sub ProduktButtonLoeschen(Button As IProduktButton) Implements IProduktButtonViewer.ProduktButtonLoeschen
 
-            ' Last throws on an empty list. Removing the final button also drops trailing None
-            ' placeholders.
-            If ProduktButtons.Last Is Button Then
+            ' Removing the final button also drops trailing None placeholders. A padded slot that is
+            ' not stored (even with an empty list) goes to the Else branch.
+            If ProduktButtons.LastOrDefault Is Button Then
                 _objProduktButtons.Remove(Button)
 
                 While _objProduktButtons.Count > 0 AndAlso _objProduktButtons.Last.Type = ProduktButtonType.None
                     _objProduktButtons.Remove(_objProduktButtons.Last)
                 End While
             Else
-                ' The placeholder is inserted at list index PositionIndex, which is the button's
-                ' old slot as long as list index equals PositionIndex.
-                Dim Index As Integer = Button.PositionIndex
+                ' The placeholder takes the button's list slot (in portrait tablet mode the list is
+                ' not padded); a padded slot that is not stored stays as it is.
+                Dim Index As Integer = _objProduktButtons.IndexOf(Button)
 
                 _objProduktButtons.Remove(Button)
                 CreateUndefiniertPlatzhalterButton(Index)
-                _objProduktButtons.Insert(Index, CreateUndefiniertPlatzhalterButton(Index))
+                If Index >= 0 Then _objProduktButtons.Insert(Index, CreateUndefiniertPlatzhalterButton(Button.PositionIndex))
             End If
 
             UpdateCurrentPage()
