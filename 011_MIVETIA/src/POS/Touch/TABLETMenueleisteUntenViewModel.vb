@@ -91,6 +91,7 @@ Public Class TABLETMenueleisteUntenViewModel
         For Each objButton As IFunktionsButton_BelegArt_AbschlussAuswahl In Client.BelegArt_AbschlussAuswahl.Where(Function(b) b.BelegArtType = BelegArtType.Trainingsbuchung Or b.BelegArtType = BelegArtType.Eigenverbrauch Or b.BelegArtType = BelegArtType.Werbungskosten)
             _objBelegartAbschlussCommands.Add(New FunktionsCommand(objButton, Sub(x) FunktionAusfuehren(x)))
         Next
+        OnPropertyChanged(NameOf(CommandZeile2Visibility))
     End Sub
 
 #End Region
