@@ -88,6 +88,11 @@ Public Class CollectionViewSource(Of TElement As IObjectBase,
         If objElement IsNot Nothing Then Me.View.MoveCurrentTo(objElement)
     End Sub
 
+    Public Overrides Function GetElements() As IEnumerable(Of TElement)
+        ' Source holds the wrappers: hand back the elements they wrap.
+        Return _objElementBedienbarCollection?.Select(Function(e) e.Element)
+    End Function
+
     ''' <summary>
     ''' Liefert alle Elemente der View
     ''' </summary>
@@ -206,7 +211,7 @@ Public Class CollectionViewSource(Of T)
         End Get
     End Property
 
-    Public Function GetElements() As IEnumerable(Of T)
+    Public Overridable Function GetElements() As IEnumerable(Of T)
         ' Source must hold an IEnumerable(Of T); otherwise DirectCast throws.
         Return DirectCast(Source, IEnumerable(Of T))
     End Function
