@@ -284,4 +284,14 @@ Public Class JobTests
         Assert.Equal(0D, Daten.Beleg.OffenerBetrag)
     End Sub
 
+    <Fact>
+    Public Sub Fremdpreisliste_SucheInWarengruppe()
+        Dim k As New Kassa("UPDATE DiverseEinstellungen SET Fremdpreislisten = 1, Standardkonto = 1; INSERT INTO BezeichnungErlösekonten (ID, MWSt) VALUES (1, 20);
+            INSERT INTO ÜbersichtFremdPreislisten (Bezeichnung, Gruppe) VALUES ('X', 'FP'); CREATE TABLE Preisliste_X (ID INT, Warengruppe VARCHAR(9), Artikelnummer VARCHAR(9), Text VARCHAR(9), VKPreis INT);
+            INSERT INTO Preisliste_X VALUES (1, 'A_1', '71', 'Schraube', 1), (2, 'B', '72', 'Mutter', 1);")
+        ' Price list prefix, group, then the text: only the group's article is found.
+        Dim Suche = Function(Text As String) DataAccess32.GetProduktButtons(Text, Nothing, Nothing, k.POS.EinstellungenKassa, DataAccess32.GetFremdPreisListenInfoData(Nothing), Nothing).ProduktButtons.Single().Nummer
+        Assert.Equal("72", Suche("FPB7"))
+    End Sub
+
 End Class

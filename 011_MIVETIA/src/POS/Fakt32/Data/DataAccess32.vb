@@ -254,8 +254,8 @@ Namespace POS.Fakt32.Data
                         ' When there is neither a group nor any remaining text, no filter is
                         ' added, and the first 1001 rows of the whole list are returned.
                         If String.IsNullOrEmpty(Suchtext) = False Then
-                            SQLPreislisteBuilder.AppendSearchCondition(String.Format("Text LIKE {0}", SQLStringBuilder.GetTextCondition(Suchtext, True, True, True)))
-                            SQLPreislisteBuilder.AppendSearchCondition("OR", String.Format("Artikelnummer LIKE {0}", SQLStringBuilder.GetTextCondition(Suchtext, True, True, True)))
+                            SQLPreislisteBuilder.AppendSearchCondition(String.Format("(Text LIKE {0}", SQLStringBuilder.GetTextCondition(Suchtext, True, True, True)))
+                            SQLPreislisteBuilder.AppendSearchCondition("OR", String.Format("Artikelnummer LIKE {0})", SQLStringBuilder.GetTextCondition(Suchtext, True, True, True)))
                         End If
                         SQLPreislisteBuilder.AppendLine(" ORDER BY Warengruppe, Artikelnummer ")
 
