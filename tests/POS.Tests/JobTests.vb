@@ -290,8 +290,10 @@ Public Class JobTests
             INSERT INTO ÜbersichtFremdPreislisten (Bezeichnung, Gruppe) VALUES ('X', 'FP'); CREATE TABLE Preisliste_X (ID INT, Warengruppe VARCHAR(9), Artikelnummer VARCHAR(9), Text VARCHAR(9), VKPreis INT);
             INSERT INTO Preisliste_X VALUES (1, 'A_1', '71', 'Schraube', 1), (2, 'B', '72', 'Mutter', 1);")
         ' Price list prefix, group, then the text: only the group's article is found.
-        Dim Suche = Function(Text As String) DataAccess32.GetProduktButtons(Text, Nothing, Nothing, k.POS.EinstellungenKassa, DataAccess32.GetFremdPreisListenInfoData(Nothing), Nothing).ProduktButtons.Single().Nummer
+        Dim Suche = Function(Text As String) DataAccess32.GetProduktButtons(Text, k.POS.ProduktFotoCollection, New WarengruppenCollection(), k.POS.EinstellungenKassa, DataAccess32.GetFremdPreisListenInfoData(Nothing), Nothing).ProduktButtons.Single().Nummer
         Assert.Equal("72", Suche("FPB7"))
+        ' A group name holding an underscore is matched as it stands.
+        Assert.Equal("71", Suche("FPA_17"))
     End Sub
 
 End Class

@@ -249,7 +249,7 @@ Namespace POS.Fakt32.Data
 
                         Dim SQLPreislisteBuilder = New SQLStringBuilder
                         If Warengruppe IsNot Nothing Then
-                            SQLPreislisteBuilder.AppendSearchCondition(String.Format("Warengruppe = {0}", SQLStringBuilder.GetTextCondition(Warengruppe, False, False, True)))
+                            SQLPreislisteBuilder.AppendSearchCondition(String.Format("Warengruppe LIKE {0}", SQLStringBuilder.GetTextCondition(Warengruppe, False, False, True)))
                         End If
                         ' When there is neither a group nor any remaining text, no filter is
                         ' added, and the first 1001 rows of the whole list are returned.
