@@ -193,10 +193,10 @@ Namespace POS.Fakt32.Data
                             If row.RowState = DataRowState.Added Then
                                 Dim ScopeIdentity As String = Nothing
                                 If (row.RowState = DataRowState.Added And IDAutoIncrement And Settings32.UseSQLServer) Then
-                                    ' @1 holds the ID only when ID is the first column in
-                                    ' Data.Columns. SCOPE_IDENTITY ignores identities created by
-                                    ' triggers.
-                                    ScopeIdentity = "; SET @1 = SCOPE_IDENTITY();"
+                                    ' The ID's output parameter receives the identity, wherever
+                                    ' ID stands in Data.Columns. SCOPE_IDENTITY ignores identities
+                                    ' created by triggers.
+                                    ScopeIdentity = String.Format("; SET {0} = SCOPE_IDENTITY();", cmd.Parameters.Cast(Of IDataParameter).First(Function(p) p.Direction = ParameterDirection.Output).ParameterName)
                                 End If
                                 cmd.CommandText = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2}){3}", Data.TableName, String.Join(", ", I_Felder), String.Join(", ", I_Werte), ScopeIdentity)
                             Else
