@@ -232,9 +232,9 @@ Public Class DatabaseConnection32
                             Dim strSelectIdentity As String = Nothing
 
                             If objDataRow.RowState = DataRowState.Added And IDAutoIncrement = True And Settings32.UseSQLServer Then
-                                ' Assigns to @1, so this is the ID only when ID is the first
-                                ' column of the table.
-                                strSelectIdentity = "; SET @1 = SCOPE_IDENTITY();"
+                                ' Assigns to the ID's output parameter, wherever ID stands in
+                                ' the table.
+                                strSelectIdentity = String.Format("; SET {0} = SCOPE_IDENTITY();", objCommand.Parameters.Cast(Of IDataParameter).First(Function(p) p.Direction = ParameterDirection.Output).ParameterName)
                             End If
 
                             objCommand.CommandText = String.Format("INSERT INTO [{0}] ({1}) VALUES ({2}){3}", Data.TableName, String.Join(", ", lstInsertFields), String.Join(", ", lstInsertParameters), strSelectIdentity)
