@@ -88,6 +88,18 @@ Public Class FaultTests
     End Function
 
     <Fact>
+    Public Async Function CachedPermissionsBelongToTheirSite() As Task
+        Dim empty = NewSite()
+        Dim api = NewSite()
+        Dim folder = (Await OpenLibraryAsync(api, SignIn(api))).CreateFolder()
+        folder.Name = "2024"
+        Await folder.ExecuteUpdateAsync()
+        Assert.False(Await Caching.Cache.GetUserPermissionAsync(empty, "anna@contoso.test", folder.Id))
+        Assert.True(Await Caching.Cache.GetUserPermissionAsync(api, "anna@contoso.test", folder.Id))
+        Assert.False(Await Caching.Cache.GetUserPermissionAsync(empty, "anna@contoso.test", folder.Id))
+    End Function
+
+    <Fact>
     Public Async Function QueryValuesWithAmpersandAndHashReachTheServer() As Task
         Dim api = NewSite("Akten & Belege #1")
         Dim client = SignIn(api)

@@ -369,7 +369,7 @@ Namespace Caching
             ' user are answered from the cache.
             Dim newUserPermissionData = Await webApiClient.GetUserPermissionsAsync(userName)
             SyncLock SyncLockObject
-                If UserPermissionCacheData Is Nothing Then UserPermissionCacheData = New CacheData(Of UserPermissionsData)(webApiClient.CurrentSettings, New UserPermissionsData())
+                If UserPermissionCacheData Is Nothing OrElse Not UserPermissionCacheData.SettingsEquals(webApiClient.CurrentSettings) Then UserPermissionCacheData = New CacheData(Of UserPermissionsData)(webApiClient.CurrentSettings, New UserPermissionsData())
                 UserPermissionCacheData.Data.AddPermissions(userName, newUserPermissionData)
                 ' A folder missing from the fetched table yields False. It is not recorded, so the
                 ' next request for it fetches the user's table again.
