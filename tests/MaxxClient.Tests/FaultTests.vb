@@ -100,6 +100,15 @@ Public Class FaultTests
     End Function
 
     <Fact>
+    Public Async Function EmptyDateIsStoredAsNoDate() As Task
+        Dim api = NewSite()
+        Dim document = (Await OpenLibraryAsync(api, SignIn(api))).CreateDocument("Brief.txt", Encoding.UTF8.GetBytes("x"), False)
+        document.DocumentDate = Date.Today
+        document.SetValue("DokumentenDatum", Date.MinValue)
+        Assert.Null(document.DocumentDate)
+    End Function
+
+    <Fact>
     Public Async Function QueryValuesWithAmpersandAndHashReachTheServer() As Task
         Dim api = NewSite("Akten & Belege #1")
         Dim client = SignIn(api)

@@ -269,18 +269,22 @@ Namespace List
         End Function
 
         Public Function SetValue(Of T)(field As FieldDefinition, value As T) As Boolean
+            Dim storedValue As Object = value
             ' Falls eigentlicher "Wert" = Null-Datum -> setze auf Null
             If field.Type = FieldType.DateTime AndAlso value IsNot Nothing AndAlso
                 value.GetType Is GetType(DateTime) Then
                 ' DateTime.MinValue, the Nothing of a Date, converts to OA date 0, so it is stored
-                ' as Nothing.
-                If Convert.ToDateTime(value).ToOADate = 0 Then value = Nothing
+                ' as Nothing (on the Object: Nothing assigned to a Date is MinValue again).
+                If Convert.ToDateTime(value).ToOADate = 0 Then
+                    value = Nothing
+                    storedValue = Nothing
+                End If
             End If
             ' Wenn Wert identisch zu vorhandenem Wert -> Abbruch 
             If _values.ContainsKey(field.Title) AndAlso EqualityComparer(Of T).Default.Equals(GetValue(Of T)(field.Title), value) Then Return False
 
             ' Wert setzen (Note: auch Null-Werte werden hinzugefügt)
-            _values(field.Title) = value
+            _values(field.Title) = storedValue
             Return True
         End Function
 
