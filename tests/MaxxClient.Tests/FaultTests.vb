@@ -109,6 +109,12 @@ Public Class FaultTests
     End Function
 
     <Fact>
+    Public Async Function ReferenceToAnEmptyCustomFieldHasNoText() As Task
+        Dim produkt = Await (Await ProduktLibrary.CreateProduktLibraryAsync(SignIn(NewSite()))).AddListItemAsync(New ProduktInfo With {.Title = "Mutter", .FaktArtikelId = 8})
+        Assert.Equal("", produkt.ToReferenceValue(New List.FieldDefinition With {.ForeignListCustomField = "worxxProduktId"}).Value)
+    End Function
+
+    <Fact>
     Public Async Function QueryValuesWithAmpersandAndHashReachTheServer() As Task
         Dim api = NewSite("Akten & Belege #1")
         Dim client = SignIn(api)

@@ -305,7 +305,7 @@ Namespace List
             If fieldDefinitionReferenceValue.ReferenceField IsNot Nothing Then Throw New InvalidOperationException("Reference value for referenced field not allowed!")
 
             If Not String.IsNullOrEmpty(fieldDefinitionReferenceValue.ForeignListCustomField) Then
-                Return New ReferenceValue(Me.Id, SPListItem(fieldDefinitionReferenceValue.ForeignListCustomField).ToString)
+                Return New ReferenceValue(Me.Id, Convert.ToString(SPListItem(fieldDefinitionReferenceValue.ForeignListCustomField)))
             Else
                 ' The comparison ignores case, and "ID" also takes the Id property instead of an
                 ' indexer lookup.
