@@ -314,7 +314,9 @@ Public Class DocumentListUserControl
     Public Sub OnDisposing() Implements IDocumentListUserControl.OnDisposing
         Try
             _currentDispatcher.Invoke(Sub()
-                                          If _documentListViewModel IsNot Nothing Then
+                                          ' The shared Boxx view model outlives this control, so a later
+                                          ' Boxx open reuses it; MaxxBoxxHelper.ResetMaxxBoxx releases it.
+                                          If _documentListViewModel IsNot Nothing AndAlso _documentListViewModel IsNot MaxxBoxxHelper.Current.DocumentListViewModel Then
                                               _documentListViewModel.Dispose()
                                           End If
                                           If _listMainViewModel IsNot Nothing Then
