@@ -315,9 +315,8 @@ Public Class PaymentTerminal
 
         ' LogOn war erfolgreich?
         If e.Transaction.TransactionType = TransactionType.LogOnTransaction Then
-            ' This is set whenever a LogOn transaction completes, whatever its completion code
-            ' is.
-            _boolCurrentlyLoggedOn = True
+            ' Only a successful LogOn logs on; after a failed one a new LogOn may be started.
+            _boolCurrentlyLoggedOn = (e.Status.CodeNumber = TransactionStatusCode.Success)
 
             Dim LogOnData As LogOnTransactionResultData = e.Status
 

@@ -214,4 +214,15 @@ Public Class TerminalJobTests
         Assert.Equal("function not possible", completed.StatusText)
     End Sub
 
+    <Fact>
+    Public Sub FailedLogOnLeavesTheTerminalFreeForANewLogOn()
+        Dim terminal = Initialised("654321")
+        terminal.LogOn()
+        Poll(terminal)
+        Assert.False(terminal.LoggedOn)
+        terminal.Initialisieren("123456", _pair.Ecr, 9600, "N", 8, 2)
+        terminal.LogOn()
+        Assert.Equal(CompletionCode.Success, Result(Of ILogOnCompletedEventArgs)(terminal).Status)
+    End Sub
+
 End Class
