@@ -173,7 +173,8 @@ Public Class GetTransactionsCompletedEventArgs
     Inherits ActionCompletedEventArgs
     Implements IGetTransactionsCompletedEventArgs
 
-    Private _objTransactions As IEnumerable(Of ITransactionInfo)
+    ' The terminal's turnover report carries only its total (Amount), no single transactions.
+    Private _objTransactions As IEnumerable(Of ITransactionInfo) = New List(Of ITransactionInfo)
     Private _decAmount As Decimal
 
     Public ReadOnly Property Transactions() As IEnumerable(Of ITransactionInfo) Implements IGetTransactionsCompletedEventArgs.Transactions
@@ -251,7 +252,8 @@ Public Class EndOfDayCompletedEventArgs
     Inherits ActionCompletedEventArgs
     Implements IEndOfDayCompletedEventArgs
 
-    Private _objTransactions As IEnumerable(Of ITransactionInfo)
+    ' The end of day carries totals per card (Payments), no single transactions.
+    Private _objTransactions As IEnumerable(Of ITransactionInfo) = New List(Of ITransactionInfo)
     Private _objPrintout As IEnumerable(Of IPrintoutItem)
     Private _intReceiptNrStart As Integer
     Private _intReceiptNrEnd As Integer

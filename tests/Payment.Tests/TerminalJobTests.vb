@@ -124,6 +124,7 @@ Public Class TerminalJobTests
         Assert.Equal(CompletionCode.Success, completed.Status)
         Assert.Equal((first, first + 1), (CLng(completed.ReceiptNrStart), CLng(completed.ReceiptNrEnd)))
         Assert.Equal((2, 16.49D), (completed.Payments(0).NumPayments, completed.Payments(0).TotalAmount))
+        Assert.Empty(completed.Transactions)
     End Sub
 
     <Fact>
@@ -164,6 +165,7 @@ Public Class TerminalJobTests
         Dim completed As IGetTransactionsCompletedEventArgs = RunDotNet(New EndOfDayActionData(), New PaymentActionData(2D, 0, 0), New GetTransactionsActionData())
         Assert.Equal(CompletionCode.Success, completed.Status)
         Assert.Equal(2D, completed.Amount)
+        Assert.Empty(completed.Transactions)
     End Sub
 
     <Fact>
