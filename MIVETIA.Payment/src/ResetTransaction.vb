@@ -1,6 +1,6 @@
 ''' <summary>
-''' Resets the terminal. Only the completion message is answered, and no result data is
-''' produced.
+''' Resets the terminal. Only the completion message is answered, and the result carries only
+''' the status.
 ''' </summary>
 Public Class ResetTransaction
     Inherits Transaction
@@ -35,8 +35,7 @@ Public Class ResetTransaction
 
     Public Overrides Sub SendSuccessful(sender As Object, e As AppSendSuccessfulEventArgs)
         If (e.APDUBlock.APDUType = APDUType.CompletionResponse) Then
-            ' On success, the caller receives Nothing instead of a result object.
-            Complete(Nothing)
+            Complete(New TransactionStatus With {.CodeNumber = TransactionStatusCode.Success, .Message = "Reset successful"})
         End If
     End Sub
 

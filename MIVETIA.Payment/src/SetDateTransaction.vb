@@ -59,9 +59,7 @@ Public Class SetDateTransaction
 
     Public Overrides Sub SendSuccessful(ByVal sender As Object, ByVal e As AppSendSuccessfulEventArgs)
         If (e.APDUBlock.APDUType = APDUType.CompletionResponse) Then
-            ' Listeners receive Nothing as Status here, unlike the other transactions.
-            ' Handlers must check for it before reading CodeNumber.
-            Complete(Nothing)
+            Complete(New TransactionStatus With {.CodeNumber = TransactionStatusCode.Success, .Message = "Set date successful"})
         End If
     End Sub
 

@@ -62,8 +62,8 @@ Public Class TransactionStatusChangedEventArgs
 End Class
 
 ''' <summary>
-''' Status can be Nothing, because SetDateTransaction completes without result data. Transaction
-''' identifies the sender, so a handler shared by several transactions can tell them apart.
+''' Transaction identifies the sender, so a handler shared by several transactions can tell them
+''' apart.
 ''' </summary>
 Public Class TransactionCompletedEventArgs
     Inherits EventArgs

@@ -32,6 +32,18 @@ Public Class ProtocolFaultTests
     End Sub
 
     <Fact>
+    Public Sub TransactionsWithoutResultDataCompleteWithSuccessUnderTheirOwnType()
+        Dim protocol As New ApplicationProtocol()
+        Dim jobs As (Job As Transaction, Type As TransactionType)() = {(New SetDateTransaction(protocol, "123456", Date.Now), TransactionType.SetDate), (New ResetTransaction(protocol), TransactionType.Reset)}
+        For Each job In jobs
+            Dim completed As TransactionCompletedEventArgs = Nothing
+            AddHandler job.Job.TransactionCompleted, Sub(s, e) completed = e
+            job.Job.SendSuccessful(Nothing, New AppSendSuccessfulEventArgs(New APDUResponse(128, 0) With {.APDUType = APDUType.CompletionResponse}))
+            Assert.Equal((job.Type, TransactionStatusCode.Success), (completed.Transaction.TransactionType, completed.Status.CodeNumber))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub NakWritesThePendingFrameAgain()
         Using pair As New PtyPair()
             Dim connection As New SerialConnection()
