@@ -16,9 +16,7 @@ Public Class SetTerminalIDTransaction
 
 
     Public Sub New(ByVal AppProtocol As ApplicationProtocol)
-        ' Registered as TransactionType.LogOnTransaction. Code that switches on
-        ' TransactionType treats this transaction as a log-on.
-        MyBase.New(TransactionType.LogOnTransaction, AppProtocol)
+        MyBase.New(TransactionType.SetTerminalIDTransaction, AppProtocol)
     End Sub
 
     Public Overrides Sub Start()

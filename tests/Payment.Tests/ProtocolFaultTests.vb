@@ -32,9 +32,10 @@ Public Class ProtocolFaultTests
     End Sub
 
     <Fact>
-    Public Sub TransactionsWithoutResultDataCompleteWithSuccessUnderTheirOwnType()
+    Public Sub StatusOnlyTransactionsCompleteWithSuccessUnderTheirOwnType()
         Dim protocol As New ApplicationProtocol()
-        Dim jobs As (Job As Transaction, Type As TransactionType)() = {(New SetDateTransaction(protocol, "123456", Date.Now), TransactionType.SetDate), (New ResetTransaction(protocol), TransactionType.Reset)}
+        Dim jobs As (Job As Transaction, Type As TransactionType)() = {(New SetDateTransaction(protocol, "123456", Date.Now), TransactionType.SetDate), (New ResetTransaction(protocol), TransactionType.Reset),
+                                                                        (New SetTerminalIDTransaction(protocol), TransactionType.SetTerminalIDTransaction)}
         For Each job In jobs
             Dim completed As TransactionCompletedEventArgs = Nothing
             AddHandler job.Job.TransactionCompleted, Sub(s, e) completed = e
