@@ -87,7 +87,9 @@ Public Class ApplicationProtocol
 
             End If
         Catch ex As Exception
-
+            ' A block that can't be read or handled stays unanswered, so the exchange ends as it
+            ' would when no answer comes, without waiting for the timer.
+            RaiseEvent TransactionTimeout(Me, EventArgs.Empty)
         End Try
     End Sub
 

@@ -76,6 +76,27 @@ Public Class ProtocolFaultTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub UnreadableCommandFromTheTerminalEndsTheExchangeAtOnce()
+        Using pair As New PtyPair()
+            Dim protocol As New ApplicationProtocol()
+            Dim ended As New ManualResetEventSlim()
+            AddHandler protocol.TransactionTimeout, Sub(s, e) ended.Set()
+            protocol.OpenConnection(New ConnectionSettings With {.PortName = pair.Ecr, .BaudRate = 9600, .DataBits = 8, .StopBits = IO.Ports.StopBits.Two, .ReadTimeout = 500, .WriteTimeout = 500})
+            protocol.Send(New SelfTestAPDU())
+            Using back As New FileStream(pair.Far, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
+                back.WriteByte(6)
+                For Each apdu In {New List(Of Byte) From {&H80, 0, 0}, New List(Of Byte) From {6, &HE0, 0}}
+                    Dim frame = New STPBlock(False) With {.APDUData = apdu}.ToBytes().ToArray()
+                    back.Write(frame, 0, frame.Length)
+                Next
+                back.Flush()
+                Assert.True(ended.Wait(3000), "the exchange was not ended")
+            End Using
+            protocol.Destroy()
+        End Using
+    End Sub
+
     ''' <summary>Count bytes from the far end, or Nothing when they don't come within 3 s.</summary>
     Private Function ReadBytes(stream As FileStream, count As Integer) As Byte()
         Dim reading = Task.Run(Function()
